@@ -1,0 +1,26 @@
+Imports System.DirectoryServices
+
+Public Module ldap
+    Public Enum enum_authenticateresult
+        servernotoperational = -1
+        testedandfailed = 0
+        testedandpassed = 1
+    End Enum
+
+    Public Function AuthenticateUser(ByVal path As String, ByVal user As String, ByVal pass As String, Optional ByRef exmessage As String = "") As enum_authenticateresult
+        Dim de As New DirectoryEntry(path, user, pass, AuthenticationTypes.Secure)
+        Try
+            Dim ds As New DirectorySearcher(de)
+            Dim myResults As SearchResult = ds.FindOne
+            Return enum_authenticateresult.testedandpassed
+        Catch ex As Exception
+            exmessage = ex.Message
+            If ex.Message.Contains("unknown user name or bad password.") Or _
+                ex.Message.Contains("user name or password is incorrect.") Then
+                Return enum_authenticateresult.testedandfailed
+            End If
+            Return enum_authenticateresult.servernotoperational
+        End Try
+    End Function
+
+End Module

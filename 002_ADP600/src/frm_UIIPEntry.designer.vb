@@ -1,0 +1,396 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frm_UIIPEntry
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.picRight = New System.Windows.Forms.PictureBox
+        Me.picLeft = New System.Windows.Forms.PictureBox
+        Me.picSeparator0 = New System.Windows.Forms.PictureBox
+        Me.picHeader = New System.Windows.Forms.PictureBox
+        Me.picSeparator1 = New System.Windows.Forms.PictureBox
+        Me.picSelect = New System.Windows.Forms.PictureBox
+        Me.picBackspace = New System.Windows.Forms.PictureBox
+        Me.picNum4A = New System.Windows.Forms.PictureBox
+        Me.picNum3C = New System.Windows.Forms.PictureBox
+        Me.picNum3A = New System.Windows.Forms.PictureBox
+        Me.picNum3B = New System.Windows.Forms.PictureBox
+        Me.picNum2C = New System.Windows.Forms.PictureBox
+        Me.picNum2A = New System.Windows.Forms.PictureBox
+        Me.picNum2B = New System.Windows.Forms.PictureBox
+        Me.picNum1C = New System.Windows.Forms.PictureBox
+        Me.picNum1A = New System.Windows.Forms.PictureBox
+        Me.picNum1B = New System.Windows.Forms.PictureBox
+        Me.picHome = New System.Windows.Forms.PictureBox
+        Me.picQuit = New System.Windows.Forms.PictureBox
+        Me.picSeparator2 = New System.Windows.Forms.PictureBox
+        Me.paneltxtAddress3 = New System.Windows.Forms.Panel
+        Me.txtAddress3 = New System.Windows.Forms.TextBox
+        Me.paneltxtAddress2 = New System.Windows.Forms.Panel
+        Me.txtAddress2 = New System.Windows.Forms.TextBox
+        Me.paneltxtAddress0 = New System.Windows.Forms.Panel
+        Me.txtAddress0 = New System.Windows.Forms.TextBox
+        Me.Label3 = New System.Windows.Forms.Label
+        Me.Label2 = New System.Windows.Forms.Label
+        Me.Label1 = New System.Windows.Forms.Label
+        Me.paneltxtAddress1 = New System.Windows.Forms.Panel
+        Me.txtAddress1 = New System.Windows.Forms.TextBox
+        Me.labCaption = New System.Windows.Forms.Label
+        Me.paneltxtAddress3.SuspendLayout()
+        Me.paneltxtAddress2.SuspendLayout()
+        Me.paneltxtAddress0.SuspendLayout()
+        Me.paneltxtAddress1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'picRight
+        '
+        Me.picRight.Location = New System.Drawing.Point(318, 612)
+        Me.picRight.Name = "picRight"
+        Me.picRight.Size = New System.Drawing.Size(145, 76)
+        Me.picRight.Tag = "1"
+        '
+        'picLeft
+        '
+        Me.picLeft.Location = New System.Drawing.Point(16, 612)
+        Me.picLeft.Name = "picLeft"
+        Me.picLeft.Size = New System.Drawing.Size(145, 76)
+        Me.picLeft.Tag = "1"
+        '
+        'picSeparator0
+        '
+        Me.picSeparator0.BackColor = System.Drawing.Color.Black
+        Me.picSeparator0.Location = New System.Drawing.Point(0, 258)
+        Me.picSeparator0.Name = "picSeparator0"
+        Me.picSeparator0.Size = New System.Drawing.Size(480, 4)
+        '
+        'picHeader
+        '
+        Me.picHeader.BackColor = System.Drawing.Color.Black
+        Me.picHeader.Location = New System.Drawing.Point(0, 0)
+        Me.picHeader.Name = "picHeader"
+        Me.picHeader.Size = New System.Drawing.Size(480, 78)
+        '
+        'picSeparator1
+        '
+        Me.picSeparator1.BackColor = System.Drawing.Color.Black
+        Me.picSeparator1.Location = New System.Drawing.Point(0, 354)
+        Me.picSeparator1.Name = "picSeparator1"
+        Me.picSeparator1.Size = New System.Drawing.Size(480, 4)
+        '
+        'picSelect
+        '
+        Me.picSelect.Location = New System.Drawing.Point(246, 270)
+        Me.picSelect.Name = "picSelect"
+        Me.picSelect.Size = New System.Drawing.Size(216, 76)
+        '
+        'picBackspace
+        '
+        Me.picBackspace.Location = New System.Drawing.Point(16, 270)
+        Me.picBackspace.Name = "picBackspace"
+        Me.picBackspace.Size = New System.Drawing.Size(216, 76)
+        '
+        'picNum4A
+        '
+        Me.picNum4A.Location = New System.Drawing.Point(167, 612)
+        Me.picNum4A.Name = "picNum4A"
+        Me.picNum4A.Size = New System.Drawing.Size(145, 76)
+        Me.picNum4A.Tag = "0"
+        '
+        'picNum3C
+        '
+        Me.picNum3C.Location = New System.Drawing.Point(318, 530)
+        Me.picNum3C.Name = "picNum3C"
+        Me.picNum3C.Size = New System.Drawing.Size(145, 76)
+        Me.picNum3C.Tag = "3"
+        '
+        'picNum3A
+        '
+        Me.picNum3A.Location = New System.Drawing.Point(16, 530)
+        Me.picNum3A.Name = "picNum3A"
+        Me.picNum3A.Size = New System.Drawing.Size(145, 76)
+        Me.picNum3A.Tag = "1"
+        '
+        'picNum3B
+        '
+        Me.picNum3B.Location = New System.Drawing.Point(167, 530)
+        Me.picNum3B.Name = "picNum3B"
+        Me.picNum3B.Size = New System.Drawing.Size(145, 76)
+        Me.picNum3B.Tag = "2"
+        '
+        'picNum2C
+        '
+        Me.picNum2C.Location = New System.Drawing.Point(318, 448)
+        Me.picNum2C.Name = "picNum2C"
+        Me.picNum2C.Size = New System.Drawing.Size(145, 76)
+        Me.picNum2C.Tag = "6"
+        '
+        'picNum2A
+        '
+        Me.picNum2A.Location = New System.Drawing.Point(16, 448)
+        Me.picNum2A.Name = "picNum2A"
+        Me.picNum2A.Size = New System.Drawing.Size(145, 76)
+        Me.picNum2A.Tag = "4"
+        '
+        'picNum2B
+        '
+        Me.picNum2B.Location = New System.Drawing.Point(167, 448)
+        Me.picNum2B.Name = "picNum2B"
+        Me.picNum2B.Size = New System.Drawing.Size(145, 76)
+        Me.picNum2B.Tag = "5"
+        '
+        'picNum1C
+        '
+        Me.picNum1C.Location = New System.Drawing.Point(318, 366)
+        Me.picNum1C.Name = "picNum1C"
+        Me.picNum1C.Size = New System.Drawing.Size(145, 76)
+        Me.picNum1C.Tag = "9"
+        '
+        'picNum1A
+        '
+        Me.picNum1A.Location = New System.Drawing.Point(16, 366)
+        Me.picNum1A.Name = "picNum1A"
+        Me.picNum1A.Size = New System.Drawing.Size(145, 76)
+        Me.picNum1A.Tag = "7"
+        '
+        'picNum1B
+        '
+        Me.picNum1B.Location = New System.Drawing.Point(167, 366)
+        Me.picNum1B.Name = "picNum1B"
+        Me.picNum1B.Size = New System.Drawing.Size(145, 76)
+        Me.picNum1B.Tag = "8"
+        '
+        'picHome
+        '
+        Me.picHome.Location = New System.Drawing.Point(248, 708)
+        Me.picHome.Name = "picHome"
+        Me.picHome.Size = New System.Drawing.Size(216, 76)
+        '
+        'picQuit
+        '
+        Me.picQuit.Location = New System.Drawing.Point(16, 708)
+        Me.picQuit.Name = "picQuit"
+        Me.picQuit.Size = New System.Drawing.Size(216, 76)
+        '
+        'picSeparator2
+        '
+        Me.picSeparator2.BackColor = System.Drawing.Color.Black
+        Me.picSeparator2.Location = New System.Drawing.Point(0, 696)
+        Me.picSeparator2.Name = "picSeparator2"
+        Me.picSeparator2.Size = New System.Drawing.Size(480, 4)
+        '
+        'paneltxtAddress3
+        '
+        Me.paneltxtAddress3.BackColor = System.Drawing.Color.White
+        Me.paneltxtAddress3.Controls.Add(Me.txtAddress3)
+        Me.paneltxtAddress3.Location = New System.Drawing.Point(399, 150)
+        Me.paneltxtAddress3.Name = "paneltxtAddress3"
+        Me.paneltxtAddress3.Size = New System.Drawing.Size(50, 29)
+        '
+        'txtAddress3
+        '
+        Me.txtAddress3.BackColor = System.Drawing.Color.MidnightBlue
+        Me.txtAddress3.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.txtAddress3.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.txtAddress3.ForeColor = System.Drawing.Color.White
+        Me.txtAddress3.Location = New System.Drawing.Point(3, 1)
+        Me.txtAddress3.Name = "txtAddress3"
+        Me.txtAddress3.Size = New System.Drawing.Size(44, 29)
+        Me.txtAddress3.TabIndex = 23
+        Me.txtAddress3.Tag = "3"
+        Me.txtAddress3.Text = "255"
+        '
+        'paneltxtAddress2
+        '
+        Me.paneltxtAddress2.BackColor = System.Drawing.Color.White
+        Me.paneltxtAddress2.Controls.Add(Me.txtAddress2)
+        Me.paneltxtAddress2.Location = New System.Drawing.Point(323, 150)
+        Me.paneltxtAddress2.Name = "paneltxtAddress2"
+        Me.paneltxtAddress2.Size = New System.Drawing.Size(50, 29)
+        '
+        'txtAddress2
+        '
+        Me.txtAddress2.BackColor = System.Drawing.Color.MidnightBlue
+        Me.txtAddress2.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.txtAddress2.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.txtAddress2.ForeColor = System.Drawing.Color.White
+        Me.txtAddress2.Location = New System.Drawing.Point(3, 1)
+        Me.txtAddress2.Name = "txtAddress2"
+        Me.txtAddress2.Size = New System.Drawing.Size(44, 29)
+        Me.txtAddress2.TabIndex = 22
+        Me.txtAddress2.Tag = "2"
+        Me.txtAddress2.Text = "255"
+        '
+        'paneltxtAddress0
+        '
+        Me.paneltxtAddress0.BackColor = System.Drawing.Color.White
+        Me.paneltxtAddress0.Controls.Add(Me.txtAddress0)
+        Me.paneltxtAddress0.Location = New System.Drawing.Point(171, 150)
+        Me.paneltxtAddress0.Name = "paneltxtAddress0"
+        Me.paneltxtAddress0.Size = New System.Drawing.Size(50, 29)
+        '
+        'txtAddress0
+        '
+        Me.txtAddress0.BackColor = System.Drawing.Color.MidnightBlue
+        Me.txtAddress0.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.txtAddress0.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.txtAddress0.ForeColor = System.Drawing.Color.White
+        Me.txtAddress0.Location = New System.Drawing.Point(3, 1)
+        Me.txtAddress0.Name = "txtAddress0"
+        Me.txtAddress0.Size = New System.Drawing.Size(44, 29)
+        Me.txtAddress0.TabIndex = 20
+        Me.txtAddress0.Tag = "0"
+        Me.txtAddress0.Text = "255"
+        '
+        'Label3
+        '
+        Me.Label3.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.Label3.ForeColor = System.Drawing.Color.Black
+        Me.Label3.Location = New System.Drawing.Point(379, 153)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(16, 29)
+        Me.Label3.Text = "."
+        '
+        'Label2
+        '
+        Me.Label2.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.Label2.ForeColor = System.Drawing.Color.Black
+        Me.Label2.Location = New System.Drawing.Point(304, 150)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(16, 29)
+        Me.Label2.Text = "."
+        '
+        'Label1
+        '
+        Me.Label1.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.Label1.ForeColor = System.Drawing.Color.Black
+        Me.Label1.Location = New System.Drawing.Point(228, 153)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(16, 29)
+        Me.Label1.Text = "."
+        '
+        'paneltxtAddress1
+        '
+        Me.paneltxtAddress1.BackColor = System.Drawing.Color.White
+        Me.paneltxtAddress1.Controls.Add(Me.txtAddress1)
+        Me.paneltxtAddress1.Location = New System.Drawing.Point(247, 150)
+        Me.paneltxtAddress1.Name = "paneltxtAddress1"
+        Me.paneltxtAddress1.Size = New System.Drawing.Size(50, 29)
+        '
+        'txtAddress1
+        '
+        Me.txtAddress1.BackColor = System.Drawing.Color.MidnightBlue
+        Me.txtAddress1.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.txtAddress1.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.txtAddress1.ForeColor = System.Drawing.Color.White
+        Me.txtAddress1.Location = New System.Drawing.Point(3, 1)
+        Me.txtAddress1.Name = "txtAddress1"
+        Me.txtAddress1.Size = New System.Drawing.Size(44, 29)
+        Me.txtAddress1.TabIndex = 21
+        Me.txtAddress1.Tag = "1"
+        Me.txtAddress1.Text = "255"
+        '
+        'labCaption
+        '
+        Me.labCaption.BackColor = System.Drawing.Color.FromArgb(CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer), CType(CType(174, Byte), Integer))
+        Me.labCaption.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.labCaption.ForeColor = System.Drawing.Color.Black
+        Me.labCaption.Location = New System.Drawing.Point(16, 151)
+        Me.labCaption.Name = "labCaption"
+        Me.labCaption.Size = New System.Drawing.Size(136, 61)
+        Me.labCaption.Text = "Label1"
+        Me.labCaption.TextAlign = System.Drawing.ContentAlignment.TopRight
+        '
+        'frm_UIIPEntry
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.AutoScroll = True
+        Me.ClientSize = New System.Drawing.Size(480, 800)
+        Me.ControlBox = False
+        Me.Controls.Add(Me.labCaption)
+        Me.Controls.Add(Me.paneltxtAddress3)
+        Me.Controls.Add(Me.paneltxtAddress2)
+        Me.Controls.Add(Me.paneltxtAddress0)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.paneltxtAddress1)
+        Me.Controls.Add(Me.picHome)
+        Me.Controls.Add(Me.picQuit)
+        Me.Controls.Add(Me.picSeparator2)
+        Me.Controls.Add(Me.picRight)
+        Me.Controls.Add(Me.picLeft)
+        Me.Controls.Add(Me.picSeparator0)
+        Me.Controls.Add(Me.picHeader)
+        Me.Controls.Add(Me.picSeparator1)
+        Me.Controls.Add(Me.picSelect)
+        Me.Controls.Add(Me.picBackspace)
+        Me.Controls.Add(Me.picNum4A)
+        Me.Controls.Add(Me.picNum3C)
+        Me.Controls.Add(Me.picNum3A)
+        Me.Controls.Add(Me.picNum3B)
+        Me.Controls.Add(Me.picNum2C)
+        Me.Controls.Add(Me.picNum2A)
+        Me.Controls.Add(Me.picNum2B)
+        Me.Controls.Add(Me.picNum1C)
+        Me.Controls.Add(Me.picNum1A)
+        Me.Controls.Add(Me.picNum1B)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.KeyPreview = True
+        Me.Name = "frm_UIIPEntry"
+        Me.Text = "frm_UIIPEntry"
+        Me.paneltxtAddress3.ResumeLayout(False)
+        Me.paneltxtAddress2.ResumeLayout(False)
+        Me.paneltxtAddress0.ResumeLayout(False)
+        Me.paneltxtAddress1.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents picRight As System.Windows.Forms.PictureBox
+    Friend WithEvents picLeft As System.Windows.Forms.PictureBox
+    Friend WithEvents picSeparator0 As System.Windows.Forms.PictureBox
+    Friend WithEvents picHeader As System.Windows.Forms.PictureBox
+    Friend WithEvents picSeparator1 As System.Windows.Forms.PictureBox
+    Friend WithEvents picSelect As System.Windows.Forms.PictureBox
+    Friend WithEvents picBackspace As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum4A As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum3C As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum3A As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum3B As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum2C As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum2A As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum2B As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum1C As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum1A As System.Windows.Forms.PictureBox
+    Friend WithEvents picNum1B As System.Windows.Forms.PictureBox
+    Friend WithEvents picHome As System.Windows.Forms.PictureBox
+    Friend WithEvents picQuit As System.Windows.Forms.PictureBox
+    Friend WithEvents picSeparator2 As System.Windows.Forms.PictureBox
+    Friend WithEvents paneltxtAddress3 As System.Windows.Forms.Panel
+    Friend WithEvents txtAddress3 As System.Windows.Forms.TextBox
+    Friend WithEvents paneltxtAddress2 As System.Windows.Forms.Panel
+    Friend WithEvents txtAddress2 As System.Windows.Forms.TextBox
+    Friend WithEvents paneltxtAddress0 As System.Windows.Forms.Panel
+    Friend WithEvents txtAddress0 As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents paneltxtAddress1 As System.Windows.Forms.Panel
+    Friend WithEvents txtAddress1 As System.Windows.Forms.TextBox
+    Friend WithEvents labCaption As System.Windows.Forms.Label
+End Class
