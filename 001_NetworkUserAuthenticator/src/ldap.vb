@@ -16,7 +16,8 @@ Public Module ldap
         Catch ex As Exception
             exmessage = ex.Message
             If ex.Message.Contains("unknown user name or bad password.") Or _
-                ex.Message.Contains("user name or password is incorrect.") Then
+                ex.Message.Contains("user name or password is incorrect.") Or _
+                ex.Message.Contains("Invalid Credentials") Then
                 Return enum_authenticateresult.testedandfailed
             End If
             Return enum_authenticateresult.servernotoperational

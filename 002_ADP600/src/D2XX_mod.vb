@@ -2,7 +2,7 @@ Option Explicit On
 Option Strict Off
 Imports System
 Imports System.Runtime.InteropServices
-Module D2XX_mod
+Public Module D2XX_mod
 
     Public Const FT_OPEN_BY_SERIAL_NUMBER As Integer = 1
     Public Const FT_OPEN_BY_DESCRIPTION As Integer = 2
@@ -195,7 +195,7 @@ Module D2XX_mod
                             ' Catch reports -1.
                             serialnostr = System.Text.ASCIIEncoding.ASCII.GetString(sbuffer, 0, sbuffer.Count() - 1)
                             abuffer = System.Text.ASCIIEncoding.ASCII.GetBytes(serialnostr)
-                            serialnostr = System.Text.ASCIIEncoding.ASCII.GetString(abuffer, 0, Array.IndexOf(abuffer, 0))
+                            serialnostr = System.Text.ASCIIEncoding.ASCII.GetString(abuffer, 0, Array.IndexOf(abuffer, CByte(0)))
                             ' Each device whose serial is in the list is subtracted from the
                             ' count. Duplicate entries in the list do not subtract twice.
                             If serialnos.Contains(serialnostr) Then

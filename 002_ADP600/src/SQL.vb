@@ -12,6 +12,8 @@ Public Class SQL
     Friend Shared SQL_Database_Filename As String                            ' Database connection and filename
     Friend Shared SQL_Connection As New SqlCeConnection                      ' SQL Connexion String
     Friend Shared SQL_Command As New SqlCeCommand                            ' SQL Command
+    Public Const dbCONFIG As String = "\SDMemory\ADP600\Databases\CONFIG.SDF"    ' Settings database and its password
+    Public Const dbCONFIGpass As String = "<config-db-password>"
 
     ' Purpose  : Provides a Database open function to centralize Database Access
     ' Inputs   : TrueFalse = True   Open or Remain Open a Connection to the specified database

@@ -36,6 +36,8 @@ Public Class classalphain
         WhiteSlashed = 5
         Grey = 3
         GreySlashed = 7
+        updown = 2 ' bit picking the grey row of the icon strip
+        flash = 4 ' bit picking the slashed column
     End Enum
 
     Function showdialog() As DialogResult

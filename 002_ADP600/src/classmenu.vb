@@ -20,6 +20,9 @@ Public Class classmenu
         left = 4
         right = 8
         dma = 16
+        up = 32
+        down = 64
+        showhelp = 128
     End Enum
 
     Public Function selecteditem() As structuremenuitem
@@ -391,6 +394,124 @@ Public Class classmenu
         no = 0
         homepress = 1
         idleexit = 2
+        none = no
+        yes = homepress
+        homebutton = homepress
+        allversions = homepress
+        gocalibrationmenu = homepress
+        ''' <summary>
+        ''' Every bit set, the same as the literal 255 other screens store.
+        ''' </summary>
+        all = 255
+    End Enum
+
+    ''' <summary>
+    ''' Names the screens use for the item flag bits. There is one set of values, MENU_FLAGS_VALUE
+    ''' (1), MENU_FLAGS_QUICKSEL (2) and MENU_FLAGS_DISABLED (4), which drawbuttons, buttonid and
+    ''' valuetouched test.
+    ''' </summary>
+    Public Const flagreadonly As Integer = MENU_FLAGS_DISABLED
+    Public Const menuitemflaginvisible As Integer = MENU_FLAGS_DISABLED
+    Public Enum itemflags
+        valueadjust = MENU_FLAGS_QUICKSEL
+        slider = MENU_FLAGS_QUICKSEL
+        toggle = MENU_FLAGS_QUICKSEL
+        disabled = MENU_FLAGS_DISABLED
+        greyed = MENU_FLAGS_DISABLED
+        flagsubmenu = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum menuitemflags
+        isstep = MENU_FLAGS_QUICKSEL
+        toggle = MENU_FLAGS_QUICKSEL
+        usable = MENU_FLAGS_QUICKSEL
+        disabled = MENU_FLAGS_DISABLED
+        greyed = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum menuflags
+        leftrightexcluded = MENU_FLAGS_QUICKSEL
+        haschoices = MENU_FLAGS_QUICKSEL
+        disabled = MENU_FLAGS_DISABLED
+        invisible = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum flags
+        cursorleftright = MENU_FLAGS_QUICKSEL
+        disable = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum menuitem
+        choicelist = MENU_FLAGS_QUICKSEL
+        [readonly] = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum enumflag
+        rightselect = MENU_FLAGS_QUICKSEL
+        greyout = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum enummenuitemflags
+        adjustable = MENU_FLAGS_QUICKSEL
+        menuitem_control = MENU_FLAGS_QUICKSEL
+        selectable = MENU_FLAGS_DISABLED
+        menuitem_disabled = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum structuremenuflags
+        issettable = MENU_FLAGS_QUICKSEL
+        disabled = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum enumitemflags
+        value = MENU_FLAGS_QUICKSEL
+        leftright = MENU_FLAGS_QUICKSEL
+        range = MENU_FLAGS_QUICKSEL
+        disabled = MENU_FLAGS_DISABLED
+        editing = MENU_FLAGS_DISABLED
+        hide = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum flagitem
+        changeable = MENU_FLAGS_QUICKSEL
+        noreturnclick = MENU_FLAGS_DISABLED
+    End Enum
+    ''' <summary>
+    ''' The network page sets whole flag words: its rows always show a value, and hidden rows
+    ''' (the addresses while DHCP is on) ignore selection.
+    ''' </summary>
+    Public Enum tMenuitemFlags
+        disabled = MENU_FLAGS_VALUE
+        left_right = MENU_FLAGS_QUICKSEL
+        hidden = MENU_FLAGS_DISABLED
+    End Enum
+
+    ''' <summary>
+    ''' Button states as drawn: 1 released, 2 pressed.
+    ''' </summary>
+    Public Enum buttonstate
+        Up = BUTTON_UP
+        Down = BUTTON_DOWN
+    End Enum
+    Public Enum buttonstates
+        upnotsel = BUTTON_UP
+        downsel = BUTTON_DOWN
+    End Enum
+    Public Enum tMenuupDownState
+        up = BUTTON_UP
+        down = BUTTON_DOWN
+    End Enum
+
+    ''' <summary>
+    ''' Values buttonid returns: the fixed-button tags set in drawbuttons, and 99 for a disabled
+    ''' row.
+    ''' </summary>
+    Public Enum choice
+        quit = MENU_BUTTONID_QUIT
+        home = MENU_BUTTONID_HOME
+        none = MENU_BUTTONID_DISABLED
+    End Enum
+    Public Enum menuoption
+        none = 0
+        returntopreviousmenu = MENU_BUTTONID_QUIT
+        returntohomescreen = MENU_BUTTONID_HOME
+        picpopup = MENU_BUTTONID_DISABLED
+    End Enum
+    Public Enum tMenuItemLevels
+        quit = MENU_BUTTONID_QUIT
+        home = MENU_BUTTONID_HOME
+        toprow = MENU_BUTTONID_DISABLED
     End Enum
 
     Public Sub setupIdleExit(ByRef timerobject As Timer, Optional ByVal forcetimeoutms As Integer = 0)

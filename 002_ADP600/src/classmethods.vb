@@ -71,24 +71,24 @@ Public Class classmethods
 
             Select Case scale
                 Case "specif. rotation"
-                    Return calculations.modes.specif
+                    Return optics.SCALEI_SR
                 Case "specif. rotation-m"
-                    Return calculations.modes.specifm
+                    Return optics.SCALEI_SRM
                 Case "conc. (g/cm3)"
-                    Return calculations.modes.gcm3
+                    Return optics.SCALEI_CON
                 Case "purity"
-                    Return calculations.modes.purity
+                    Return optics.SCALEI_PU
                 Case "% inv sucrose"
-                    Return calculations.modes.invs
+                    Return optics.SCALEI_PI
                 Case "% change"
-                    Return calculations.modes.percentchange
+                    Return optics.SCALEI_PC
                 Case Else
                     ' Named scales are matched before the scale table is searched. An unknown
                     ' scale falls back to a plain reading instead of indexing the table with -1.
                     If scales.findindex(scale, True) > -1 Then
                         Return scales.items(scales.findindex(scale, True)).equation
                     Else
-                        Return calculations.modes.reading
+                        Return optics.SCALEI_A
                     End If
             End Select
 
@@ -627,6 +627,7 @@ Public Class classmethods
                 temp
                 quality
                 notset = 99
+                limitmin = reading : limitmax = quality ' the range a limit's parameter steps through
             End Enum
 
         End Class

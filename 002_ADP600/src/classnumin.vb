@@ -12,6 +12,9 @@ Public Class classnumin
         quit
         entered
     End Enum
+    Public Enum displayformatEnum As Integer ' dform bits the entry form shows the value by
+        displaydecimal = 128 : showexp6 = 256
+    End Enum
     Public Function showdialog() As DialogResult
         Return frm_UINumericEntry.ShowDialog
     End Function

@@ -42,6 +42,8 @@ Public Class classusers
         userpassword = 2
         usercomplexpassword = 3
         networkauthorisation = 4
+        ' The names the user settings compare with: PIN schemes lie up to pinandmachinecode, passwords from measurementusers on
+        pinandmachinecode = userpin : measurementusers = userpassword
     End Enum
 
     Public Sub initialise()
@@ -2041,6 +2043,22 @@ Public Class classusers
         SETUP = 64
         MAINTENANCE = 128 ' edit and change maintenance schedule as required 
         ALL = 255 ' set all rights - engineer level only
+        ' The names the menus test: the Calibration menu needs zero or span, the Setup menu setup or method editing
+        CALIBRATION = ZERO Or SPAN : factorycalibration = SPAN : digipolcfgfunctions = SETUP : digipoldatafunctions = EDITMETHOD
+    End Enum
+
+    ' Default members (initialisemembers) and user types (initialiseusertypes) the code names by index
+    Public Enum special As Byte
+        maintenance = 2 ' administrator
+        spanuser = 3 ' calibrator
+        zerouser = 4 ' operator
+    End Enum
+    Public Enum enumloggedin As Byte
+        loggedin = 1 ' the engineer
+        registeredperson = 1
+    End Enum
+    Public Enum enumusertype As Byte
+        admin = 2
     End Enum
 
     Public Enum drawlogged_result As Integer

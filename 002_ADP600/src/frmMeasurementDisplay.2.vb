@@ -493,7 +493,7 @@ Partial Public Class frmMeasurementDisplay
             If result.method.name = "span" Then Exit Sub
         End If
 
-        If methods.selected = classmethods.staticmeasurement Then Exit Sub
+        If methods.selected = classmethods.METHODITEM_SPAN Then Exit Sub
 
         If digipolfullread.stage = classThreadFullRead.stages.idle Or (digipolfullread.stage >= classThreadFullRead.stages.inittemps) Then
             ' Each slot is 31 px starting 2 px down, so Y = 2 to 32 gives 1 and Y = 33 gives 2.
@@ -518,7 +518,7 @@ Partial Public Class frmMeasurementDisplay
             If result.method.name = "span" Then Exit Sub
         End If
 
-        If methods.selected = classmethods.staticmeasurement Then Exit Sub
+        If methods.selected = classmethods.METHODITEM_SPAN Then Exit Sub
 
         If busy = False Then
             busy = True

@@ -7,8 +7,6 @@ Imports Microsoft.WindowsCE.Forms
 Partial Public Class frmMeasurementDisplay
     Inherits System.Windows.Forms.Form
 
-    Delegate Sub UpdateDelegateSource()
-
     Private Sub timerButtonHeld_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerButtonHeld.Tick
         ' Disabled first so one long press acts only once, and so the timer cannot tick again and
         ' reopen a menu while a modal dialog below is running its own message loop.

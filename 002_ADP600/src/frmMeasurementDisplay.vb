@@ -41,13 +41,6 @@ Partial Public Class frmMeasurementDisplay
     Private keyHeldDown As String
 
     'On display related items
-    Private Enum ondisplayopts
-        blank = 0
-        zero = 1
-        methods = 2
-        power = 3
-        about = 4
-    End Enum
     Private ondisplay As ondisplayopts = ondisplayopts.blank
 
     ' Form hide/show status for animation purposes

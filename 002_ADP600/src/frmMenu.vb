@@ -97,22 +97,22 @@ Public Class frmMenu
         ' 0 is the main menu
         globals.menus.presetmenu(presetmenuindex, init)
 
-        globals.globalheadericon = globals.filteractivity.none
+        globals.globalheadericon = globals.MENUICONS_NONE
 
-        globals.menus.item(0).icon = globals.menuicons.quit ' quit icon
+        globals.menus.item(0).icon = globals.MENUICONS_CALIB ' calibration icon
 
-        globals.menus.item(1).setup(globals.lang.names(278), , , globals.menuicons.data) 'data icon
+        globals.menus.item(1).setup(globals.lang.names(278), , , globals.MENUICONS_DATA) 'data icon
 
-        globals.menus.item(2).icon = globals.menuicons.gear  'setup icon
+        globals.menus.item(2).icon = globals.MENUICONS_SETUP  'setup icon
 
-        globals.menus.item(3).setup(globals.lang.names(279), , , globals.menuicons.maintenance) 'maintenance icon
+        globals.menus.item(3).setup(globals.lang.names(279), , , globals.MENUICONS_TOOLS) 'maintenance icon
 
-        globals.menus.item(4).icon = globals.menuicons.help 'help icon
+        globals.menus.item(4).icon = globals.MENUICONS_HELP 'help icon
 
-        If globals.users.loggedin = classusers.enumloggedin.loggedin Then
+        If globals.users.loggedin = globals.USER_ENGINEER Then
 
 
-            globals.menus.item(5).setup(globals.lang.names(280), , , globals.menuicons.service)  'service icon
+            globals.menus.item(5).setup(globals.lang.names(280), , , globals.MENUICONS_TOOLONORANGE)  'service icon
 
             globals.menus.count = 6
         End If
@@ -123,16 +123,16 @@ Public Class frmMenu
         If (globals.users.member(globals.users.loggedin).rights And (classusers.enumrights.calibration Or _
             classusers.enumrights.factorycalibration)) = 0 Then
             'disable editing of calibrations
-            globals.menus.item(0).flags = globals.menus.item(0).flags Or enummenuitemflags.menuitem_disabled
+            globals.menus.item(0).flags = globals.menus.item(0).flags Or classmenu.enummenuitemflags.menuitem_disabled
         End If
 
         If (globals.users.member(globals.users.loggedin).rights And (classusers.enumrights.digipolcfgfunctions Or _
             classusers.enumrights.digipoldatafunctions)) = 0 Then
-            globals.menus.item(2).flags = globals.menus.item(2).flags Or enummenuitemflags.menuitem_disabled
+            globals.menus.item(2).flags = globals.menus.item(2).flags Or classmenu.enummenuitemflags.menuitem_disabled
         End If
 
         If (globals.users.member(globals.users.loggedin).rights And classusers.enumrights.maintenance) = 0 Then
-            globals.menus.item(3).flags = globals.menus.item(3).flags Or enummenuitemflags.menuitem_disabled
+            globals.menus.item(3).flags = globals.menus.item(3).flags Or classmenu.enummenuitemflags.menuitem_disabled
         End If
 
 
@@ -140,7 +140,7 @@ Public Class frmMenu
         If globals.config.service.disablesetupwhenreading Then
             If modpolarimeter.digipolfullread.stage > 0 And _
                 modpolarimeter.digipolfullread.stage < 7 Then
-                globals.menus.item(2).flags = enummenuitemflags.menuitem_disabled
+                globals.menus.item(2).flags = classmenu.enummenuitemflags.menuitem_disabled
             End If
         End If
 
@@ -282,7 +282,7 @@ Public Class frmMenu
 
         Dim quitmenubutton As New Bitmap(picQuit.Width, picQuit.Height)
         gg = Graphics.FromImage(quitmenubutton)
-        globals.drawiconbutton(quitmenubutton, buttonstate, globals.lang.keyrefs(1), globals.filteractivity.error_status, True, globals.buttoncolouropt)
+        globals.drawiconbutton(quitmenubutton, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         picQuit.Image = quitmenubutton
     End Sub
 
@@ -292,7 +292,7 @@ Public Class frmMenu
         'HOME Button -----------------------------------
         Dim homemenubutton As New Bitmap(picHome.Width, picHome.Height)
         gg = Graphics.FromImage(homemenubutton)
-        globals.drawiconbutton(homemenubutton, buttonstate, globals.lang.keyrefs(35), globals.filteractivity.data, True, globals.buttoncolouropt)
+        globals.drawiconbutton(homemenubutton, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         picHome.Image = homemenubutton
     End Sub
 
@@ -512,23 +512,23 @@ Public Class frmMenu
             Case Keys.Enter
 
 
-                If (globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_disabled) = 0 Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_disabled) = 0 Then
                     globals.menus.action = classmenu.menuaction.selected
                     MenuActions()
                 End If
 
             Case Keys.Left
 
-                If (globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_control) <> 0 And _
-                    Not ((globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_disabled) <> 0) Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_control) <> 0 And _
+                    Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_disabled) <> 0) Then
                     globals.menus.action = classmenu.menuaction.left
                     MenuActions()
                     globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                 End If
 
             Case Keys.Right
-                If (globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_control) <> 0 And _
-                    Not ((globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_disabled) <> 0) Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_control) <> 0 And _
+                    Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_disabled) <> 0) Then
                     globals.menus.action = classmenu.menuaction.right
                     MenuActions()
                     globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
@@ -543,7 +543,7 @@ Public Class frmMenu
 
             Case Keys.D0 To Keys.D9
                 If (e.KeyCode - Keys.D0) <= globals.menus.count And _
-                    Not ((globals.menus.item(globals.menus.curpos).flags And enummenuitemflags.menuitem_disabled) <> 0) Then
+                    Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.enummenuitemflags.menuitem_disabled) <> 0) Then
                     If Not noclickevent Then
                         timerButtonHeld.Enabled = False
                         MenuActions()
@@ -617,7 +617,7 @@ Public Class frmMenu
 
             globals.users.findtagid(tag, id)
 
-            If id - 1 = classusers.enumloggedin.registeredperson Then 'Access level 2 logout
+            If id - 1 = globals.USER_ENGINEER Then 'Access level 2 logout
 
                 Dim oldlog As Integer = globals.users.loggedin
 

@@ -192,7 +192,7 @@ Public Class frmMenuDataSaved
         ' The timer is held off during the read and any repopulate so ticks cannot stack up. It is
         ' re-enabled whether or not a badge was read.
         timerCheckRFID.Enabled = False
-        If ReadRFID(ftdi_rfid_handle, returnstring) Then
+        If ftdi.ReadRFID(ftdi_rfid_handle, returnstring) Then
 
             timerIdleExit.Enabled = False
 
@@ -829,7 +829,7 @@ Public Class frmMenuDataSaved
 
             ' Discard badge reads queued while the detail view was open, so they are not applied
             ' as a filter change on return.
-            PurgeRFID(ftdi_rfid_handle)
+            ftdi.PurgeRFID(ftdi_rfid_handle)
             timerCheckRFID.Enabled = True
 
         End If
@@ -967,4 +967,34 @@ Public Class frmMenuDataSaved
     End Sub
 
 
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picUp.Width, picUp.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+        picUp.Image = bm
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picDown.Width, picDown.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+        picDown.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Opens the options (filter, export, clear).
+    ''' </summary>
+    Private Sub updateOption(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picOption.Width, picOption.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_OPTIONONORANGE, True, buttoncolouropt)
+        picOption.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected entry in full.
+    ''' </summary>
+    Private Sub updateView(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picView.Width, picView.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
+        picView.Image = bm
+    End Sub
 End Class

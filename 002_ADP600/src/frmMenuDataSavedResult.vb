@@ -550,4 +550,15 @@ remappresult:
 
         g.DrawString(caption, ft, sbtextonform, x + 22, y)
     End Sub
+
+    Private Sub updatePrint(ByVal buttonstate As Integer, ByVal picPrint As PictureBox)
+        drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the result's signatures.
+    ''' </summary>
+    Private Sub updateSignatures(ByVal buttonstate As Integer)
+        drawiconbutton(picSignatures, buttonstate, "", MENUICONS_SIGN, True, buttoncolouropt)
+    End Sub
 End Class

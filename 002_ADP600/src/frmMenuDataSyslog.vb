@@ -851,4 +851,34 @@ Public Class frmMenuDataSyslog
         End If
     End Sub
 
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picUp.Width, picUp.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+        picUp.Image = bm
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picDown.Width, picDown.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+        picDown.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Opens the options (filter, export, clear).
+    ''' </summary>
+    Private Sub updateOption(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picOption.Width, picOption.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_OPTIONONORANGE, True, buttoncolouropt)
+        picOption.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected entry in full.
+    ''' </summary>
+    Private Sub updateView(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picView.Width, picView.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
+        picView.Image = bm
+    End Sub
 End Class

@@ -803,4 +803,24 @@ Partial Public Class frmMenuServiceSettingsInstr
         filters = filters.TrimEnd(",")
 
     End Sub
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picButUp.Width, picButUp.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+        picButUp.Image = bm
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picButDown.Width, picButDown.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+        picButDown.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Seven rows show at a time.
+    ''' </summary>
+    Private Sub updateScrollbar(ByVal buttonstate As Integer)
+        drawscrollbar(bmscrollbar, buttonstate, menus.toppos, menus.count, 7)
+        picScrollbar.Image = bmscrollbar
+    End Sub
 End Class

@@ -28,6 +28,13 @@ Public Class frmMenuServiceTools
     Private bmscrollbar As Bitmap
     Private scrolldrag As Boolean = False
     Private scrolldragholdpos As Integer
+    ' Tags of the fixed buttons (quit -1 and home -2 as classmenu.drawbuttons sets them) and the states buttons are drawn in
+    Private Enum buttontype As Integer
+        quitkey = -1 : homekey = -2 : upkey = -3 : downkey = -4 : scrollkey = -5
+    End Enum
+    Private Enum buttonstate As Integer
+        releaseup = 1 : depresseddown = 2
+    End Enum
 
     ''' <summary>
     ''' Runs whatever menus.action holds. The header timer is stopped while a dialog is open and
@@ -648,4 +655,24 @@ Public Class frmMenuServiceTools
         updateUp(1)
     End Sub
 
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picButUp.Width, picButUp.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+        picButUp.Image = bm
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        Dim bm As New Bitmap(picButDown.Width, picButDown.Height)
+        drawiconbutton(bm, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+        picButDown.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Seven rows show at a time.
+    ''' </summary>
+    Private Sub updateScrollbar(ByVal buttonstate As Integer)
+        drawscrollbar(bmscrollbar, buttonstate, menus.toppos, menus.count, 7)
+        picScrollbar.Image = bmscrollbar
+    End Sub
 End Class

@@ -1,3 +1,4 @@
+Imports ADP600.classmenu
 Public Class frmMenuSetupRecording
     Dim presetmenuindex As Integer = 58
     Dim backuprecord As New classconfig.classrecord

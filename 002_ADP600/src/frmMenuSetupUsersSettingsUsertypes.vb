@@ -92,7 +92,7 @@ Public Class frmMenuSetupUsersSettingsUsertypes
                                 End If
                             Next
                         Else
-                            msgpopup.showdialog(lang.names(160), lang.dialogs(4), lang.keyrefs(16), msgicon.Error)
+                            msgpopup.showdialog(lang.names(160), lang.dialogs(4), lang.keyrefs(16), classmsgpopup.msgicon.error)
                         End If
                     End If
                 Case lang.names(162)
@@ -113,7 +113,7 @@ Public Class frmMenuSetupUsersSettingsUsertypes
                 Case lang.names(61) '"Delete User Type"
                     ' Same protection check that decides whether the delete item exists at all.
                     If users.protectionlevel < 4 Then
-                        If msgpopup.showdialog(lang.names(61), lang.dialogs(2) & lang.dialogs(3), lang.keyrefs(18) & "," & lang.keyrefs(19), msgicon.Question) = Windows.Forms.DialogResult.OK Then
+                        If msgpopup.showdialog(lang.names(61), lang.dialogs(2) & lang.dialogs(3), lang.keyrefs(18) & "," & lang.keyrefs(19), classmsgpopup.msgicon.question) = Windows.Forms.DialogResult.OK Then
                             deleteusertype = True
                             syslog.add(classsyslog.types.RecordChanged, "User type " & users.usertype(usertypeindex).name & " deleted.")
                         End If
@@ -338,14 +338,14 @@ Public Class frmMenuSetupUsersSettingsUsertypes
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbuttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim bgraphics As Graphics = Graphics.FromImage(quitbuttonbitmap)
-        drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(1), SystemIcon.Quit, True, buttoncolouropt)
+        drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = quitbuttonbitmap
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim quitbuttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim bgraphics As Graphics = Graphics.FromImage(quitbuttonbitmap)
-        drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(35), SystemIcon.Home, True, buttoncolouropt)
+        drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = quitbuttonbitmap
     End Sub
 

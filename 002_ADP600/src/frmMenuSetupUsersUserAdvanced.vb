@@ -375,7 +375,7 @@ Public Class frmMenuSetupUsersUserAdvanced
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim quitgraphics As Graphics = Graphics.FromImage(quitbitmap)
 
-        drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), iconsfiles.enumiconfiles.quit, True, buttoncolouropt)
+        drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         picQuit.Image = quitbitmap
 
@@ -386,7 +386,7 @@ Public Class frmMenuSetupUsersUserAdvanced
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim homegraphics As Graphics = Graphics.FromImage(homebitmap)
 
-        drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), iconsfiles.enumiconfiles.home, True, buttoncolouropt)
+        drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         picHome.Image = homebitmap
 

@@ -85,7 +85,7 @@ Public Class frmUnlockScreen
         updateSelect(1)
         'Check the entered key code against the unlock key here
         If enteredcode = unlockstring Then
-            msgpopup.showdialog(lang.dialogs(9), "The key code is correct, the instrument is unlocked.", "OK", MsgPopupDefs.IconType.Information, False, False, False, False, False, True)
+            msgpopup.showdialog(lang.dialogs(9), "The key code is correct, the instrument is unlocked.", "OK", classmsgpopup.msgicon.info, False, False, False, False, False, True)
             ' Repaints the form after the popup closes, before the lock is cleared and the form is
             ' dismissed.
             Me.Refresh()
@@ -96,7 +96,7 @@ Public Class frmUnlockScreen
             Me.DialogResult = Windows.Forms.DialogResult.OK
             globalheadericon = 0
         Else
-            msgpopup.showdialog(lang.dialogs(9), "The key code is incorrect.", "OK", MsgPopupDefs.IconType.Warning, False, False, False, False, False, True)
+            msgpopup.showdialog(lang.dialogs(9), "The key code is incorrect.", "OK", classmsgpopup.msgicon.warning, False, False, False, False, False, True)
         End If
     End Sub
     Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
@@ -223,4 +223,68 @@ Public Class frmUnlockScreen
     End Sub
 
 
+
+    ''' <summary>
+    ''' The screen has no way out but a correct key code, so Quit and Home are drawn disabled.
+    ''' </summary>
+    Private Sub frmNumericEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmleft = New Bitmap(picLeft.Width, picLeft.Height)
+        bmright = New Bitmap(picRight.Width, picRight.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        updateQuit(0)
+        updateHome(0)
+        updateSelect(1)
+        updateBackspace(1)
+        updateLeftButton(1)
+        updateRightButton(1)
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        enteredcode = New String("-", curposmax)
+        curpos = 0
+        updatescreen()
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+    End Sub
+
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        updateNumButton(CType(sender, PictureBox), 2)
+    End Sub
+
+    ''' <summary>
+    ''' The digit replaces the character under the cursor, which then moves right.
+    ''' </summary>
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        updateNumButton(picKey, 1)
+        enteredcode = enteredcode.Substring(0, curpos) & CStr(picKey.Tag) & enteredcode.Substring(curpos + 1)
+        movecursorright()
+        updatescreen()
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
+
+    Private Sub updateLeftButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmleft, buttonstate, "", MENUICONS_LEFT, True, buttoncolouropt)
+        picLeft.Image = bmleft
+    End Sub
+
+    Private Sub updateRightButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmright, buttonstate, "", MENUICONS_RIGHT, True, buttoncolouropt)
+        picRight.Image = bmright
+    End Sub
 End Class

@@ -1113,4 +1113,66 @@ Public Class frm_UIAlphaEntry
 	End Sub
 
 
+
+	Const BUTTONSTATE_UP As Integer = BUTTON_UP
+	Const BUTTONSTATE_DOWN As Integer = BUTTON_DOWN
+	''' <summary>
+	''' Last state each key was drawn in.
+	''' </summary>
+	Dim keystates As New Dictionary(Of PictureBox, Integer)
+
+	''' <summary>
+	''' Draws the key with its current character. Returns False, drawing nothing, when the key is
+	''' already drawn pressed, so a repeated press is not taken as a second key.
+	''' </summary>
+	Private Function updatekey(ByVal picKey As PictureBox, ByVal buttonstate As Integer) As Boolean
+		If buttonstate = BUTTONSTATE_DOWN AndAlso keystates.ContainsKey(picKey) AndAlso keystates(picKey) = BUTTONSTATE_DOWN Then Return False
+		Dim bm As New Bitmap(picKey.Width, picKey.Height)
+		drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), keycaption(picKey), sbenabledtext, ftmenubutton)
+		picKey.Image = bm
+		keystates(picKey) = buttonstate
+		Return True
+	End Function
+
+	Private Sub updateSelectButton(ByVal buttonstate As Integer)
+		drawbuttonwithimageright(bmselect, lang.keyrefs(16), MENUICONS_GREENTICK, buttonstate, True)
+		picSelect.Image = bmselect
+	End Sub
+
+	Private Sub updateBackspaceButton(ByVal buttonstate As Integer)
+		drawiconbutton(bmbackspace, buttonstate, "", MENUICONS_BACKSPACE, True, buttoncolouropt)
+		picBackspace.Image = bmbackspace
+	End Sub
+
+	''' <summary>
+	''' Shows the case the letter keys are in; disabled on the letter page when case is not
+	''' allowed.
+	''' </summary>
+	Private Sub updateCase(ByVal buttonstate As Integer)
+		Dim caption As String = "abc"
+		If shiftopt = SHIFTOPT_UPPER Then caption = "ABC"
+		If alphain.allowcase = False And charset = CHARSET_LETTERS Then buttonstate = 0
+		If buttonstate = 0 Then
+			drawbutton(bmcase, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbdisabledtext, ftmenubutton)
+		Else
+			drawbutton(bmcase, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftmenubutton)
+		End If
+		picCase.Image = bmcase
+	End Sub
+
+	''' <summary>
+	''' Names the page the key switches to.
+	''' </summary>
+	Private Sub updateCharsetButton(ByVal buttonstate As Integer)
+		Dim caption As String = "123"
+		If charset = CHARSET_NUMBERS Then caption = "abc"
+		drawbutton(bmcharset, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftmenubutton)
+		picCharset.Image = bmcharset
+	End Sub
+
+	Private Sub updateChangeButton(ByVal buttonstate As Integer)
+		drawiconbutton(bmchange, buttonstate, lang.names(414), 0, True, buttoncolouropt)
+		picChange.Image = bmchange
+	End Sub
+
 End Class

@@ -373,4 +373,70 @@ Partial Public Class frm_UIDateTimeEntry
         picHome_MouseUp(Nothing, Nothing)
     End Sub
 
+
+    Private Sub frmNumericEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        bmleft = New Bitmap(picLeft.Width, picLeft.Height)
+        bmright = New Bitmap(picRight.Width, picRight.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        updateQuit(1)
+        updateHome(1)
+        updateSelect(1)
+        updateBackspace(1)
+        updateLeftButton(1)
+        updateRightButton(1)
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        setupcurrenttime()
+        curpos = 0
+        updatetimedate()
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        updateNumButton(CType(sender, PictureBox), 2)
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    ''' <summary>
+    ''' The digit overwrites the character under the cursor, which then moves right past the
+    ''' separators.
+    ''' </summary>
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        updateNumButton(picKey, 1)
+        currenttime = currenttime.Substring(0, curpos) & CStr(picKey.Tag) & currenttime.Substring(curpos + 1)
+        movecursorright()
+        updatetimedate()
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
+
+    Private Sub updateLeftButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmleft, buttonstate, "", MENUICONS_LEFT, True, buttoncolouropt)
+        picLeft.Image = bmleft
+    End Sub
+
+    Private Sub updateRightButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmright, buttonstate, "", MENUICONS_RIGHT, True, buttoncolouropt)
+        picRight.Image = bmright
+    End Sub
 End Class

@@ -534,4 +534,89 @@ Partial Public Class frm_UIIPEntry
         picHome_MouseUp(Nothing, Nothing)
     End Sub
 
+
+    Private Sub frm_UIIPEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        bmhome = New Bitmap(picHome.Width, picHome.Height)
+        bmleft = New Bitmap(picLeft.Width, picLeft.Height)
+        bmright = New Bitmap(picRight.Width, picRight.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        updateQuitButton(1)
+        updateHomeButton(1)
+        updateSelectButton(1)
+        updateBackspaceButton(1)
+        updateLeftButton(1)
+        updateRightButton(1)
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        labCaption.Text = ipaddressin.caption
+        labCaption.BackColor = mainbackcolour
+
+        ' The four fields start from the address passed in, 0.0.0.0 when there is none.
+        If ipaddressin.address Is Nothing Then
+            addressarray = New String() {"0", "0", "0", "0"}
+        Else
+            addressarray = ipaddressin.address.ToString.Split("."c)
+        End If
+        initdisplay()
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    ''' <summary>
+    ''' Touch keys type into the active field as the keyboard does: a highlighted field is cleared
+    ''' first, a lone "0" is replaced, and a field takes at most three digits.
+    ''' </summary>
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        Dim textbx As TextBox = txtAddressActive()
+        updateNumButton(picKey, 2)
+        menus.kickIdleExit(timerIdleExit)
+        If textbx.BackColor = Color.Black Then
+            ifdefault()
+            textbx.Text = ""
+        End If
+        If textbx.Text = "0" Then textbx.Text = ""
+        If textbx.Text.Length < 3 Then textbx.Text &= CStr(picKey.Tag)
+        textbx.SelectionStart = textbx.Text.Length
+    End Sub
+
+    ''' <summary>
+    ''' A third digit moves on to the next field, as a third typed digit does.
+    ''' </summary>
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        updateNumButton(CType(sender, PictureBox), 1)
+        menus.kickIdleExit(timerIdleExit)
+        If txtAddressActive.Text.Length = 3 Then
+            picRight_MouseUp(sender, e)
+        End If
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
+
+    Private Sub updateLeftButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmleft, buttonstate, "", MENUICONS_LEFT, True, buttoncolouropt)
+        picLeft.Image = bmleft
+    End Sub
+
+    Private Sub updateRightButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmright, buttonstate, "", MENUICONS_RIGHT, True, buttoncolouropt)
+        picRight.Image = bmright
+    End Sub
 End Class

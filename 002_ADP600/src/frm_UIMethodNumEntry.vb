@@ -364,4 +364,76 @@ Public Class frm_UIMethodNumEntry
         ' An idle timeout leaves the form the same way as a home press.
         picHome_MouseUp(Nothing, Nothing)
     End Sub
+
+    Private Sub frm_UIMethodNumEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        bmhome = New Bitmap(picHome.Width, picHome.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        updateQuitButton(1)
+        updateHomeButton(1)
+        drawbuttonwithimageright(bmbackspace, lang.keyrefs(15), 24, 1, True)
+        picBackspace.Image = bmbackspace
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        ' Opens on the number of the selected method, highlighted so the first key replaces it,
+        ' the same number a held backspace puts back.
+        If methods.hidenom = 0 Then
+            txtValue.Text = (methods.selected + 1).ToString
+        Else
+            txtValue.Text = (CByte(methods.selected - 2) + 1).ToString
+        End If
+        txtValue.BackColor = Color.Black
+        txtValue.ForeColor = Color.White
+        txtValue.SelectionStart = txtValue.Text.Length
+        picValueBack.BackColor = Color.Black
+        labMethodName.BackColor = mainbackcolour
+        labMethodName.Text = methods.items(methods.selected).name
+        defaulttext = True
+        calcAllowSelect()
+        updateOKButton(1)
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    ''' <summary>
+    ''' A digit replaces the highlighted number or a lone "0", otherwise it is added, and the
+    ''' method name and Select are updated as for a typed digit.
+    ''' </summary>
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        updateNumButton(picKey, 2)
+        menus.kickIdleExit(timerIdleExit)
+        If defaulttext = True Then
+            ifdefault()
+            txtValue.Text = ""
+        End If
+        If txtValue.Text = "0" Then txtValue.Text = ""
+        txtValue.Text &= CStr(picKey.Tag)
+        txtValue.SelectionStart = txtValue.Text.Length
+        calcAllowSelect()
+        updateOKButton(1)
+    End Sub
+
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        updateNumButton(CType(sender, PictureBox), 1)
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
 End Class

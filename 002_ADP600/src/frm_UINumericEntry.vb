@@ -378,4 +378,118 @@ Public Class frm_UINumericEntry
         ' not read sender or e, so Nothing is passed.
         picHome_MouseUp(Nothing, Nothing)
     End Sub
+
+    Private Sub frmNumericEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        bmhome = New Bitmap(picHome.Width, picHome.Height)
+        bmdecimal = New Bitmap(picDecimal.Width, picDecimal.Height)
+        bmpolarity = New Bitmap(picPolarity.Width, picPolarity.Height)
+        bmexponent = New Bitmap(picExponent.Width, picExponent.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        updateQuitButton(1)
+        updateHomeButton(1)
+        updateSelectButton(1)
+        updateBackspaceButton(1)
+        updateDecimalButton(1)
+        updatePolarityButton(1)
+        updateExponentButton(1)
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        labCaption.Text = numin.caption
+        labCaption.Font = ftmenuvalue
+        labCaption.BackColor = mainbackcolour
+
+        ' The value passed in is shown highlighted, as after a rejected entry, so the first key
+        ' replaces it.
+        txtValue.Text = numin.value.ToString(formatstring)
+        txtValue.BackColor = Color.Black
+        txtValue.ForeColor = Color.White
+        txtValue.Font = ftmenuvalue
+        txtValue.SelectionStart = txtValue.Text.Length
+        picValueBack.BackColor = Color.Black
+        defaulttext = True
+        exponent = False
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    ''' <summary>
+    ''' Keys carry their digit in Tag. A digit replaces a lone "0" (after a sign too); in exponent
+    ''' mode it goes after the "e+" or "e-", replacing the "0" that marks no exponent digits yet.
+    ''' </summary>
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        Dim digit As String = CStr(picKey.Tag)
+        updateNumButton(picKey, 2)
+        menus.kickIdleExit(timerIdleExit)
+        If defaulttext Then
+            ifdefault()
+            txtValue.Text = ""
+        End If
+        If exponent And txtValue.Text.IndexOf("e") > -1 Then
+            Dim temp As String = txtValue.Text.Substring(txtValue.Text.IndexOf("e"))
+            If (temp = "e+0") Or (temp = "e-0") Then
+                txtValue.Text = txtValue.Text.Substring(0, txtValue.Text.Length - 1) & digit
+            Else
+                txtValue.Text &= digit
+            End If
+        ElseIf txtValue.Text = "0" Or txtValue.Text = "-0" Then
+            txtValue.Text = txtValue.Text.Substring(0, txtValue.Text.Length - 1) & digit
+        Else
+            txtValue.Text &= digit
+        End If
+        txtValue.SelectionStart = txtValue.Text.Length
+    End Sub
+
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        updateNumButton(CType(sender, PictureBox), 1)
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
+
+    ''' <summary>
+    ''' The decimal, sign and exponent keys are drawn disabled when numin does not allow them.
+    ''' </summary>
+    Private Sub updateDecimalButton(ByVal buttonstate As Integer)
+        If Not numin.allowdecimal Then buttonstate = 0
+        drawoptionkey(bmdecimal, ".", buttonstate)
+        picDecimal.Image = bmdecimal
+    End Sub
+
+    Private Sub updatePolarityButton(ByVal buttonstate As Integer)
+        If Not numin.allowpolarity Then buttonstate = 0
+        drawoptionkey(bmpolarity, "+/-", buttonstate)
+        picPolarity.Image = bmpolarity
+    End Sub
+
+    Private Sub updateExponentButton(ByVal buttonstate As Integer)
+        If Not numin.allowexponent Then buttonstate = 0
+        drawoptionkey(bmexponent, "e", buttonstate)
+        picExponent.Image = bmexponent
+    End Sub
+
+    Private Sub drawoptionkey(ByRef bm As Bitmap, ByVal caption As String, ByVal buttonstate As Integer)
+        If buttonstate = 0 Then
+            drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbdisabledtext, ftnum)
+        Else
+            drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftnum)
+        End If
+    End Sub
 End Class

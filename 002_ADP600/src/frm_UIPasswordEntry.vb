@@ -395,4 +395,91 @@ Partial Public Class frm_UIPasswordEntry
         picHome_MouseUp(Nothing, Nothing)
 
     End Sub
+
+    Private Sub frmNumericEntry_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BackColor = mainbackcolour
+        picSeparator0.BackColor = separatorcolor
+        picSeparator1.BackColor = separatorcolor
+        picSeparator2.BackColor = separatorcolor
+
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        bmhome = New Bitmap(picHome.Width, picHome.Height)
+        bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
+        bmchange = New Bitmap(picChange.Width, picChange.Height)
+        bmselect = New Bitmap(picSelect.Width, picSelect.Height)
+        bmEnteredPIN = New Bitmap(picEnteredPIN.Width, picEnteredPIN.Height)
+        updateQuitButton(1)
+        updateHomeButton(1)
+        updateSelectButton(1)
+        updateBackspaceButton(1)
+        picChange.Visible = showchange
+        updateChange(1)
+        For Each picKey As PictureBox In New PictureBox() {picNum1A, picNum1B, picNum1C, picNum2A, picNum2B, picNum2C, picNum3A, picNum3B, picNum3C, picNum4A}
+            updateNumButton(picKey, 1)
+        Next
+
+        Label1.Text = caption
+        Label1.Font = ftmenuvalue
+        Label1.ForeColor = sbtextonform.Color
+        Label1.BackColor = mainbackcolour
+
+        [override] = 0
+        buttondown = False
+        keydownvalue = -1
+        loggedinrfid = False
+        If allowrfid Then
+            ftdi.PurgeRFID(ftdi_rfid_handle)
+            timerRFID.Enabled = True
+            timerRFIDSymbolFlash.Interval = 500
+            timerRFIDSymbolFlash.Enabled = True
+        Else
+            timerRFID.Enabled = False
+            timerRFIDSymbolFlash.Enabled = False
+        End If
+
+        timerUpdateHeader_Tick(sender, e)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    ''' <summary>
+    ''' A digit is added on release of the key pressed, up to the PIN length (plus 2 once the
+    ''' override marker is set).
+    ''' </summary>
+    Private Sub picNum_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        updateNumButton(picKey, 2)
+        keydownvalue = CInt(picKey.Tag)
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    Private Sub picNum_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim picKey As PictureBox = CType(sender, PictureBox)
+        updateNumButton(picKey, 1)
+        If keydownvalue = CInt(picKey.Tag) Then
+            If enteredpin.Length < pinlen + [override] * 2 Then
+                enteredpin &= picKey.Tag.ToString
+                picEnteredPIN.Refresh()
+            End If
+        End If
+        keydownvalue = -1
+        menus.kickIdleExit(timerIdleExit)
+    End Sub
+
+    Private Sub updateNumButton(ByVal picKey As PictureBox, ByVal buttonstate As Integer)
+        Dim key As Integer = CInt(picKey.Tag)
+        bmnumbuttons(key) = New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bmnumbuttons(key), bmbuttonsblank(buttoncolouropt, buttonstate), key.ToString, sbenabledtext, ftnum)
+        picKey.Image = bmnumbuttons(key)
+    End Sub
+
+    ''' <summary>
+    ''' Change is drawn disabled unless fast change is on, the only case in which it acts.
+    ''' </summary>
+    Private Sub updateChange(ByVal buttonstate As Integer)
+        If Not (showchange And users.fastchange) Then buttonstate = 0
+        drawiconbutton(bmchange, buttonstate, lang.names(59), 0, True, buttoncolouropt)
+        picChange.Image = bmchange
+    End Sub
 End Class

@@ -334,4 +334,29 @@ Public Class frm_UIPopupMessage
             Call picHome_MouseUp(Nothing, Nothing)
         End If
     End Sub
+
+    Private Sub drawOption0(ByVal buttonstate As Integer)
+        If noofoptions > 0 Then drawOption(bmoption0, picOption0, 0, buttonstate)
+    End Sub
+
+    Private Sub drawOption1(ByVal buttonstate As Integer)
+        If noofoptions > 1 Then drawOption(bmoption1, picOption1, 1, buttonstate)
+    End Sub
+
+    Private Sub drawOption2(ByVal buttonstate As Integer)
+        If noofoptions > 2 Then drawOption(bmoption2, picOption2, 2, buttonstate)
+    End Sub
+
+    ''' <summary>
+    ''' Soft key n shows its caption, with its icon (if it has one) at the right as on the Select
+    ''' keys.
+    ''' </summary>
+    Private Sub drawOption(ByRef bm As Bitmap, ByVal pic As PictureBox, ByVal index As Integer, ByVal buttonstate As Integer)
+        If msgpopup.softIcons(index) > 0 Then
+            drawbuttonwithimageright(bm, msgpopup.softCaptions(index), msgpopup.softIcons(index), buttonstate, True)
+        Else
+            drawiconbutton(bm, buttonstate, msgpopup.softCaptions(index), 0, True, buttoncolouropt)
+        End If
+        pic.Image = bm
+    End Sub
 End Class

@@ -19,6 +19,15 @@ Partial Friend Module globals
     Public Const userPath = "\SDMemory\ADP600\User\"
     Public Const instrSerNoPrefix As String = "PY"
     Public Const instrSerNoPrefixOld As String = "PX"
+    ' Bits of config.record.limsoutputfields: the fields the LIMS CSV/XML output and the CSV fields menu hold
+    Public Enum lims As Integer
+        model = &H2 : serialnumber = &H4 : location = &H8 : software = &H10 : lastzero = &H20 : lastspan = &H40 : vdate = &H80 : time = &H100
+        batch = &H400 : user = &H800 : usertype = &H1000 : reading = &H2000 : tempsample = &H4000 : scalesitem = &H8000 : limitpassfail = &H10000
+        scanreadings = &H20000 : submitter = &H40000 : reviewer = &H80000 : approver = &H100000
+    End Enum
+    Public Enum ms_guiText As Integer ' lang.names indices
+        safer = 168 ' the RFID badge (the pairing screen's title)
+    End Enum
     Public selectedlanguageinlocal As String = "english" 'Variable for language tomproary to check Server Language XML existance whether language changed progmatically
     Public Const USERFID As Boolean = True
     Public autopoweron As Boolean = False
@@ -2054,6 +2063,154 @@ Partial Friend Module globals
     End Sub
 
     ''' <summary>
+    ''' Draws the blank button of the given colour and state (0 disabled, 1 up, 2 down) with a 50×50
+    ''' menu icon 13 px in from the left or right edge and the text centred in the rest. Icon 0
+    ''' draws no icon; with empty text the icon is centred.
+    ''' </summary>
+    Public Sub drawiconbutton(ByRef bmtarget As Bitmap, ByVal buttonstate As Integer, ByVal buttontext As String, ByVal buttonicon As Integer, ByVal iconleft As Boolean, ByVal buttoncolour As Integer)
+        Dim textleft As Integer = 13
+        Dim textwidth As Integer = bmtarget.Width - 26
+        Dim iconx As Integer
+        drawblankbutton(bmtarget, bmbuttonsblank(buttoncolour, buttonstate))
+        Dim g As Graphics = Graphics.FromImage(bmtarget)
+        If buttonicon > 0 Then
+            If buttontext = "" Then
+                iconx = CInt((bmtarget.Width - 50) / 2)
+            ElseIf iconleft Then
+                iconx = 13
+                textleft = 13 + 50
+            Else
+                iconx = bmtarget.Width - 13 - 50
+            End If
+            If buttontext <> "" Then textwidth -= 50
+            g.DrawImage(bmmenuicons(buttonicon, buttonstate), iconx, CInt((bmtarget.Height - 50) / 2))
+        End If
+        If buttontext <> "" Then
+            drawbuttontext(g, buttontext, ftmenubutton, buttonstate, buttoncolour, New Rectangle(textleft, 0, textwidth, bmtarget.Height), True, True)
+        End If
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Draws text trimmed to the width of area and centred in its height, either centred across
+    ''' the area or from its left edge, white on an enabled face and grey on a disabled one, in a
+    ''' glow of the face colour.
+    ''' </summary>
+    Private Sub drawbuttontext(ByRef g As Graphics, ByVal text As String, ByVal ft As Font, ByVal buttonstate As Integer, ByVal buttoncolour As Integer, ByVal area As Rectangle, ByVal centred As Boolean, ByVal darkenbackground As Boolean)
+        Dim textbrush As SolidBrush = sbenabledtext
+        If buttonstate = BUTTON_DISABLED Then textbrush = sbdisabledtext
+        If String.IsNullOrEmpty(text) OrElse area.Width <= stringwidth("...", ft, g) Then Exit Sub
+        trimstring(g, ft, text, "...", area.Width)
+        Dim sz As SizeF = g.MeasureString(text, ft)
+        Dim x As Integer = area.X
+        If centred Then x = CInt(area.X + (area.Width - sz.Width) / 2)
+        drawStringGlow(g, text, ft, textbrush, x, CInt(area.Y + (area.Height - sz.Height) / 2), buttoncolours(buttoncolour, buttonstate, globals.buttonpart.face), darkenbackground)
+    End Sub
+
+    ''' <summary>
+    ''' Menu row: the key label (such as "1.") at the left, then the icon (none for icon 0), then
+    ''' the text, which starts padding px after the icon.
+    ''' </summary>
+    Public Sub drawmenuiconbutton(ByRef bmtarget As Bitmap, ByVal buttonicon As Integer, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal text As String, ByVal datapart As String, ByRef ft As Font, Optional ByVal padding As Integer = 20)
+        Dim x As Integer = 13
+        drawblankbutton(bmtarget, bmbuttonsblank(colour, buttonstate))
+        Dim g As Graphics = Graphics.FromImage(bmtarget)
+        If datapart <> "" Then
+            drawbuttontext(g, datapart, ft, buttonstate, colour, New Rectangle(x, 0, bmtarget.Width - 26, bmtarget.Height), False, True)
+            x += stringwidth(datapart, ft, g) + 6
+        End If
+        If buttonicon > 0 Then
+            g.DrawImage(bmmenuicons(buttonicon, buttonstate), x, CInt((bmtarget.Height - 50) / 2))
+            x += 50 + padding
+        End If
+        drawbuttontext(g, text, ft, buttonstate, colour, New Rectangle(x, 0, bmtarget.Width - 13 - x, bmtarget.Height), False, True)
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Menu row holding a value: key label and name at the left, the value right-aligned 13 px from
+    ''' the right edge. An adjustable value gets a 26 px column of up and down arrows, a 1 px line and
+    ''' a 13 px gap before it; this is the zone classmenu.valuetouched answers to (upper half up,
+    ''' lower half down).
+    ''' </summary>
+    Public Sub drawmenuvaluebutton(ByRef bmtarget As Bitmap, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal text As String, ByVal value As String, ByVal indexno As Integer, ByVal adjustable As Boolean)
+        Dim datapart As String = ""
+        If value Is Nothing Then value = ""
+        If indexno = 10 Then indexno = 0
+        If indexno < 10 Then datapart = Chr(48 + indexno) & "."
+        drawmenuiconbutton(bmtarget, 0, colour, buttonstate, "", datapart, ftmenubutton)
+        Dim g As Graphics = Graphics.FromImage(bmtarget)
+        Dim valuewidth As Integer = stringwidth(value, ftmenubutton, g)
+        Dim valuex As Integer = bmtarget.Width - 13 - valuewidth
+        Dim namex As Integer = 13 + stringwidth(datapart, ftmenubutton, g) + 6
+        Dim nameend As Integer = valuex - 13
+        If adjustable Then
+            Dim arrowx As Integer = valuex - 13 - 1 - 26
+            Dim arrowbrush As SolidBrush = sbenabledtext
+            If buttonstate = BUTTON_DISABLED Then arrowbrush = sbdisabledtext
+            Dim midx As Integer = arrowx + 13
+            Dim q As Integer = CInt(bmtarget.Height / 4)
+            g.FillPolygon(arrowbrush, New Point() {New Point(midx - 8, q + 5), New Point(midx + 8, q + 5), New Point(midx, q - 5)})
+            g.FillPolygon(arrowbrush, New Point() {New Point(midx - 8, 3 * q - 5), New Point(midx + 8, 3 * q - 5), New Point(midx, 3 * q + 5)})
+            g.DrawLine(New Pen(buttoncolours(colour, buttonstate, globals.buttonpart.bottom)), arrowx + 26, 13, arrowx + 26, bmtarget.Height - 14)
+            nameend = arrowx - 6
+        End If
+        drawbuttontext(g, value, ftmenubutton, buttonstate, colour, New Rectangle(valuex, 0, valuewidth + 1, bmtarget.Height), False, True)
+        drawbuttontext(g, text, ftmenubutton, buttonstate, colour, New Rectangle(namex, 0, nameend - namex, bmtarget.Height), False, True)
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Redraws a fixed button (quit or home) as an icon row straight into its picture box.
+    ''' </summary>
+    Public Sub drawmenuiconquitbutton(ByRef picTarget As PictureBox, ByVal buttonicon As Integer, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal text As String, ByRef ft As Font, ByVal padding As Integer)
+        Dim bm As New Bitmap(picTarget.Width, picTarget.Height)
+        drawmenuiconbutton(bm, buttonicon, colour, buttonstate, text, "", ft, padding)
+        picTarget.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Soft key with its text centred left of an icon that sits 13 px in from the right edge, in the
+    ''' user's button colour. glow darkens the halo behind the text as drawStringGlow does.
+    ''' </summary>
+    Public Sub drawbuttonwithimageright(ByRef bmtarget As Bitmap, ByVal buttontext As String, ByVal buttonicon As Integer, ByVal buttonstate As Integer, ByVal glow As Boolean)
+        drawblankbutton(bmtarget, bmbuttonsblank(buttoncolouropt, buttonstate))
+        Dim g As Graphics = Graphics.FromImage(bmtarget)
+        g.DrawImage(bmmenuicons(buttonicon, buttonstate), bmtarget.Width - 13 - 50, CInt((bmtarget.Height - 50) / 2))
+        drawbuttontext(g, buttontext, ftmenubutton, buttonstate, buttoncolouropt, New Rectangle(13, 0, bmtarget.Width - 13 - 50 - 13 - 13, bmtarget.Height), True, glow)
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Scroll bar of a list showing visibleitems rows from topitem: a disabled-face track with a
+    ''' handle drawn as a button in buttonstate, inset 2 px, the geometry the screens' touch code
+    ''' uses. The handle is visibleitems / noofitems of the track (height less 4) long and starts
+    ''' topitem / noofitems of the way down; a handle shorter than the track is wide is drawn that
+    ''' long instead and placed by topitem / (noofitems - visibleitems) over the travel left.
+    ''' </summary>
+    Public Sub drawscrollbar(ByRef bmtarget As Bitmap, ByVal buttonstate As Integer, ByVal topitem As Integer, ByVal noofitems As Integer, ByVal visibleitems As Integer)
+        Dim track As Integer = bmtarget.Height - 4
+        Dim handletop As Integer = 0
+        Dim handleheight As Integer = track
+        If noofitems > visibleitems Then
+            handleheight = CInt((visibleitems / noofitems) * track)
+            If handleheight < bmtarget.Width - 4 Then
+                handleheight = bmtarget.Width - 4
+                handletop = CInt((topitem / (noofitems - visibleitems)) * (track - handleheight))
+            Else
+                handletop = CInt((topitem / noofitems) * track)
+            End If
+        End If
+        If handletop + handleheight > track Then handletop = track - handleheight
+        drawblankbutton(bmtarget, bmbuttonsblank(buttoncolouropt, BUTTON_DISABLED))
+        Dim handle As New Bitmap(bmtarget.Width - 4, handleheight)
+        drawblankbutton(handle, bmbuttonsblank(buttoncolouropt, buttonstate))
+        Dim g As Graphics = Graphics.FromImage(bmtarget)
+        g.DrawImage(handle, 2, handletop + 2)
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' &amp;HFF means "no format" and returns an empty string. Otherwise the decimal places come
     ''' from bits 4-7, so &amp;H23 gives "0.00" and a value with no decimals gives "0".
     ''' </summary>
@@ -2646,7 +2803,7 @@ Partial Friend Module globals
         lf.Quality = quality
         lf.PitchAndFamily = LogFontPitchAndFamily.Default
         lf.FaceName = family
-        Return Font.FromLogFont(lf)
+        Return New System.Drawing.Font(lf.FaceName, lf.Height, If(lf.Weight >= 600, System.Drawing.FontStyle.Bold, System.Drawing.FontStyle.Regular), System.Drawing.GraphicsUnit.Pixel)
     End Function
 
     ''' <summary>

@@ -19,6 +19,8 @@ Partial Public Module modpolarimeter
             timedout = 6
             passed = 7
             failed = 8
+            ' The names the callers compare with: the test runs up to testingaseyecentring, its outcome stands from results on
+            testingaseyecentring = timedout : results = passed
         End Enum
 
 

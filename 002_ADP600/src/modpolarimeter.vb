@@ -72,6 +72,8 @@ Partial Public Module modpolarimeter
             homing
             finished
             failed
+            ' The names the screens compare with: a read in progress lies above negbacklashtime and below the others
+            negbacklashtime = idle : inittemps = finished : finishedsuccess = finished : ready = finished : zerotubeleft = finished : flagsdone = finished
         End Enum
         Public Enum readtypes
             measurement
@@ -186,7 +188,7 @@ Partial Public Module modpolarimeter
 
             If Not Me.cancel Then
 
-                If methods.items(methods.selected).stability.mode = classStability.modes.duration Then
+                If methods.items(methods.selected).stability.mode = classmethods.classmethod.classstability.STABDELAY Then
                     Me.stage = stages.stabilising
                     Dim secs As Integer
                     Dim i As Integer = 0
@@ -202,7 +204,7 @@ Partial Public Module modpolarimeter
                         Thread.Sleep(1000)
                         i += 1
                     End While
-                ElseIf methods.items(methods.selected).stability.mode = classStability.modes.temp Then
+                ElseIf methods.items(methods.selected).stability.mode = classmethods.classmethod.classstability.STABTEMP Then
                     Me.stage = stages.stabilising
                     Dim c As Integer = 0
                     ' Waits one second per required reading before the temperature history is

@@ -1,0 +1,26 @@
+#!/usr/bin/env bash
+# Builds everything (the device stand-in, the stubs, 001, 002 and the test projects) and runs all tests under Mono.
+# Prints the runner's results and a closing line "N passed, N failed"; exits non-zero when anything fails.
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all LANG=C.UTF-8
+status=0
+gcc -shared -fPIC -O2 -o stubs/device/libadp600device.so stubs/device/adp600device.c -lm -lpthread || status=1
+for p in stubs/*/*.vbproj; do dotnet build "$p" -nologo -v:q -clp:ErrorsOnly || status=1; done
+tests=(001_NetworkUserAuthenticator/tests/NetworkUserAuthenticator.Tests.vbproj)
+[ -f 002_ADP600/tests/ADP600.Tests.vbproj ] && tests+=(002_ADP600/tests/ADP600.Tests.vbproj)
+passed=0; failed=0
+for p in "${tests[@]}"; do
+  if ! dotnet build "$p" -nologo -v:q -clp:ErrorsOnly; then status=1; failed=$((failed+1)); continue; fi
+  runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
+  dll=$(dirname "$p")/bin/Debug/net48/$(basename "$p" .vbproj).dll
+  xml=$(mktemp)
+  # forms need a display: the tests of 002 run under Xvfb
+  xvfb-run -a -s "-screen 0 1024x900x24" mono "$runner" "$dll" -noshadow -xml "$xml" || status=1
+  p_=$(grep -o 'passed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9); f_=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9)
+  passed=$((passed+${p_:-0})); failed=$((failed+${f_:-0}))
+  [ -n "$p_" ] || { status=1; failed=$((failed+1)); }
+done
+[ "$failed" -eq 0 ] || status=1
+echo "$passed passed, $failed failed"
+exit $status
