@@ -177,9 +177,9 @@ Public Class classmenu
 
     ''' <summary>
     ''' Wraps around at the ends. With min 0 and max 3, stepping right from 3 gives 0 and stepping
-    ''' left from 0 gives 3. Any action without the right bit counts as left.
+    ''' left from 0 gives 3. Any action without the right bit counts as left. An omitted min is 0.
     ''' </summary>
-    Friend Sub togglesetting(ByRef variable As VariantType, ByVal min As VariantType, ByVal max As VariantType, ByVal action As classmenu.menuaction)
+    Friend Sub togglesetting(ByRef variable As VariantType, Optional ByVal min As VariantType = 0, Optional ByVal max As VariantType = 0, Optional ByVal action As classmenu.menuaction = menuaction.none)
         Dim tmpint As Integer = variable
 
         If (action And menuaction.right) <> 0 Then

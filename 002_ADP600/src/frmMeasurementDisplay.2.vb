@@ -230,7 +230,7 @@ Partial Public Class frmMeasurementDisplay
 
                 If ok Then
                     timerUpdateMeasureDisplay.Enabled = True
-                    result.saved = classresults.saveoptions.notsaved
+                    result.saved = 0
                     ' Zero and span modes are cleared before the measurement starts. Leaving span
                     ' mode also redraws the mode button.
                     If methods.zeromode Then methods.zeromode = False
@@ -439,7 +439,7 @@ Partial Public Class frmMeasurementDisplay
 
                             timerUpdateMeasureDisplay.Enabled = True
 
-                            result.saved = classresults.saveoptions.notsaved
+                            result.saved = 0
                             drawMeasurement()
 
                             methods.zeromode = True

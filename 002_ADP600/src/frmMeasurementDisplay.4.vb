@@ -718,4 +718,79 @@ Partial Public Class frmMeasurementDisplay
         picHeader.Image = headerbitmap
     End Sub
 
+
+    ''' <summary>
+    ''' Plus while the reading is collapsed, minus while the scan table is shown.
+    ''' </summary>
+    Private Sub updateExpandButton(ByVal buttonstate As Integer)
+        If readingexpanded Then
+            drawiconbutton(bmExpand, buttonstate, "", MENUICONS_MINUS, True, buttoncolouropt)
+        Else
+            drawiconbutton(bmExpand, buttonstate, "", MENUICONS_PLUS, True, buttoncolouropt)
+        End If
+        picButExpand.Image = bmExpand
+    End Sub
+
+    ''' <summary>
+    ''' Method button: the heading, the method name below it (wrapped) and the method's picture in
+    ''' a frame at the top right when it has one.
+    ''' </summary>
+    Private Sub drawMethodButton(ByRef bm As Bitmap, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal line1 As String, ByVal line2 As String, ByVal idbitmap As Bitmap)
+        Dim textbrush As SolidBrush = sbenabledtext
+        Dim facecolour As Color = buttoncolours(colour, buttonstate, globals.buttonpart.face)
+        Dim textwidth As Integer = bm.Width - 26
+        Dim line2top As Integer = 13 + 34
+        If buttonstate = 0 Then textbrush = sbdisabledtext
+        drawblankbutton(bm, bmbuttonsblank(colour, buttonstate))
+        Dim g As Graphics = Graphics.FromImage(bm)
+        If idbitmap IsNot Nothing Then
+            Dim startx As Integer = bm.Width - 50 - 13
+            g.DrawRectangle(New Pen(buttoncolours(colour, buttonstate, globals.buttonpart.bottom)), startx - 1, 12, 51, 51)
+            g.DrawImage(idbitmap, startx, 13)
+            textwidth -= 50 + 6
+            line2top = 13 + 50 + 8
+        End If
+        trimstring(g, ftmenuvalue, line1, "...", textwidth)
+        drawStringGlow(g, line1, ftmenuvalue, textbrush, 13, 13, facecolour)
+        drawStringGlow(g, line2, ftmenubutton, textbrush, New RectangleF(13, line2top, bm.Width - 26, bm.Height - line2top - 13), facecolour)
+        g.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Reading configuration button: one 31 px row from y = 2 for each setting it opens (scale,
+    ''' temperature correction, set temperature, filter, mode), level with the labels Paint draws
+    ''' to its left. selecteditem (1 to 5) is the row under the finger, drawn pressed; 0 is none.
+    ''' </summary>
+    Private Sub drawRCPButton(ByVal buttonstate As Integer, ByVal selecteditem As Integer)
+        Dim rowtext(4) As String
+        Dim rowstate As Integer
+        Dim textbrush As SolidBrush = sbenabledtext
+        With methods.items(methods.selected)
+            rowtext(0) = .scale
+            rowtext(1) = .tc
+            rowtext(2) = .settemp.ToString("0.0")
+            rowtext(3) = .wavelength.ToString & " nm"
+            rowtext(4) = .name
+        End With
+        If buttonstate = 0 Then
+            rowstate = 0
+            textbrush = sbdisabledtext
+        Else
+            rowstate = 1
+        End If
+        drawblankbutton(bmConfig, bmbuttonsblank(buttoncolouropt, rowstate))
+        Dim g As Graphics = Graphics.FromImage(bmConfig)
+        For i As Integer = 0 To 4
+            Dim facecolour As Color = buttoncolours(buttoncolouropt, rowstate, globals.buttonpart.face)
+            If buttonstate = 2 And selecteditem = i + 1 Then
+                facecolour = buttoncolours(buttoncolouropt, 2, globals.buttonpart.face)
+                g.FillRectangle(New SolidBrush(facecolour), 2, 2 + i * 31, bmConfig.Width - 4, 31)
+            End If
+            If rowtext(i) Is Nothing Then rowtext(i) = ""
+            trimstring(g, ftmenuvalue, rowtext(i), "...", bmConfig.Width - 26)
+            drawStringGlow(g, rowtext(i), ftmenuvalue, textbrush, 13, 2 + i * 31 + 5, facecolour)
+        Next
+        g.Dispose()
+        picButRCP.Image = bmConfig
+    End Sub
 End Class

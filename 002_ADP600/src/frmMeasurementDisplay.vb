@@ -56,6 +56,41 @@ Partial Public Class frmMeasurementDisplay
         InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' Power-up: the loading screen loads the databases and settings, then the device links, the
+    ''' comms, the button bitmaps and the timers of this screen are set going.
+    ''' </summary>
+    Private Sub frmMeasurementDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        frmPowerUpLoading.ShowDialog()
+        initialiseports()
+        digipolstartup.startup()
+        digiTECCollect.start()
+        setSerialPorts()
+        instrument.softwareinfo.CollectData()
+        digipolfullread.SetMeasForm(Me)
+
+        bmRead = New Bitmap(picButRead.Width, picButRead.Height)
+        bmPrint = New Bitmap(picButPrint.Width, picButPrint.Height)
+        bmZero = New Bitmap(picButZero.Width, picButZero.Height)
+        bmMenu = New Bitmap(picButMenu.Width, picButMenu.Height)
+        bmMethod = New Bitmap(picButMethod.Width, picButMethod.Height)
+        bmData = New Bitmap(picButData.Width, picButData.Height)
+        bmConfig = New Bitmap(picButRCP.Width, picButRCP.Height)
+        bmMeasurement = New Bitmap(picMeasurePanel.Width, picMeasurePanel.Height)
+        bmExpand = New Bitmap(picButExpand.Width, picButExpand.Height)
+
+        timerHalfSecond.Interval = 500
+        timerUpdateHeader.Interval = 1000
+        timerButtonHeld.Interval = 2000
+        lang.loadlanguage(config.disp.language)
+        timerUpdateHeader.Enabled = True
+
+        If config.service.startuplock Then frmUnlockScreen.ShowDialog()
+        If config.service.setupwizard Then frmMenuSetupWizard.ShowDialog()
+        updateButtons(1)
+        formReturning()
+    End Sub
+
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

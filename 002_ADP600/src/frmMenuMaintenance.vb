@@ -76,7 +76,7 @@ Public Class frmMenuMaintenance
                                 Dim setDate As Date = Now
                                 usagetimers.lampchangedetails = setDate.ToString(config.datetime.currentdateformat) & " " & setDate.ToString("HH:mm")
                                 usagetimers.save()
-                                If config.service.autocalib <> servicecal.CalibType.none Then
+                                If config.service.autocalib <> 0 Then
                                     optics.autozero = 11 'set this flag to take a new background reading on next average as a status check
                                 End If
                             End If

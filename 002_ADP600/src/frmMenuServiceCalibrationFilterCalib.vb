@@ -1,4 +1,5 @@
 Imports optics.classcalib
+Imports ADP600.classmenu
 
 Public Class frmMenuServiceCalibrationFilterCalib
     Public allowdelete As Boolean

@@ -1232,4 +1232,41 @@ Partial Public Class frmMenuServiceSettings
         drawscrollbar(bmscrollbar, buttonstate, menus.toppos, menus.count, 7)
         picScrollbar.Image = bmscrollbar
     End Sub
+
+    ''' <summary>
+    ''' Packing inspection sheet: the operator's initials, then a yes or no for each of the nine
+    ''' checks the report lists (a yes sets bit i for check i), written as the inspection check
+    ''' report PDF in the user PDF folder for the month.
+    ''' </summary>
+    Private Sub inspchecksheet()
+        Dim checks() As String = {"Inside clean", "Cables checked", "Connections checked", "Display checked", "Outside clean", "Model labelling", "Base secured", "Service reset", "Backed up"}
+        Dim status As Integer = 0
+        Dim pdfpath As String = "\SDMemory\ADP600\User\PDFs\" & Now.Year.ToString("0000") & "\" & Now.Month.ToString("00") & "\"
+
+        alphain.title = "Inspection Check"
+        alphain.caption = "Operator:"
+        alphain.note = ""
+        alphain.allowcase = True
+        alphain.maxtextlen = 8
+        alphain.text = ""
+        alphain.showdialog()
+        alphain.allowcase = False
+        If alphain.action <> classalphain.alphainaction.enter Then Exit Sub
+
+        For i As Integer = 0 To checks.Length - 1
+            If msgpopup.showdialog("Inspection Check", checks(i) & "?", lang.keyrefsmuli(18, 19), 4, False, False, False, False, False, True) = 1 Then
+                status = status Or (1 << i)
+            End If
+        Next
+
+        If pdfoutput.createnewpdf(pdfpath, instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_inspection.pdf", 0) Then
+            ' As for the diagnostic report, a result carries the software description into the
+            ' header.
+            Dim headerresult As New classresult
+            headerresult.software = instrument.software(True, True, True)
+            pdfoutput.outputheader(headerresult, -1)
+            pdfoutput.outputInspectionCheckReport(alphain.text, status)
+            pdfoutput.outputfinished()
+        End If
+    End Sub
 End Class

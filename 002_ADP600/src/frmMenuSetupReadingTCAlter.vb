@@ -427,21 +427,21 @@ Public Class frmMenuSetupReadingTCAlter
                     picMenuItems_Click(picQuit, Nothing)
                 End If
             Case Keys.Enter
-                If (menus.item(menus.curpos).flags And classmenuitem.flagitem.noreturnclick) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.flagitem.noreturnclick) = 0 Then
                     menus.action = classmenu.menuaction.selected
                     MenuActions()
                 End If
             Case Keys.Left
-                If (menus.item(menus.curpos).flags And classmenuitem.flagitem.changeable) Then
-                    If (menus.item(menus.curpos).flags And classmenuitem.flagitem.noreturnclick) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.flagitem.changeable) Then
+                    If (menus.item(menus.curpos).flags And classmenu.flagitem.noreturnclick) = 0 Then
                         menus.action = classmenu.menuaction.left
                         MenuActions()
                         menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                     End If
                 End If
             Case Keys.Right
-                If (menus.item(menus.curpos).flags And classmenuitem.flagitem.changeable) Then
-                    If (menus.item(menus.curpos).flags And classmenuitem.flagitem.noreturnclick) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.flagitem.changeable) Then
+                    If (menus.item(menus.curpos).flags And classmenu.flagitem.noreturnclick) = 0 Then
                         menus.action = classmenu.menuaction.right
                         MenuActions()
                         menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
@@ -457,7 +457,7 @@ Public Class frmMenuSetupReadingTCAlter
                 ' MenuActions runs with whatever action KeyDown left, so a number key acts only if
                 ' KeyDown set selected.
                 If e.KeyCode - Keys.D0 <= menus.count Then
-                    If (menus.item(menus.curpos).flags And classmenuitem.flagitem.noreturnclick) = 0 Then
+                    If (menus.item(menus.curpos).flags And classmenu.flagitem.noreturnclick) = 0 Then
                         MenuActions()
                     End If
                 End If

@@ -1,5 +1,6 @@
 Imports System.Net
 Imports Microsoft.Win32
+Imports ADP600.classmenu
 Public Class frmMenuSetupRecordingPortsNetwork
     Dim presetmenuindex As Integer = 62
     Dim backuprecord As New classconfig.classrecord

@@ -457,4 +457,70 @@ Public Class frmMenuSetupSystemTime
 
     End Sub
 
+
+    ''' <summary>
+    ''' Select: the date format and local (summer) time from lists, the time server name typed in,
+    ''' and row 3 sets the clock when there is no time server or else takes the local time offset
+    ''' in hours. Left and right step the date format. Leaving saves the settings only if they
+    ''' changed from the copy taken on load.
+    ''' </summary>
+    Private Sub MenuActions()
+        timerUpdateHeader.Enabled = False
+        timerIdleExit.Enabled = False
+        lastkeydownobject = Nothing
+        globals.menus.backupto(backupmenus)
+
+        If globals.menus.action = classmenu.menuaction.selected Then
+            Select Case globals.menus.curpos
+                Case 0
+                    globals.alist.autolist(globals.config.datetime.format, globals.menus.item(0).name, 27, 2)
+                Case 1
+                    globals.alist.autolist(globals.config.datetime.summertime, globals.menus.item(1).name, 2, 2)
+                Case 2
+                    globals.alphain.title = globals.menus.title
+                    globals.alphain.caption = globals.menus.item(2).name
+                    globals.alphain.note = ""
+                    globals.alphain.allownull = True
+                    globals.alphain.maxtextlen = 50
+                    globals.alphain.text = globals.config.datetime.timeserver
+                    globals.alphain.showdialog()
+                    globals.alphain.allownull = False
+                    If globals.alphain.action = classalphain.alphainaction.enter Then
+                        globals.config.datetime.timeserver = globals.alphain.text.Trim
+                    End If
+                Case 3
+                    If globals.config.datetime.timeserver = "" Then
+                        globals.datetimein.setinstrumenttimedate()
+                    Else
+                        Dim hours As Double = globals.config.datetime.localtimeoffset.TotalHours
+                        globals.numin.showdialoglimitedrange(globals.menus.title, globals.menus.item(3).name, hours, &H23, "", True, True, False, -12, 14)
+                        If globals.numin.action = classnumin.actionresults.entered Then
+                            globals.config.datetime.localtimeoffset = TimeSpan.FromMinutes(Math.Round(hours * 60))
+                        End If
+                    End If
+            End Select
+            globals.menus.action = classmenu.menuaction.none
+
+        ElseIf globals.menus.action = classmenu.menuaction.left Or globals.menus.action = classmenu.menuaction.right Then
+            If globals.menus.curpos = 0 Then
+                globals.menus.togglesetting(globals.config.datetime.format, 0, 1, globals.menus.action)
+            End If
+            globals.menus.action = classmenu.menuaction.none
+        End If
+
+        If globals.menus.action = classmenu.menuaction.quit Or globals.menus.quittomeasurementdisplay Then
+            globals.menus.action = classmenu.menuaction.quit
+            If globals.config.datetime.different(backupdatetime) Then globals.config.datetime.save()
+            DialogResult = Windows.Forms.DialogResult.OK
+        Else
+            globals.menus.action = classmenu.menuaction.none
+            globals.menus.restorefrom(backupmenus)
+            ' Run again because the label of row 3 depends on the time server.
+            SetupMenuItems()
+            globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
+            timerUpdateHeader_Tick(Nothing, Nothing)
+            timerUpdateHeader.Enabled = True
+            globals.menus.kickIdleExit(timerIdleExit)
+        End If
+    End Sub
 End Class

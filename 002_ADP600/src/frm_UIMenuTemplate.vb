@@ -163,7 +163,7 @@ Public Class frm_UIMenuTemplate
         picMenuItems.Add(picMenu5)
         picMenuItems.Add(picMenu6)
 
-        For ctr = 0 To picMenuItems.Count - 1
+        For ctr As Integer = 0 To picMenuItems.Count - 1
             ' Only the first menus.count pictures are shown. With no items, all seven are hidden,
             ' and items past the seventh get no button.
             picMenuItems(ctr).Visible = ctr < menus.count

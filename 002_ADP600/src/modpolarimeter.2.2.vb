@@ -112,7 +112,7 @@ Partial Public Module modpolarimeter
             test = GetPOWEROFFON(power)
 
             If Not test Then
-                res = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX.FT_PURGE_.FT_PURGE_RX Or D2XX.FT_PURGE_.FT_PURGE_TX)
+                res = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX_mod.FT_PURGE_.FT_PURGE_RX Or D2XX_mod.FT_PURGE_.FT_PURGE_TX)
                 Thread.Sleep(500)
                 test = GetPOWEROFFON(power)
             End If
@@ -583,7 +583,7 @@ Partial Public Module modpolarimeter
                         reply = ""
                         responseerrorcount += 1
                         Thread.Sleep(100)
-                        ftstatus = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX.FT_PURGE_.FT_PURGE_RX Or D2XX.FT_PURGE_.FT_PURGE_TX)
+                        ftstatus = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX_mod.FT_PURGE_.FT_PURGE_RX Or D2XX_mod.FT_PURGE_.FT_PURGE_TX)
                     End If
                 Else
                     ' success here only ends the loop; the return value comes from timedout.

@@ -259,5 +259,28 @@ Public Module sqlcommon
         Return ans
     End Function
 
+    ' SQL's own signatures. This module's names hide SQL's Shared methods wherever they are called unqualified,
+    ' so the calls written for SQL bind here and are handed on to it.
+    Public Function DB_Open(ByVal TrueFalse As Boolean, Optional ByVal filename As String = "", Optional ByVal password As String = "") As Boolean
+        Return SQL.DB_Open(TrueFalse, filename, password)
+    End Function
+    Public Function Get_Text_Generic(ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef result As String) As Integer
+        Return SQL.Get_Text_Generic(columnlist, table, searchcondition, result)
+    End Function
+    Public Function Set_Text_Generic(ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef value As String) As Integer
+        Return SQL.Set_Text_Generic(columnlist, table, searchcondition, value)
+    End Function
+    Public Function Count(ByVal tablename As String, ByVal columnname As String, Optional ByVal where As String = "") As Long
+        Return SQL.Count(tablename, columnname, where)
+    End Function
+    Public Function Add_To_Table(ByVal tablename As String, ByVal columnnames As String, ByVal values As String) As Boolean
+        Return SQL.Add_To_Table(tablename, columnnames, values)
+    End Function
+    Public Function Edit_Table(ByVal tablename As String, ByVal setdata As String, ByVal wheredata As String) As Boolean
+        Return SQL.Edit_Table(tablename, setdata, wheredata)
+    End Function
+    Public Function Get_Table(ByVal tablename As String, ByRef array(,) As String, ByRef cols As Integer, ByRef rows As Integer, Optional ByVal orderby As String = "", Optional ByVal colorder As String = "*", Optional ByVal where As String = "") As Boolean
+        Return SQL.Get_Table(tablename, array, cols, rows, orderby, colorder, where)
+    End Function
 
 End Module
