@@ -162,7 +162,7 @@ Public Class BSProgressBar
                 ' 100, segwidth 12 and segnum 7 give totalwidth 2+91+12 = 105, so width becomes 7.
                 width = segwidth - (totalwidth - outline.Width)
             End If
-            g.FillRectangle(foreCBrush, outline.X + 2 + (segnum * (segwidth + 1)), outline.Y + 2, width, segheight)
+            g.FillRectangle(foreCBrush, CInt(outline.X + 2 + (segnum * (segwidth + 1))), outline.Y + 2, width, segheight)
             segnum = segnum + 1
         End While
 

@@ -108,14 +108,25 @@ Public Class classconfig
 
     ''' <summary>
     ''' Writes one key of the config table of the database already open, adding the row when it is
-    ''' missing. Values go in as quoted text, as Load_Config_Item reads them back.
+    ''' missing. Key and value go in as parameters, the value as the text Load_Config_Item reads back.
     ''' </summary>
     Friend Shared Function Save_Config_Item(ByVal dbitem As String, ByVal value As Object) As Boolean
-        Dim text As String = "'" & SQL.FormatString(valuetext(value)) & "'"
-        If SQL.Set_Text_Generic("value", "config", "lookup='" & dbitem & "'", text) = 0 Then
-            Return SQL.Add_To_Table("config", "lookup,value", "'" & dbitem & "'," & text)
+        Dim rows As Integer = 0
+        Dim command As New SqlServerCe.SqlCeCommand With {.Connection = SQL.SQL_Connection, .CommandText = "UPDATE config SET value=@value WHERE lookup=@lookup"}
+        command.Parameters.AddWithValue("@value", valuetext(value))
+        command.Parameters.AddWithValue("@lookup", dbitem)
+        Try
+            rows = command.ExecuteNonQuery()
+        Catch ex As Exception
+        End Try
+        If rows = 0 Then
+            command.CommandText = "INSERT INTO config (lookup,value) VALUES (@lookup,@value)"
+            Try
+                rows = command.ExecuteNonQuery()
+            Catch ex As Exception
+            End Try
         End If
-        Return True
+        Return rows <> 0
     End Function
 
     ''' <summary>

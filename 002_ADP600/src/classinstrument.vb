@@ -35,7 +35,7 @@ Public Class classinstrument
     Public useunscaledrange As Byte = 0
     Public modlist As String = "none"
 
-    Public Function software(ByVal full As Boolean, ByVal revision As Boolean, ByVal release As Boolean) As String
+    Public Function software(ByVal full As Boolean, Optional ByVal revision As Boolean = True, Optional ByVal release As Boolean = True) As String
         Dim ver As System.Version = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version
         Dim name As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
 

@@ -64,7 +64,7 @@ Public Class classmsgpopup
     Public Const OPTRFIDEMPTY As Integer = 256
     Public Const OPTRFIDSINGLE As Integer = 512
 
-    Function showdialog(ByVal title As String, ByVal message As String, ByVal softkeys As String, ByVal icon As Byte, _
+    Function showdialog(ByVal title As String, ByVal message As String, Optional ByVal softkeys As String = "", Optional ByVal icon As Byte = ICON_NONE, _
                         Optional ByVal waitforkeyrelease As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, Optional ByVal exitonftdiempty As Boolean = False, _
                         Optional ByVal exitonftdisingle As Boolean = False, Optional ByVal exitonidle As Boolean = True) As Integer
         Dim ubnd As Integer
@@ -101,7 +101,7 @@ Public Class classmsgpopup
     End Function
 
     Function showdialogicons(ByVal title As String, ByVal message As String, ByVal softkeys As String, ByVal icon As Byte, _
-                             ByVal waitforkeyrelease As Boolean, ByVal exitonrfid As Boolean, ByVal exitontick As Boolean, _
+                             Optional ByVal waitforkeyrelease As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, _
                              Optional ByVal softicon0 As Integer = 0, Optional ByVal softicon1 As Integer = 0, Optional ByVal softicon2 As Integer = 0, _
                              Optional ByVal softicon3 As Integer = 0) As Byte
         Dim ubnd As Integer

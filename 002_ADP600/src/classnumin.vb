@@ -67,7 +67,7 @@ Public Class classnumin
         ' Restores the note so the range text does not carry over to later dialogs.
         note = priornote
     End Function
-    Public Function showdialoglimitedrange(_title As String, _caption As String, ByRef _value As Double, _dform As Integer, _note As String, _allowdecimal As Boolean, _allowpolarity As Boolean, _allowexponent As Boolean, min As Double, max As Double, Optional dontallowzero As Boolean = False) As DialogResult
+    Public Function showdialoglimitedrange(_title As String, _caption As String, ByRef _value As Double, Optional _dform As Integer = displayformatEnum.displaydecimal, Optional _note As String = "", Optional _allowdecimal As Boolean = False, Optional _allowpolarity As Boolean = False, Optional _allowexponent As Boolean = False, Optional min As Double = Double.MinValue, Optional max As Double = Double.MaxValue, Optional dontallowzero As Boolean = False) As DialogResult
         Dim priorvalue As Double = value
         Dim error1 As Boolean
         Dim valuechanged As Boolean = False

@@ -541,7 +541,7 @@ Public Class classsyslog
             End Try
             ' Any write or close failure shows one error dialog at the end, not one per row.
             If errorduringexport Then
-                msgpopup.showdialog(lang.dialogs.Item(9), lang.dialogs.Item(282), "", 9, False, False, False, False, False, True)
+                msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", 9, False, False, False, False, False, True)
                 successfulresult = False
             Else
                 successfulresult = True
@@ -583,13 +583,13 @@ Public Class classsyslog
         noevents = syslog.count()
         ' Reaching LIMITEVENTS shows the full message and always returns True.
         If noevents >= LIMITEVENTS Then
-            msgpopup.showdialog(lang.names(196), lang.dialogsnext(637, 4) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs.Item(16), 9, False, False, False, False, False, True)
+            msgpopup.showdialog(lang.names(196), lang.dialogsnext(637, 4) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs(16), 9, False, False, False, False, False, True)
             ' Showing a warning is itself logged, so each check adds one entry.
             syslog.add(classsyslog.types.LOGENTRY_INFO, "System Log full message displayed.")
             result = True
         ElseIf noevents >= WARNEVENTS Then
             ' Between WARNEVENTS and LIMITEVENTS, the result is True unless the dialog returns 1.
-            If Not msgpopup.showdialog(lang.names(13), lang.dialogsnext(645, 3) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs.Item(16), 7, False, False, False, False, False, True) = 1 Then
+            If Not msgpopup.showdialog(lang.names(13), lang.dialogsnext(645, 3) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs(16), 7, False, False, False, False, False, True) = 1 Then
                 result = True
             End If
             syslog.add(classsyslog.types.LOGENTRY_INFO, "System Log approaching full message displayed.")

@@ -478,7 +478,7 @@ Public Class classUSBDisk
         Return False
     End Function
 
-    Public Function clonefoldercompatible(ByVal _path As String, ByVal serialnosame As Boolean) As Boolean
+    Public Function clonefoldercompatible(ByVal _path As String, Optional ByVal serialnosame As Boolean = False) As Boolean
         Dim result As Boolean = False
 
         If File.Exists(_path + "config.sdf") Then

@@ -1474,7 +1474,7 @@ Public Class classusers
     End Function
 
     'select user type 
-    Public Function selectusertype(ByRef user As classusers.classmember, ByVal defaultoption As Boolean) As Boolean
+    Public Function selectusertype(ByRef user As classusers.classmember, Optional ByVal defaultoption As Boolean = False) As Boolean
 
         Dim usertypes(users.usertype.Count - 3) As String
 
@@ -2052,10 +2052,6 @@ Public Class classusers
         maintenance = 2 ' administrator
         spanuser = 3 ' calibrator
         zerouser = 4 ' operator
-    End Enum
-    Public Enum enumloggedin As Byte
-        loggedin = 1 ' the engineer
-        registeredperson = 1
     End Enum
     Public Enum enumusertype As Byte
         admin = 2

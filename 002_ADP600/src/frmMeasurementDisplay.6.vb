@@ -295,7 +295,7 @@ Partial Public Class frmMeasurementDisplay
 
                         Case Chr(21) ' download event log
                             'count results
-                            readmax = syslog.count(Nothing, False)
+                            readmax = syslog.count()
                             serialinterface_writeline(port, readmax.ToString)
 
                             ' read in results

@@ -102,7 +102,7 @@ Public Class frmMenuDataSaved
         Dim totalwidth As Integer = 0
 
         For colindex = 0 To listviewItems.Columns.Count - 1
-            totalwidth += listviewItems.Columns(colindex).Width
+            totalwidth += listviewItems.Columns(CInt(colindex)).Width
         Next
         ' The last column takes the width left over. Western: 480 - (60+62+60+50+60+50) - 2 = 136.
         ' Chinese/Japanese: 480 - (75+80+60+50+70+70+50) - 2 = 23.
@@ -110,10 +110,10 @@ Public Class frmMenuDataSaved
 
         'remove colons
         For colindex = 0 To listviewItems.Columns.Count - 1
-            listviewItems.Columns(colindex).Text = listviewItems.Columns(colindex).Text.Replace(":", "")
+            listviewItems.Columns(CInt(colindex)).Text = listviewItems.Columns(CInt(colindex)).Text.Replace(":", "")
             ' These widths are reapplied every second by timerUpdateHeader, undoing any column
             ' resize.
-            correctcolumnwidths.Add(listviewItems.Columns(colindex).Width)
+            correctcolumnwidths.Add(listviewItems.Columns(CInt(colindex)).Width)
         Next
         
         populatelist()
@@ -279,8 +279,8 @@ Public Class frmMenuDataSaved
                 If icurrent > 0 Then
 
                     'unselect current item and select an item higher up
-                    listviewItems.Items.Item(icurrent - 1).Selected = True
-                    listviewItems.Items.Item(icurrent).Selected = False
+                    listviewItems.Items.Item(CInt(icurrent - 1)).Selected = True
+                    listviewItems.Items.Item(CInt(icurrent)).Selected = False
                     icursor -= 1
 
                 ElseIf icurrent = 0 Then
@@ -372,8 +372,8 @@ Public Class frmMenuDataSaved
                 icurrent = selecteditem()
                 If icurrent < listviewItems.Items.Count - 1 And icurrent >= 0 Then
 
-                    listviewItems.Items.Item(icurrent).Selected = False
-                    listviewItems.Items.Item(icurrent + 1).Selected = True
+                    listviewItems.Items.Item(CInt(icurrent)).Selected = False
+                    listviewItems.Items.Item(CInt(icurrent + 1)).Selected = True
                     icursor += 1
 
                 ElseIf icurrent = listviewItems.Items.Count - 1 Then

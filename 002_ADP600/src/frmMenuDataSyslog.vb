@@ -73,7 +73,7 @@ Public Class frmMenuDataSyslog
         Dim commentcolwidth As Integer = 0
         Dim i As Int64
         For i = 0 To listviewItems.Columns.Count - 1
-            commentcolwidth = commentcolwidth + listviewItems.Columns(i).Width
+            commentcolwidth = commentcolwidth + listviewItems.Columns(CInt(i)).Width
         Next i
         ' The last column takes the rest of the list width, less 2 pixels, so the columns fill the
         ' list. With the western widths at 480 pixels this is 480 - 265 - 2 = 213.
@@ -81,8 +81,8 @@ Public Class frmMenuDataSyslog
 
         'remove : at end of header columns and store actual column widths
         For i = 0 To listviewItems.Columns.Count - 1
-            listviewItems.Columns(i).Text = listviewItems.Columns(i).Text.Replace(":", "")
-            correctcolumnwidths.Add(listviewItems.Columns(i).Width)
+            listviewItems.Columns(CInt(i)).Text = listviewItems.Columns(CInt(i)).Text.Replace(":", "")
+            correctcolumnwidths.Add(listviewItems.Columns(CInt(i)).Width)
         Next i
 
         populatelist()
@@ -239,8 +239,8 @@ Public Class frmMenuDataSyslog
                 'if items besides item 0 are selected, then move up one item
                 icode = selecteditem()
                 If icode > 0 Then
-                    listviewItems.Items().Item(icode - 1).Selected = True
-                    listviewItems.Items().Item(icode).Selected = False
+                    listviewItems.Items().Item(CInt(icode - 1)).Selected = True
+                    listviewItems.Items().Item(CInt(icode)).Selected = False
                     icursor = icursor - 1
                 ElseIf icode = 0 Then
                     'only needs to scroll if it is not at the top of the list
@@ -328,8 +328,8 @@ Public Class frmMenuDataSyslog
                 icode = selecteditem()
                 ' A move inside the window only changes the selection, and icursor follows by one.
                 If icode < listviewItems.Items.Count - 1 And icode >= 0 Then
-                    listviewItems.Items().Item(icode).Selected = False
-                    listviewItems.Items().Item(icode + 1).Selected = True
+                    listviewItems.Items().Item(CInt(icode)).Selected = False
+                    listviewItems.Items().Item(CInt(icode + 1)).Selected = True
                     icursor = icursor + 1
                 ElseIf icode = listviewItems.Items.Count - 1 Then
                     'only needs to scroll if it is not at the end of the list

@@ -309,13 +309,13 @@ Public Class frmMenuService
                 globals.menus.quittomeasurementdisplay = globals.menus.quittomeasurementdisplay Or classmenu.enumquittomeasdisplay.homepress
             ElseIf buttonid <> 99 Then
                 ' The button id is used directly as the menu position.
-                globals.menus.curpos() = buttonid
+                globals.menus.curpos = buttonid
                 globals.menus.action = classmenu.menuaction.selected
             Else
                 ' we're selecting this button...so default that it's the only one that can be selected
                 ' so Menu_Select() will step to the next one 
                 ' this is an attempt to bounce past floating islands.
-                globals.menus.curpos() = 0
+                globals.menus.curpos = 0
                 globals.menus.action = classmenu.menuaction.none
             End If
 

@@ -74,7 +74,7 @@ Public Class frmMenuServiceToolsRecordservice
                         Dim tempnum As Integer
                         Dim templist(7) As String
                         tempnum = 0
-                        For count = 0 To 7
+                        For count As Integer = 0 To 7
                             templist(count) = globals.maintenance.serviceinspection.recommendedfrequencystring(count, False).ToLower
                         Next
                         tempnum = globals.maintenance.serviceinspection.recommendedfrequency
@@ -375,7 +375,7 @@ Public Class frmMenuServiceToolsRecordservice
         picMenuItems.Add(picMenu4)
         picMenuItems.Add(picMenu5)
         picMenuItems.Add(picMenu6)
-        For count = 0 To picMenuItems.Count - 1
+        For count As Integer = 0 To picMenuItems.Count - 1
             picMenuItems(count).Visible = (count < globals.menus.count)
         Next
 

@@ -194,10 +194,10 @@ Public Class frmMenuSetupSystemTime
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim iconbmp As Bitmap
-        Dim icongraphics As Graphics
+        Dim icongraphics As System.Drawing.Graphics
 
         iconbmp = New Bitmap(picQuit.Width, picQuit.Height)
-        icongraphics = Graphics.FromImage(iconbmp)
+        icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
 
@@ -207,10 +207,10 @@ Public Class frmMenuSetupSystemTime
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim iconbmp As Bitmap
-        Dim icongraphics As Graphics
+        Dim icongraphics As System.Drawing.Graphics
 
         iconbmp = New Bitmap(picHome.Width, picHome.Height)
-        icongraphics = Graphics.FromImage(iconbmp)
+        icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
 

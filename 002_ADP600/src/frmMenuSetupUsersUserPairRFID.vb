@@ -85,21 +85,21 @@ Public Class frmMenuSetupUsersUserPairRFID
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmQuit As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim gQuit As Graphics = Graphics.FromImage(bmQuit)
+        Dim gQuit As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmQuit)
 
         drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bmQuit
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmnext As New Bitmap(picHome.Width, picHome.Height)
-        Dim gnext As Graphics = Graphics.FromImage(bmnext)
+        Dim gnext As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmnext)
 
         drawiconbutton(bmnext, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bmnext
     End Sub
     Private Sub updateClear(ByVal buttonstate As Integer, ByVal picButton As PictureBox)
         Dim bm As New Bitmap(picButton.Width, picButton.Height)
-        Dim g As Graphics = Graphics.FromImage(bm)
+        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(9), 22, True, buttoncolouropt)
         picButton.Image = bm
@@ -183,7 +183,7 @@ Public Class frmMenuSetupUsersUserPairRFID
 
     Private Sub timerRFIDSymbolFlash_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerRFIDSymbolFlash.Tick
         Dim bm As New Bitmap(picRFIDSymbol.Width, picRFIDSymbol.Height)
-        Dim g As Graphics = Graphics.FromImage(bm)
+        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
         Dim imageframecoords As Rectangle
         Dim bitmapcoords As Rectangle
 

@@ -85,7 +85,7 @@ Public Class frmPrintStatistics
         ' readings are held. Count is raised after the slot is filled.
         If (newresult And statresults.count < 10) Then
             statresults.measurement(statresults.count) = New classresult.classreading
-            statresults.method = New classmethod
+            statresults.method = New classmethods.classmethod
             statresults.measurement(statresults.count).copycontents(result.average)
             result.method.copycontents(statresults.method)
             statresults.count += 1
@@ -405,7 +405,7 @@ Public Class frmPrintStatistics
             ' 27 × 1.5 is rounded into the Integer, so the first row lands at 236. Rows are 27
             ' apart, and ten rows end at 479, above the buttons at 522.
             y1 += y0 * 1.5
-            g.DrawLine(New Pen(Color.Black), x1, y1 - y0 / 2, x4, y1 - y0 / 2)
+            g.DrawLine(New Pen(Color.Black), x1, CInt(y1 - y0 / 2), x4, CInt(y1 - y0 / 2))
             For j As Integer = 0 To statresults.count - 1
                 s = statresults.measurement(j).time
                 g.DrawString(s, ftmenuvalue, sbtextonform, x1, y1)

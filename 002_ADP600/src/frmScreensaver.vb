@@ -76,7 +76,7 @@ Public Class frmScreensaver
                 Dim g As Graphics = Graphics.FromImage(bm)
                 g.Clear(Color.Black)
                 Dim imageold As Bitmap = New Bitmap(imagefilenames(imageselected))
-                g.DrawImage(imageold, (bm.Width / 2) - (imageold.Width / 2), (bm.Height / 2) - (imageold.Height / 2))
+                g.DrawImage(imageold, CInt((bm.Width / 2) - (imageold.Width / 2)), CInt((bm.Height / 2) - (imageold.Height / 2)))
                 g.Dispose()
                 imageold.Dispose()
                 bmSource = bm

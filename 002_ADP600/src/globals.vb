@@ -473,7 +473,7 @@ Partial Friend Module globals
     ''' Draws a progress panel. Without a progress line the title and caption are centred
     ''' vertically; with one, all three lines move up to fit.
     ''' </summary>
-    Public Sub drawprogress(ByRef picprogress As PictureBox, ByRef picboxIcon As PictureBox, ByVal title As String, ByVal caption As String, ByVal progress As String)
+    Public Sub drawprogress(ByRef picprogress As PictureBox, ByRef picboxIcon As PictureBox, ByVal title As String, ByVal caption As String, Optional ByVal progress As String = "")
         Dim bm As New Bitmap(picprogress.Width, picprogress.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
         g.FillRectangle(New SolidBrush(mainbackcolour), 0, 0, picprogress.Width, picprogress.Height)
@@ -2962,6 +2962,9 @@ Partial Friend Module globals
     End Function
 
 
+    Public Function sendstringtoprinter(ByVal indata As String) As Boolean ' to the printer recording is set to
+        Return sendstringtoprinter(indata, config.record.printer)
+    End Function
     ''' <summary>
     ''' Sends text to the printer selected by the printer code: 1 is the serial port, 2 is USB and 4
     ''' is the network printer. Other codes send nothing and return True. Text is written with
@@ -3031,6 +3034,9 @@ Partial Friend Module globals
         Return datasent
     End Function
 
+    Public Sub sendformfeedtoprinter()
+        sendformfeedtoprinter(config.record.printer)
+    End Sub
     ''' <summary>
     ''' A form feed (byte 12) is sent only to the USB printer; every other printer code is ignored.
     ''' </summary>

@@ -132,10 +132,10 @@ Partial Public Module modpolarimeter
                         Get_Text_Generic("max(i)", "results", writeline, temp)
                     End If
                     n = Convert.ToInt16(temp)
-                    If rlog.loadfromdatabase(n) = True Then
+                    If rlog.loadfromdatabase(n, True, True) = True Then
                         ' The first column is this row's position in the export, counting from 0.
                         ' It is not the database index, although the heading names it index.
-                        csvline = i.ToString & "," & rlog.outputcsv
+                        csvline = i.ToString & "," & rlog.outputcsv(False, Int32.MaxValue)
                     Else
                         ' A row that fails to load still gets a line, so the file keeps one line
                         ' per selected row. The walk goes on and the function returns False.

@@ -103,12 +103,12 @@ Partial Public Module modpolarimeter
                     Me.od = source.od
                     Me.cancelled = source.cancelled
                     Me.errorcode = source.errorcode
-                    For i = 0 To 7
+                    For i As Integer = 0 To 7
                         Me.temprt(i) = source.temprt(i)
                         Me.tempdegcunscaled(i) = source.tempdegcunscaled(i)
                         Me.tempdegc(i) = source.tempdegc(i)
                     Next
-                    For i = 0 To 6 'consts includes end zeros
+                    For i As Integer = 0 To 6 'consts includes end zeros
                         Me.consts(i) = source.consts(i)
                     Next
                 End Sub
@@ -356,7 +356,7 @@ Partial Public Module modpolarimeter
 
             Public Sub calcstats(ByRef datain() As Double)
                 Dim sigmaofsquares As Double
-                For i = 0 To datain.Count - 1
+                For i As Integer = 0 To datain.Count - 1
                     sigmaofsquares += datain(i) ^ 2
                 Next
                 ' At least one value is needed, because Min and Max of an empty array throw.

@@ -1,9 +1,9 @@
 ' Stands in for System.Data.SqlServerCe (SQL Server Compact for Windows CE): only the members 002_ADP600 calls
-' (SqlCeConnection, SqlCeCommand, SqlCeEngine and the readers they return), handing the work on to SQLite through
-' Microsoft.Data.Sqlite. CE paths such as \SDMemory\ADP600\Databases\X.sdf map to /SDMemory/ADP600/Databases/ and
-' the file whose name matches X without regard to case; the password is ignored; text compares without regard to
-' case; datetime columns are written as ISO text and read back as dates; readers are read out at once, so one left
-' open blocks nothing.
+' (SqlCeConnection, SqlCeCommand with its @parameters, SqlCeEngine and the readers they return), handing the work
+' on to SQLite through Microsoft.Data.Sqlite. CE paths such as \SDMemory\ADP600\Databases\X.sdf map to
+' /SDMemory/ADP600/Databases/ and the file whose name matches X without regard to case; the password is ignored;
+' text compares without regard to case; datetime columns are written as ISO text and read back as dates; readers
+' are read out at once, so one left open blocks nothing.
 Namespace System.Data.SqlServerCe
 
     Public Class SqlCeConnection
@@ -81,6 +81,7 @@ Namespace System.Data.SqlServerCe
     Public Class SqlCeCommand
         Public Property CommandText As String = ""
         Public Property Connection As SqlCeConnection
+        Public ReadOnly Property Parameters As New SqlCeParameterCollection
 
         Public Function ExecuteNonQuery() As Integer
             Dim st As cestatement = prepare()
@@ -89,8 +90,7 @@ Namespace System.Data.SqlServerCe
                 Connection.schemachanged()
                 Return 0
             End If
-            Using c As SqliteCommand = Connection.inner.CreateCommand()
-                c.CommandText = st.sql
+            Using c As SqliteCommand = command(st)
                 Dim result As Integer = c.ExecuteNonQuery()
                 If st.kind = "CREATE" OrElse st.kind = "ALTER" OrElse st.kind = "DROP" Then
                     Connection.schemachanged()
@@ -102,16 +102,40 @@ Namespace System.Data.SqlServerCe
 
         Public Function ExecuteReader() As Common.DbDataReader
             Dim st As cestatement = prepare()
-            Using c As SqliteCommand = Connection.inner.CreateCommand()
-                c.CommandText = st.sql
+            Using c As SqliteCommand = command(st)
                 Return cesql.readall(c)
             End Using
+        End Function
+
+        ' The SQLite command for the translated text, with the parameters handed on.
+        Private Function command(ByVal st As cestatement) As SqliteCommand
+            Dim c As SqliteCommand = Connection.inner.CreateCommand()
+            c.CommandText = st.sql
+            For Each p As SqlCeParameter In Parameters
+                c.Parameters.AddWithValue(p.ParameterName, p.Value)
+            Next
+            Return c
         End Function
 
         Private Function prepare() As cestatement
             If Connection Is Nothing Then Throw New InvalidOperationException("The Connection property has not been set.")
             If Connection.inner Is Nothing Then Throw New InvalidOperationException("The command needs an open connection.")
             Return cesql.translate(CommandText, Connection)
+        End Function
+    End Class
+
+    Public Class SqlCeParameter
+        Public Property ParameterName As String
+        Public Property Value As Object
+    End Class
+
+    Public Class SqlCeParameterCollection
+        Inherits List(Of SqlCeParameter)
+
+        Public Function AddWithValue(ByVal parameterName As String, ByVal value As Object) As SqlCeParameter
+            Dim p As New SqlCeParameter With {.ParameterName = parameterName, .Value = value}
+            Add(p)
+            Return p
         End Function
     End Class
 
@@ -249,7 +273,7 @@ Namespace System.Data.SqlServerCe
             st.kind = If(first < 0, "", tokens(first).ToUpperInvariant())
             Select Case st.kind
                 Case "SELECT", "INSERT", "UPDATE", "DELETE"
-                    If tokens.Exists(Function(t) t.StartsWith("'")) Then
+                    If tokens.Exists(Function(t) t.StartsWith("'") OrElse t.StartsWith("@")) Then
                         Dim datecols As HashSet(Of String) = connection.datecolumns(tablesof(tokens))
                         If st.kind = "INSERT" Then normaliseinsert(tokens, datecols)
                         For i As Integer = 0 To tokens.Count - 1
@@ -260,6 +284,8 @@ Namespace System.Data.SqlServerCe
                                     tokens(i) = isoliteral(tokens(i))
                                 End If
                                 If st.kind <> "INSERT" Then tokens(i) &= " COLLATE SQLCE"
+                            ElseIf tokens(i).StartsWith("@") AndAlso st.kind <> "INSERT" Then
+                                tokens(i) &= " COLLATE SQLCE"
                             End If
                         Next
                     End If

@@ -1,0 +1,32 @@
+#!/bin/bash
+# Starts 002 (ADP600) here, once built (see the README). It first sets up what the instrument itself holds:
+# the device stand-in, the storage /SDMemory/ADP600 (data/install.sh), the registry (data/registry.sh), the
+# Windows CE programs the code starts (stubs/ceprograms) and the serial port COM2, a pseudo-terminal whose
+# other end is $ADP600_COM2 (default /tmp/adp600-com2). Runs under Xvfb when no DISPLAY is set.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+repo=$PWD
+bin=$repo/002_ADP600/src/bin/Debug/net48
+com2=${ADP600_COM2:-/tmp/adp600-com2}
+
+[ stubs/device/libadp600device.so -nt stubs/device/adp600device.c ] ||
+	gcc -shared -fPIC -O2 -o stubs/device/libadp600device.so stubs/device/adp600device.c -lm -lpthread
+[ stubs/serialport/libptylines.so -nt stubs/serialport/ptylines.c ] ||
+	gcc -shared -fPIC -O2 -o stubs/serialport/libptylines.so stubs/serialport/ptylines.c -ldl
+bash 002_ADP600/data/install.sh
+bash 002_ADP600/data/registry.sh
+install -D -m 755 "stubs/ceprograms/Software Update.exe" "/SDMemory/Tools/Software Update.exe"
+install -D -m 755 stubs/ceprograms/cerdisp.exe /Windows/cerdisp.exe
+export PATH=$repo/stubs/ceprograms:$PATH
+
+# The program opens COM2 in its working folder.
+rm -f "$bin/COM2" "$com2"
+socat pty,raw,echo=0,link="$bin/COM2" pty,raw,echo=0,link="$com2" &
+socatpid=$!
+trap 'kill $socatpid 2>/dev/null' EXIT
+for i in $(seq 50); do [ -e "$bin/COM2" ] && [ -e "$com2" ] && break; sleep 0.1; done
+
+cd "$bin"
+export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$repo/stubs/device${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
+run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so mono ADP600.exe "$@")
+if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 480x800x24" "${run[@]}"; fi
