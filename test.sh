@@ -3,9 +3,11 @@
 # Prints the runner's results and a closing line "N passed, N failed"; exits non-zero when anything fails.
 set -uo pipefail
 cd "$(dirname "$0")"
-export MONO_IOMAP=all LANG=C.UTF-8
+export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$PWD/stubs/device LD_PRELOAD=$PWD/stubs/serialport/libptylines.so:$PWD/stubs/cepaths/libcepaths.so PATH=$PWD/stubs/ceprograms:$PATH
 status=0
 gcc -shared -fPIC -O2 -o stubs/device/libadp600device.so stubs/device/adp600device.c -lm -lpthread || status=1
+gcc -shared -fPIC -O2 -o stubs/serialport/libptylines.so stubs/serialport/ptylines.c -ldl || status=1
+gcc -shared -fPIC -O2 -o stubs/cepaths/libcepaths.so stubs/cepaths/cepaths.c -ldl || status=1
 for p in stubs/*/*.vbproj; do dotnet build "$p" -nologo -v:q -clp:ErrorsOnly || status=1; done
 tests=(001_NetworkUserAuthenticator/tests/NetworkUserAuthenticator.Tests.vbproj)
 [ -f 002_ADP600/tests/ADP600.Tests.vbproj ] && tests+=(002_ADP600/tests/ADP600.Tests.vbproj)

@@ -13,6 +13,8 @@ com2=${ADP600_COM2:-/tmp/adp600-com2}
 	gcc -shared -fPIC -O2 -o stubs/device/libadp600device.so stubs/device/adp600device.c -lm -lpthread
 [ stubs/serialport/libptylines.so -nt stubs/serialport/ptylines.c ] ||
 	gcc -shared -fPIC -O2 -o stubs/serialport/libptylines.so stubs/serialport/ptylines.c -ldl
+[ stubs/cepaths/libcepaths.so -nt stubs/cepaths/cepaths.c ] ||
+	gcc -shared -fPIC -O2 -o stubs/cepaths/libcepaths.so stubs/cepaths/cepaths.c -ldl
 bash 002_ADP600/data/install.sh
 bash 002_ADP600/data/registry.sh
 install -D -m 755 "stubs/ceprograms/Software Update.exe" "/SDMemory/Tools/Software Update.exe"
@@ -28,5 +30,5 @@ for i in $(seq 50); do [ -e "$bin/COM2" ] && [ -e "$com2" ] && break; sleep 0.1;
 
 cd "$bin"
 export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$repo/stubs/device${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
-run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so mono ADP600.exe "$@")
+run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so:$repo/stubs/cepaths/libcepaths.so mono ADP600.exe "$@")
 if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 480x800x24" "${run[@]}"; fi

@@ -533,7 +533,7 @@ Public Class classmenu
             End If
             timerobject.Enabled = True
         Else
-            timerobject.Interval = 0
+            ' Left stopped: a stopped timer marks an idle exit not set up (a desktop timer's Interval can't be 0).
             timerobject.Enabled = False
         End If
     End Sub
@@ -541,7 +541,7 @@ Public Class classmenu
     Public Sub kickIdleExit(ByRef timerobject As Timer)
         ' Once a home press or idle exit has been recorded, activity no longer restarts the timer.
         If menus.quittomeasurementdisplay = enumquittomeasdisplay.no AndAlso (users.keeploggedin > 0 Or users.protectionlevel = classusers.protectionlevels.cfr) Then
-            If timerobject.Interval = 0 Then
+            If Not timerobject.Enabled Then
                 setupIdleExit(timerobject)
             End If
             ' Disabling then enabling restarts the countdown from the full interval.

@@ -110,7 +110,7 @@ Public Class frmCollectRFMData
 
         If progress = enumProgress.failed Then
             Dim g2 As Graphics = Graphics.FromImage(bm)
-            g2.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 584, 73, 73), GraphicsUnit.World)
+            g2.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 584, 73, 73), GraphicsUnit.Pixel)
             g2.Dispose()
         End If
 

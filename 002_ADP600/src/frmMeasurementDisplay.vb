@@ -61,12 +61,15 @@ Partial Public Class frmMeasurementDisplay
     ''' comms, the button bitmaps and the timers of this screen are set going.
     ''' </summary>
     Private Sub frmMeasurementDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' The power-up screen draws its first messages with the fonts the language brings.
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
         frmPowerUpLoading.ShowDialog()
         initialiseports()
+        instrument.softwareinfo.CollectData()
         digipolstartup.startup()
         digiTECCollect.start()
         setSerialPorts()
-        instrument.softwareinfo.CollectData()
         digipolfullread.SetMeasForm(Me)
 
         bmRead = New Bitmap(picButRead.Width, picButRead.Height)

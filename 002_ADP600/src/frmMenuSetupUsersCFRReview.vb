@@ -36,7 +36,7 @@ Public Class frmMenuSetupUsersCFRReview
         g = Graphics.FromImage(bitmap)
         ' The source rectangle picks the sixth 73-pixel tile (y 365) of the message-box icon
         ' strip.
-        g.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 5 * 73, 73, 73), GraphicsUnit.World)
+        g.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 5 * 73, 73, 73), GraphicsUnit.Pixel)
 
         picIcon.Image = bitmap
 

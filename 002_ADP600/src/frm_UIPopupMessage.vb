@@ -104,7 +104,7 @@ Public Class frm_UIPopupMessage
             ' The icon resource is a vertical strip of 73-pixel cells. Icon n (from 1) starts at y
             ' = 73*(n-1), e.g. icon 3 at y 146.
             gx.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), _
-                    New Rectangle(0, (73) * (msgpopup.icon - 1), 73, 73), GraphicsUnit.World)
+                    New Rectangle(0, (73) * (msgpopup.icon - 1), 73, 73), GraphicsUnit.Pixel)
             picIcon.Image = bm
         Else
             picIcon.Visible = False

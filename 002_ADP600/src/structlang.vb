@@ -340,6 +340,11 @@ Public Structure structlang
             ftmenuvalue = CreateFont(stdfontface, stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)
             ftmenubutton = CreateFont(stdfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
             ftsmallfontnotbold = CreateFont(stdfontface, 9, LogFontWeight.Normal, LogFontQuality.ClearType)
+            ftsmallnarrowfont = CreateFont(stdnarrowfontface, 9, LogFontWeight.Bold, LogFontQuality.ClearType)
+            ' Values and digits that stay in the western face whatever the language.
+            ftmenuwesternvalue = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)
+            ftmenuwesternbutton = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
+            ftboldarial = CreateFont("Arial", 20, LogFontWeight.Bold, LogFontQuality.ClearType)
         End If
 
         dsts = True
