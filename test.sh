@@ -16,12 +16,18 @@ for p in "${tests[@]}"; do
   if ! dotnet build "$p" -nologo -v:q -clp:ErrorsOnly; then status=1; failed=$((failed+1)); continue; fi
   runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
   dll=$(dirname "$p")/bin/Debug/net48/$(basename "$p" .vbproj).dll
-  xml=$(mktemp)
-  # forms need a display: the tests of 002 run under Xvfb
-  xvfb-run -a -s "-screen 0 1024x900x24" mono "$runner" "$dll" -noshadow -xml "$xml" || status=1
-  p_=$(grep -o 'passed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9); f_=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9)
-  passed=$((passed+${p_:-0})); failed=$((failed+${f_:-0}))
-  [ -n "$p_" ] || { status=1; failed=$((failed+1)); }
+  # one process for each test class (tests/<Class>.vb), so a program a failed test left running can't touch the next
+  for c in $(cd "$(dirname "$p")" && ls *Tests.vb | sed 's/\.vb$//'); do
+    xml=$(mktemp)
+    # each run has a network of its own with loopback only, so the servers the tests start (001 on port 23, the
+    # instrument's TCP server, the directory, printer and LIMS listeners) are reached on this machine alone;
+    # forms need a display: the tests run under Xvfb
+    timeout 1800 unshare -n sh -c 'ip link set lo up && exec "$0" "$@"' \
+      xvfb-run -a -s "-screen 0 1024x900x24" mono "$runner" "$dll" -noshadow -class "$(basename "$p" .vbproj).$c" -xml "$xml" || status=1
+    p_=$(grep -o 'passed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9); f_=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9)
+    passed=$((passed+${p_:-0})); failed=$((failed+${f_:-0}))
+    [ -n "$p_" ] || { status=1; failed=$((failed+1)); }
+  done
 done
 [ "$failed" -eq 0 ] || status=1
 echo "$passed passed, $failed failed"

@@ -24,7 +24,7 @@ Public Class Service
         Dim until As Date = Now.AddSeconds(20)
         ' a probe connection would stall the service (it waits for data), so look at the listening sockets instead
         While Now < until
-            If File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1).EndsWith(":0017") AndAlso f(3) = "0A") Then Return
+            If File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1) = "00000000:0017" AndAlso f(3) = "0A") Then Return
             Threading.Thread.Sleep(200)
         End While
         Throw New Exception("service did not listen on port 23")

@@ -1,0 +1,171 @@
+' Test harness: a fresh instrument storage, the program run on a UI thread of its own, and a finger that
+' presses the controls and keys its screens handle, as a user on the touch screen does.
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Instrument
+
+    Public ReadOnly DataDir As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Instrument).Assembly.Location), "..", "..", "..", "..", "data"))
+
+    ''' <summary>The other end of the instrument's serial port COM2 (a pseudo-terminal made with socat).</summary>
+    Public Const Com2 As String = "/tmp/adp600-com2"
+    Private serialline As Process
+
+    ''' <summary>
+    ''' Lays a fresh /SDMemory/ADP600 with the shipped databases (data/install.sh), seeds the registry
+    ''' (data/registry.sh) and makes COM2 in the working folder, where the program opens it (as run.sh does).
+    ''' </summary>
+    Public Sub FreshStorage()
+        If Directory.Exists("/SDMemory/ADP600") Then Directory.Delete("/SDMemory/ADP600", True)
+        RunScript("install.sh")
+        RunScript("registry.sh")
+        If serialline Is Nothing OrElse serialline.HasExited Then
+            serialline = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM2 pty,raw,echo=0,link=" & Com2) With {.UseShellExecute = False})
+            WaitUntil(Function() File.Exists("COM2") AndAlso File.Exists(Com2), 10, "COM2")
+        End If
+    End Sub
+
+    Private Sub RunScript(ByVal script As String)
+        Dim p As Process = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(DataDir, script) & """") With {.UseShellExecute = False})
+        p.WaitForExit()
+        Assert.Equal(0, p.ExitCode)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the program's own start (My.MyApplication, as ADP600.exe does) on a UI thread of its own, while
+    ''' the user's steps run here; returns when both are done. The steps get the thread's exception, if any.
+    ''' </summary>
+    Public Sub RunProgram(ByVal steps As Action, Optional ByVal timeoutSeconds As Integer = 300)
+        RunOnUi(Sub() Global.ADP600.My.MyApplication.Main(New String() {}), steps, timeoutSeconds)
+    End Sub
+
+    ''' <summary>
+    ''' Runs code of the program (a form's ShowDialog, a class's job) on a UI thread of its own while the
+    ''' user's steps run here, as RunProgram does for the whole program.
+    ''' </summary>
+    Public Sub RunOnUi(ByVal program As Action, ByVal steps As Action, Optional ByVal timeoutSeconds As Integer = 120)
+        Dim failure As Exception = Nothing
+        Dim ui As New Thread(Sub()
+                                 Try
+                                     program()
+                                 Catch ex As Exception
+                                     failure = ex
+                                 End Try
+                             End Sub)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        Try
+            steps()
+            If Not ui.Join(timeoutSeconds * 1000) Then Throw New TimeoutException("the program's code did not return")
+        Catch ex As Exception
+            Throw New Exception("open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot(), ex)
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("the program failed", failure)
+    End Sub
+
+    ''' <summary>
+    ''' A fresh storage loaded as at power-up: the power-up screen's own loading (databases, settings,
+    ''' users, methods, language), without the device links of the measurement screen.
+    ''' </summary>
+    Public Sub LoadedInstrument()
+        FreshStorage()
+        RunOnUi(Sub()
+                    lang.loadavailable(False)
+                    lang.loadlanguage("ENGLISH")
+                    Dim splash As New frmPowerUpLoading
+                    splash.ShowDialog()
+                End Sub, Sub()
+                         End Sub)
+    End Sub
+
+    ''' <summary>Saves what the screen shows, for a failed test's message.</summary>
+    Public Function Screenshot() As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), "adp600-" & Now.ToString("HHmmss") & ".png")
+        Using bm As New Drawing.Bitmap(1024, 900)
+            Using g As Drawing.Graphics = Drawing.Graphics.FromImage(bm)
+                g.CopyFromScreen(0, 0, 0, 0, bm.Size)
+            End Using
+            bm.Save(file)
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>Waits until the condition holds.</summary>
+    Public Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60, Optional ByVal what As String = "condition")
+        Dim until As Date = Now.AddSeconds(seconds)
+        While Not condition()
+            If Now > until Then Throw New TimeoutException("waited " & seconds & " s for " & what)
+            Thread.Sleep(100)
+        End While
+    End Sub
+
+    ''' <summary>The open form of this type, once it is shown.</summary>
+    Public Function WaitForForm(Of T As Form)(Optional ByVal seconds As Integer = 60) As T
+        Dim f As T = Nothing
+        WaitUntil(Function()
+                      f = OpenForms().OfType(Of T)().LastOrDefault(Function(x) x.Visible)
+                      Return f IsNot Nothing
+                  End Function, seconds, GetType(T).Name)
+        Thread.Sleep(300) ' let its Load finish drawing
+        Return f
+    End Function
+
+    Public Function OpenForms() As List(Of Form)
+        SyncLock GetType(Application)
+            Return Application.OpenForms.Cast(Of Form)().ToList()
+        End SyncLock
+    End Function
+
+    ''' <summary>Runs the action on the form's UI thread.</summary>
+    Public Sub OnUi(ByVal f As Form, ByVal action As Action)
+        f.Invoke(action)
+    End Sub
+
+    Public Function Ctl(ByVal f As Form, ByVal name As String) As Control
+        Dim c As Control = f.Controls.Find(name, True).FirstOrDefault()
+        If c Is Nothing Then Throw New ArgumentException(f.Name & " has no control " & name)
+        Return c
+    End Function
+
+    Private Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {e})
+    End Sub
+
+    ''' <summary>A touch on the named control: down, click, up.</summary>
+    Public Sub Press(ByVal f As Form, ByVal name As String)
+        Dim c As Control = Ctl(f, name)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
+        f.BeginInvoke(Sub()
+                          Raise(c, "OnMouseDown", e)
+                          Raise(c, "OnClick", EventArgs.Empty)
+                          Raise(c, "OnMouseUp", e)
+                      End Sub)
+        Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>
+    ''' A touch held on the named control for the given time. Where the hold opened a screen over it, the
+    ''' finger is lifted on that screen, so the control gets no MouseUp.
+    ''' </summary>
+    Public Sub Hold(ByVal f As Form, ByVal name As String, ByVal milliseconds As Integer)
+        Dim c As Control = Ctl(f, name)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
+        Dim before As Integer = OpenForms().Count
+        f.BeginInvoke(Sub() Raise(c, "OnMouseDown", e))
+        Thread.Sleep(milliseconds)
+        If Not f.IsDisposed AndAlso OpenForms().Count = before Then f.BeginInvoke(Sub() Raise(c, "OnMouseUp", e))
+        Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>A key pressed and released on the form (the instrument's keypad).</summary>
+    Public Sub Key(ByVal f As Form, ByVal k As Keys)
+        f.BeginInvoke(Sub()
+                          GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, New Object() {New KeyEventArgs(k)})
+                          GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, New Object() {New KeyEventArgs(k)})
+                      End Sub)
+        Thread.Sleep(300)
+    End Sub
+End Module
