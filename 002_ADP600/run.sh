@@ -31,4 +31,4 @@ for i in $(seq 50); do [ -e "$bin/COM2" ] && [ -e "$com2" ] && break; sleep 0.1;
 cd "$bin"
 export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$repo/stubs/device${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so:$repo/stubs/cepaths/libcepaths.so mono ADP600.exe "$@")
-if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 480x800x24" "${run[@]}"; fi
+if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 1024x1024x24" "${run[@]}"; fi

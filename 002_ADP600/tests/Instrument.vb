@@ -22,7 +22,8 @@ Public Module Instrument
         RunScript("install.sh")
         RunScript("registry.sh")
         If serialline Is Nothing OrElse serialline.HasExited Then
-            serialline = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM2 pty,raw,echo=0,link=" & Com2) With {.UseShellExecute = False})
+            serialline = Process.Start(New ProcessStartInfo("sh", "-c 'exec socat pty,raw,echo=0,link=COM2 pty,raw,echo=0,link=" & Com2 & " >/dev/null 2>&1'") With {.UseShellExecute = False})
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() serialline.Kill()
             WaitUntil(Function() File.Exists("COM2") AndAlso File.Exists(Com2), 10, "COM2")
         End If
     End Sub
