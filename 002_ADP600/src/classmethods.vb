@@ -627,7 +627,9 @@ Public Class classmethods
                 temp
                 quality
                 notset = 99
-                limitmin = reading : limitmax = quality ' the range a limit's parameter steps through
+                ' the range a limit's parameter steps through
+                limitmin = reading
+                limitmax = quality
             End Enum
 
         End Class

@@ -27,16 +27,22 @@ Public Class classmsgpopup
     Public Const ICON_USBCONNECT As Byte = 11
     ' The names callers give the icon (the ICON_ codes) and the key pressed (the OPT codes below)
     Public Enum msgicon As Byte
-        none = ICON_NONE : info = ICON_INFO : question = ICON_QUESTION : warning = ICON_WARNING : [error] = ICON_WARNINGRED
+        none = ICON_NONE
+        info = ICON_INFO
+        question = ICON_QUESTION
+        warning = ICON_WARNING
+        [error] = ICON_WARNINGRED
     End Enum
     Public Enum buttontypes As Byte
         YesNo = ICON_QUESTION
     End Enum
     Public Enum ipopuptype As Byte
-        typeok = ICON_INFO : typeyesno = ICON_QUESTION
+        typeok = ICON_INFO
+        typeyesno = ICON_QUESTION
     End Enum
     Public Enum msgresult As Integer
-        key1 = OPTA : key2 = OPTB
+        key1 = OPTA
+        key2 = OPTB
     End Enum
 
     '------------------------------------------------------------------------------

@@ -5,13 +5,29 @@ Public Class classscales
 
     ' The names the screens and the reading give a scale's equation code (optics.SCALEI_): the data each asks for, the layout it shows, the sum it uses
     Public Enum type As Byte
-        rotation1 = optics.SCALEI_SR : rotationconc25 = optics.SCALEI_SRM : conc = optics.SCALEI_CON : purity = optics.SCALEI_PU : percentinvsucrose = optics.SCALEI_PI : percentchange = optics.SCALEI_PC
+        rotation1 = optics.SCALEI_SR
+        rotationconc25 = optics.SCALEI_SRM
+        conc = optics.SCALEI_CON
+        purity = optics.SCALEI_PU
+        percentinvsucrose = optics.SCALEI_PI
+        percentchange = optics.SCALEI_PC
     End Enum
     Public Enum curveequations As Byte
-        exponentialyax = optics.SCALEI_PC : kubelkaMunk1 = optics.SCALEI_SR : kubelkaMunk2 = optics.SCALEI_CON : kubelkaMunk3 = optics.SCALEI_PI : linear2pointyax = optics.SCALEI_PU : cyclic2pointyax = optics.SCALEI_SRM
+        exponentialyax = optics.SCALEI_PC
+        kubelkaMunk1 = optics.SCALEI_SR
+        kubelkaMunk2 = optics.SCALEI_CON
+        kubelkaMunk3 = optics.SCALEI_PI
+        linear2pointyax = optics.SCALEI_PU
+        cyclic2pointyax = optics.SCALEI_SRM
     End Enum
     Public Enum equationtypes As Byte
-        rawrotation = optics.SCALEI_Z : rawdensity = optics.SCALEI_SR : rawpower = optics.SCALEI_SRM : rawconcentration = optics.SCALEI_CON : rawpurity = optics.SCALEI_PU : rawconc_interferents = optics.SCALEI_PI : rawpurity_ils = optics.SCALEI_PC
+        rawrotation = optics.SCALEI_Z
+        rawdensity = optics.SCALEI_SR
+        rawpower = optics.SCALEI_SRM
+        rawconcentration = optics.SCALEI_CON
+        rawpurity = optics.SCALEI_PU
+        rawconc_interferents = optics.SCALEI_PI
+        rawpurity_ils = optics.SCALEI_PC
     End Enum
 
 

@@ -12,17 +12,57 @@ Public Class classsyslog
         LOGENTRY_SECURITY = 6
         LOGENTRY_FILESAVED = 7
         ' The names the callers log under, each one of the entry types above
-        calibration = LOGENTRY_CALIB : normal = LOGENTRY_CALIB : data = LOGENTRY_CALIB
-        ReadingConfiguration = LOGENTRY_CONFIG : mild = LOGENTRY_CONFIG : alterredmethod = LOGENTRY_CONFIG : methodaddedchangeordeleted = LOGENTRY_CONFIG : scales = LOGENTRY_CONFIG
-        component = LOGENTRY_CONFIG : alteration = LOGENTRY_CONFIG : sys_ui = LOGENTRY_CONFIG : general = LOGENTRY_CONFIG : setup = LOGENTRY_CONFIG : notice = LOGENTRY_CONFIG
-        ADP600_4_6 = LOGENTRY_CONFIG : ADP600_4_10 = LOGENTRY_CONFIG : volatilememory = LOGENTRY_CONFIG : RestoreMemory = LOGENTRY_CONFIG
-        [error] = LOGENTRY_ERROR : fault = LOGENTRY_ERROR : interaction = LOGENTRY_ERROR
-        PROGRAMPOWERUP = LOGENTRY_POWER : SYSTEM = LOGENTRY_POWER
-        info = LOGENTRY_INFO : information = LOGENTRY_INFO : Alert = LOGENTRY_INFO : Debug = LOGENTRY_INFO : empty = LOGENTRY_INFO : resultdeleted = LOGENTRY_INFO : servicemaint = LOGENTRY_INFO
-        user = LOGENTRY_SECURITY : users = LOGENTRY_SECURITY : user_pinchanged = LOGENTRY_SECURITY : userjoinsorleaves = LOGENTRY_SECURITY : menu = LOGENTRY_SECURITY
-        operation = LOGENTRY_SECURITY : RecordChanged = LOGENTRY_SECURITY : SettingsChanged = LOGENTRY_SECURITY : warning = LOGENTRY_SECURITY
-        pdffile = LOGENTRY_FILESAVED : pdf = LOGENTRY_FILESAVED : FileCreated = LOGENTRY_FILESAVED : haschecksumoffile_exported_sent = LOGENTRY_FILESAVED : application = LOGENTRY_FILESAVED : print = LOGENTRY_FILESAVED
-        log = LOGENTRY_FILESAVED : resultprinted = LOGENTRY_FILESAVED : AUTOEXPORT = LOGENTRY_FILESAVED : EXPORT = LOGENTRY_FILESAVED : RESULTSEXPORTED = LOGENTRY_FILESAVED : m = LOGENTRY_FILESAVED
+        calibration = LOGENTRY_CALIB
+        normal = LOGENTRY_CALIB
+        data = LOGENTRY_CALIB
+        ReadingConfiguration = LOGENTRY_CONFIG
+        mild = LOGENTRY_CONFIG
+        alterredmethod = LOGENTRY_CONFIG
+        methodaddedchangeordeleted = LOGENTRY_CONFIG
+        scales = LOGENTRY_CONFIG
+        component = LOGENTRY_CONFIG
+        alteration = LOGENTRY_CONFIG
+        sys_ui = LOGENTRY_CONFIG
+        general = LOGENTRY_CONFIG
+        setup = LOGENTRY_CONFIG
+        notice = LOGENTRY_CONFIG
+        ADP600_4_6 = LOGENTRY_CONFIG
+        ADP600_4_10 = LOGENTRY_CONFIG
+        volatilememory = LOGENTRY_CONFIG
+        RestoreMemory = LOGENTRY_CONFIG
+        [error] = LOGENTRY_ERROR
+        fault = LOGENTRY_ERROR
+        interaction = LOGENTRY_ERROR
+        PROGRAMPOWERUP = LOGENTRY_POWER
+        SYSTEM = LOGENTRY_POWER
+        info = LOGENTRY_INFO
+        information = LOGENTRY_INFO
+        Alert = LOGENTRY_INFO
+        Debug = LOGENTRY_INFO
+        empty = LOGENTRY_INFO
+        resultdeleted = LOGENTRY_INFO
+        servicemaint = LOGENTRY_INFO
+        user = LOGENTRY_SECURITY
+        users = LOGENTRY_SECURITY
+        user_pinchanged = LOGENTRY_SECURITY
+        userjoinsorleaves = LOGENTRY_SECURITY
+        menu = LOGENTRY_SECURITY
+        operation = LOGENTRY_SECURITY
+        RecordChanged = LOGENTRY_SECURITY
+        SettingsChanged = LOGENTRY_SECURITY
+        warning = LOGENTRY_SECURITY
+        pdffile = LOGENTRY_FILESAVED
+        pdf = LOGENTRY_FILESAVED
+        FileCreated = LOGENTRY_FILESAVED
+        haschecksumoffile_exported_sent = LOGENTRY_FILESAVED
+        application = LOGENTRY_FILESAVED
+        print = LOGENTRY_FILESAVED
+        log = LOGENTRY_FILESAVED
+        resultprinted = LOGENTRY_FILESAVED
+        AUTOEXPORT = LOGENTRY_FILESAVED
+        EXPORT = LOGENTRY_FILESAVED
+        RESULTSEXPORTED = LOGENTRY_FILESAVED
+        m = LOGENTRY_FILESAVED
     End Enum
     ''' <summary>
     ''' MAXEVENTS is the hard cap enforced on insert. LIMITEVENTS and WARNEVENTS only drive the

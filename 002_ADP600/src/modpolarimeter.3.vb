@@ -20,7 +20,8 @@ Partial Public Module modpolarimeter
             passed = 7
             failed = 8
             ' The names the callers compare with: the test runs up to testingaseyecentring, its outcome stands from results on
-            testingaseyecentring = timedout : results = passed
+            testingaseyecentring = timedout
+            results = passed
         End Enum
 
 
