@@ -22,7 +22,7 @@ for p in "${tests[@]}"; do
     # each run has a network of its own with loopback only, so the servers the tests start (001 on port 23, the
     # instrument's TCP server, the directory, printer and LIMS listeners) are reached on this machine alone;
     # forms need a display: the tests run under Xvfb
-    timeout 1800 unshare -n sh -c 'ip link set lo up && exec "$0" "$@"' \
+    timeout 900 unshare -n sh -c 'ip link set lo up && exec "$0" "$@"' \
       xvfb-run -a -s "-screen 0 1024x900x24" mono "$runner" "$dll" -noshadow -class "$(basename "$p" .vbproj).$c" -xml "$xml" || status=1
     p_=$(grep -o 'passed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9); f_=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9)
     passed=$((passed+${p_:-0})); failed=$((failed+${f_:-0}))

@@ -21,7 +21,7 @@ Public Class Service
         psi.WorkingDirectory = Home
         psi.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(Home, "eventlog")
         proc = Process.Start(psi)
-        Dim until As Date = Now.AddSeconds(20)
+        Dim until As Date = Now.AddSeconds(60)
         ' a probe connection would stall the service (it waits for data), so look at the listening sockets instead
         While Now < until
             If File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1) = "00000000:0017" AndAlso f(3) = "0A") Then Return
