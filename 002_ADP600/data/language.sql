@@ -556,7 +556,7 @@ INSERT INTO DIALOG (number, T044) VALUES
  (256, ''),
  (257, 'Replace the lamp now? '),
  (258, ''),
- (259, 'The screen is disabled for cleaning. '),
+ (259, 'The screen is disabled for cleaning.' || char(13) || char(10)),
  (260, '{0} seconds remaining.'),
  (261, 'Changing filter...'),
  (262, 'Stabilising...'),

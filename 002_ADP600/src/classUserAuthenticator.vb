@@ -62,7 +62,6 @@ Public Class classUserAuthenticator
     End Sub
 
     Public Sub waittoauthenticate()
-        userauthenticator.result = enumUserAuthenticateResult.unknown
         While userauthenticator.result = enumUserAuthenticateResult.unknown
             Threading.Thread.Sleep(100)
         End While

@@ -219,8 +219,7 @@ Public Class classconfig
     End Function
 
     Friend Shared Function scheduledue(ByVal last As Date, ByVal scheduled As Integer) As Boolean
-        If scheduled <= 0 Then Return False
-        Return Now >= nextdue(last, scheduled)
+        Return globals.scheduledexportrequired(CByte(scheduled), last)
     End Function
 
 #End Region

@@ -12,7 +12,7 @@ Public Class classUSBDisk
 
         folders = rootdir.GetDirectories
         For Each folder As DirectoryInfo In folders
-            If folder.FullName Like "\USBDisk*" Or folder.FullName Like "\USBStick*" Then
+            If "\" & folder.Name Like "\USBDisk*" Or "\" & folder.Name Like "\USBStick*" Then
                 count += 1
             End If
         Next
@@ -32,7 +32,7 @@ Public Class classUSBDisk
 
         folders = rootdir.GetDirectories
         For Each folder As DirectoryInfo In folders
-            If folder.FullName Like "\USBDisk*" Or folder.FullName Like "\USBStick*" Then
+            If "\" & folder.Name Like "\USBDisk*" Or "\" & folder.Name Like "\USBStick*" Then
                 count += 1
                 name = folder.FullName
             End If
@@ -544,7 +544,7 @@ Public Class classUSBDisk
 
         Try
             Dim diSourceSubDirs As DirectoryInfo() = diSource.GetDirectories
-            Dim dirToCreate As String = diSource.FullName.Replace(sourcebasefolder + "\", "\SDMemory\ADP600\User\")
+            Dim dirToCreate As String = diSource.FullName.Replace(sourcebasefolder + Path.DirectorySeparatorChar, "\SDMemory\ADP600\User\")
 
             If Not Directory.Exists(dirToCreate) Then
                 Directory.CreateDirectory(dirToCreate)
@@ -555,7 +555,7 @@ Public Class classUSBDisk
             Next
 
             For Each fi As FileInfo In diSource.GetFiles
-                File.Copy(fi.FullName, fi.FullName.Replace(sourcebasefolder + "\", "\SDMemory\ADP600\User\"), True)
+                File.Copy(fi.FullName, fi.FullName.Replace(sourcebasefolder + Path.DirectorySeparatorChar, "\SDMemory\ADP600\User\"), True)
             Next
 
         Catch ex As Exception

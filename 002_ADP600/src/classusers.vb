@@ -589,9 +589,10 @@ Public Class classusers
             If users.member(item).usertype = users.usertype(userindex).name Then found = True
         Next
         If Not found Then
+            Dim diskrefi As Long = users.usertype(userindex).i
             users.usertype.Remove(users.usertype(userindex))
             SQL.DB_Open(True, SQL.dbCONFIG, SQL.dbCONFIGpass)
-            SQL.Remove_From_Table("usertypes", "i", userindex.ToString)
+            SQL.Remove_From_Table("usertypes", "i", diskrefi.ToString)
             SQL.DB_Open(False)
             Return True
         Else

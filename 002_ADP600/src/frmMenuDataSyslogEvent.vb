@@ -284,7 +284,7 @@ Public Class frmMenuDataSyslogEvent
                     If answer = 1 Then
                         ' The header is built here as "[name,date HH:mm:ss]", and Paint splits on
                         ' its first "]". Changing this layout breaks the display.
-                        eventcomment = "[" + users.member(users.loggedin).name + "," + Now.ToString(config.datetime.dateformatstring(0) & " HH:mm:ss") + "]" + SQL.FormatString(alphain.text)
+                        eventcomment = "[" + users.member(users.loggedin).name + "," + Now.ToString(config.datetime.dateformatstring(0) & " HH:mm:ss") + "]" + alphain.text
                         If Not syslog.addcomment(Me.eventi, Me.eventcomment, False) Then
                             msgpopup.showdialog(lang.names(196), "An error occured saving the comment.", "", 7, False, False, False, False, False, True)
                             ' Clearing the comment after a failed save keeps the button usable and

@@ -144,7 +144,7 @@ Public Class frmMenuHelpUserguide
     End Sub
 
     Private Sub drawPage(ByRef g As Graphics, ByVal showinstructions As Boolean)
-        Dim typefnm As String = userguidepath & "\Bitmaps\" & filenametemplate & (pageno + 1).ToString("00") & ".PNG"
+        Dim typefnm As String = userguidepath & "\Bitmaps\" & filenametemplate & (pageno + 1).ToString("00") & ".png"
         Dim success As Boolean = True
 
         Dim pagebitmap As Bitmap

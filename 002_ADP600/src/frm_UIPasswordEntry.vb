@@ -424,6 +424,7 @@ Partial Public Class frm_UIPasswordEntry
         Label1.BackColor = mainbackcolour
 
         [override] = 0
+        enteredpin = ""
         buttondown = False
         keydownvalue = -1
         loggedinrfid = False

@@ -490,7 +490,6 @@ Partial Friend Module globals
         picprogress.Image = bm
         picprogress.Refresh()
         g.Dispose()
-        bm.Dispose()
     End Sub
 
     ''' <summary>

@@ -879,7 +879,8 @@ Module optics
     ''' </summary>
     Public Sub checklimits(ByRef newreading As classresult.classreading, ByRef method As classmethods.classmethod)
         ' For each result that could have a limit, check for high/low
-        Dim i, j, numberformat As Byte
+        Dim i As Integer
+        Dim j, numberformat As Byte
         Dim fieldvalue As Single
         newreading.limlo = 0
         newreading.limhi = 0

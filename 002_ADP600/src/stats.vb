@@ -170,7 +170,7 @@ Module stats
             ' Zero means the row is missing or the query failed. The current in-memory value is
             ' then stored as the first row.
             If result = 0 Then
-                SQL.Add_To_Table("usage", "parameter,value", "'lampmins'," & lampmins.ToString)
+                Add_To_Table(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "usage", "parameter,value", "'lampmins'," & lampmins.ToString)
             Else
                 ' Convert.ToInt64 throws if the stored text is not a whole number.
                 lampmins = Convert.ToInt64(value)
@@ -178,21 +178,21 @@ Module stats
 
             result = Get_Text_Generic(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "value", "usage", "parameter='tecmins'", value)
             If result = 0 Then
-                SQL.Add_To_Table("usage", "parameter,value", "'tecmins'," & tecmins.ToString)
+                Add_To_Table(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "usage", "parameter,value", "'tecmins'," & tecmins.ToString)
             Else
                 tecmins = Convert.ToInt64(value)
             End If
 
             result = Get_Text_Generic(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "value", "usage", "parameter='displaymins'", value)
             If result = 0 Then
-                SQL.Add_To_Table("usage", "parameter,value", "'displaymins'," & displaymins.ToString)
+                Add_To_Table(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "usage", "parameter,value", "'displaymins'," & displaymins.ToString)
             Else
                 displaymins = Convert.ToInt64(value)
             End If
 
             result = Get_Text_Generic(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "value", "usage", "parameter='psumins'", value)
             If result = 0 Then
-                SQL.Add_To_Table("usage", "parameter,value", "'psumins'," & psumins.ToString)
+                Add_To_Table(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "usage", "parameter,value", "'psumins'," & psumins.ToString)
             Else
                 psumins = Convert.ToInt64(value)
             End If
@@ -200,7 +200,7 @@ Module stats
             result = Get_Text_Generic(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "value", "usage", "parameter='lampchangedetails'", value)
             If result = 0 Then
                 ' This value is text, so it is quoted here, unlike the numeric counters.
-                SQL.Add_To_Table("usage", "parameter,value", "'lampchangedetails','" & lampchangedetails & "'")
+                Add_To_Table(stats_SQL_Connection, stats_SQL_Command, "\SDMemory\ADP600\Databases\STATS.SDF", STATSDBPASSWORD, "usage", "parameter,value", "'lampchangedetails','" & lampchangedetails & "'")
             Else
                 lampchangedetails = value
             End If

@@ -88,13 +88,14 @@ Namespace System.Data.SqlServerCe
             If st.kind = "ALTERCOLUMN" Then
                 cesql.altercolumn(Connection.inner, st)
                 Connection.schemachanged()
-                Return 0
+                Return -1
             End If
             Using c As SqliteCommand = command(st)
                 Dim result As Integer = c.ExecuteNonQuery()
                 If st.kind = "CREATE" OrElse st.kind = "ALTER" OrElse st.kind = "DROP" Then
+                    ' as SQL CE, -1 for a statement that changes no rows (the callers take it as success)
                     Connection.schemachanged()
-                    Return 0
+                    Return -1
                 End If
                 Return result
             End Using

@@ -2,7 +2,8 @@
  * Stands in for the Windows CE file system's path form where Mono's MONO_IOMAP does not reach: System.Drawing
  * (libgdiplus) opens image files with the C library's fopen, so a bitmap loaded from or saved to
  * "\SDMemory\ADP600\..." would name a file with backslashes in the working folder. Loaded with LD_PRELOAD, this
- * turns such a rooted backslashed path into "/SDMemory/ADP600/..." before fopen; every other call is unchanged.
+ * turns such a rooted backslashed path into "/SDMemory/ADP600/..." before fopen, as it does a rooted path that mixes
+ * both forms (a folder name from Mono joined with the program's "\Bitmaps\page01.png"); every other call is unchanged.
  * Build: gcc -shared -fPIC -O2 -o stubs/cepaths/libcepaths.so stubs/cepaths/cepaths.c -ldl
  */
 #define _GNU_SOURCE
@@ -14,7 +15,7 @@ static const char *unix_path(const char *path, char *buf, size_t size)
 {
 	size_t i;
 
-	if (!path || path[0] != '\\' || strlen(path) >= size)
+	if (!path || (path[0] != '\\' && !(path[0] == '/' && strchr(path, '\\'))) || strlen(path) >= size)
 		return path;
 	for (i = 0; path[i]; i++)
 		buf[i] = path[i] == '\\' ? '/' : path[i];
