@@ -582,7 +582,7 @@ Public Class frmMenuMaintenance
         updatesoftware = True
 
         'check if usb disk connected & available with an update
-        If usbdisk.singleusbdiskname(usbdiskpath) AndAlso System.IO.File.Exists(usbdiskpath & "\Update\_description.dat") Then
+        If usbdisk.singleusbdiskname(usbdiskpath) Then
             Dim myfile As New System.IO.StreamReader(usbdiskpath & "\Update\_description.dat")
             fileaddress = myfile.ReadToEnd
             dialogstring = lang.dialogsnext(239, 1) & vbCr & vbCr & fileaddress.Split(vbCr)(0)
@@ -616,7 +616,7 @@ Public Class frmMenuMaintenance
                 updatesoftware = False
             End If
         Else
-            'no usb storage detected, or no update description on it
+            'no usb storage detected
             updatesoftware = False
         End If
     End Function
