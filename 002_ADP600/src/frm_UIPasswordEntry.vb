@@ -425,6 +425,7 @@ Partial Public Class frm_UIPasswordEntry
 
         [override] = 0
         enteredpin = ""
+        result = enumpasswordentryresult.QUIT
         buttondown = False
         keydownvalue = -1
         loggedinrfid = False

@@ -1,0 +1,414 @@
+' Login, rights and users (A01-A03, U05-U08): Setup > Users and its settings, the login dialogs and the main menu.
+Imports System.Reflection
+Imports System.Threading
+
+Public Class UsersTests
+    Implements IDisposable
+
+    ''' <summary>Nobody stays logged in for the tests that follow in this process.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        users.logoutuser()
+    End Sub
+
+    <Fact>
+    Public Sub NewUserLogsInWithItsPinItsNameCannotBeTakenTwiceAndItIsDeleted()
+        FreshUsers()
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.med)
+                    users.loginuser(classusers.special.maintenance)
+                    Call New frmMenuSetup().listUsers()
+                End Sub,
+                Sub()
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picOptA")
+                    EnterText("alice1")
+                    EnterText("Alice Smith")
+                    EnterPin("2468")
+                    EnterPin("2468")
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList2") ' user type: operator
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersUser)(), "picQuit")
+                    ' a second user of the same name is refused
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picOptA")
+                    EnterText("alice1")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picQuit")
+                End Sub)
+        users.logoutuser()
+        users.loadfromdatabase()
+        Assert.Equal(6, users.member.Count)
+        Dim alice As classusers.classmember = users.member(users.findname("alice1"))
+        Assert.Equal("2468", alice.pin)
+        Assert.Equal("operator", alice.usertype)
+
+        Dim ok As Boolean
+        RunOnUi(Sub() ok = users.login("Login"),
+                Sub()
+                    EnterText("alice1")
+                    EnterPin("2468")
+                End Sub)
+        Assert.True(ok)
+        Assert.Equal("alice1", users.loggedinuser().name)
+
+        ' and deleted again: Setup > Users > alice1 > Delete
+        RunOnUi(Sub()
+                    users.loginuser(classusers.special.maintenance)
+                    Call New frmMenuSetup().listUsers()
+                End Sub,
+                Sub()
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picList3")
+                    Touch(WaitForForm(Of frmMenuSetupUsersUser)(), "picMenu4")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picQuit")
+                End Sub)
+        users.loadfromdatabase()
+        Assert.Equal(-1, users.findname("alice1"))
+        Assert.Equal(5, users.member.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPinIsRefusedAndCountedUntilLockoutAndUnlockingLetsTheUserInAgain()
+        FreshUsers()
+        Dim results As New List(Of Boolean)
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.high)
+                    users.userlockout = 3
+                    For attempt As Integer = 1 To 4
+                        results.Add(users.login("Login"))
+                    Next
+                End Sub,
+                Sub()
+                    For attempt As Integer = 1 To 4
+                        EnterText("operator")
+                        EnterPin(If(attempt < 4, "9999", "0123")) ' the last one is right, but too late
+                        PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                        Assert.Equal(Math.Min(attempt, 3), CInt(users.member(4).failedlogin))
+                    Next
+                End Sub)
+        Assert.Equal(New Boolean() {False, False, False, False}, results.ToArray())
+        Assert.Equal(0, CInt(users.loggedin))
+        Assert.Equal(1L, syslog.count("text='User operator failed to login. (Attempt 2)'"))
+        Assert.Equal(1L, syslog.count("text='User operator locked out.'"))
+        users.loadfromdatabase()
+        Assert.Equal(0, CInt(users.member(4).active))
+        Assert.NotEqual("", users.member(4).lockedoutinfo)
+
+        ' Setup > Users > operator > Advanced: active again
+        RunOnUi(Sub()
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenuSetupUsersUser With {.userindex = 4}
+                    f.ShowDialog()
+                    users.logoutuser()
+                End Sub,
+                Sub()
+                    Touch(WaitForForm(Of frmMenuSetupUsersUser)(), "picMenu3")
+                    Touch(WaitForForm(Of frmMenuSetupUsersUserAdvanced)(), "picMenu1")
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList1")
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersUserAdvanced)(), "picQuit")
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersUser)(), "picQuit")
+                End Sub)
+        Dim ok As Boolean
+        RunOnUi(Sub() ok = users.login("Login"),
+                Sub()
+                    EnterText("operator")
+                    EnterPin("0123")
+                End Sub)
+        Assert.True(ok)
+        Assert.Equal("operator", users.loggedinuser().name)
+    End Sub
+
+    <Fact>
+    Public Sub PinRulesRefuseADuplicateAMismatchAndAPasswordThatIsNotComplex()
+        FreshUsers()
+        ' protection low, PIN only: Setup > Users > operator > Change PIN
+        RunOnUi(Sub()
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenuSetupUsersUser With {.userindex = 4}
+                    f.ShowDialog()
+                    users.logoutuser()
+                End Sub,
+                Sub()
+                    Touch(WaitForForm(Of frmMenuSetupUsersUser)(), "picMenu2")
+                    EnterPin("355") ' the calibrator's
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    EnterPin("777")
+                    EnterPin("778") ' confirmation differs
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    EnterPin("777")
+                    EnterPin("777")
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersUser)(), "picQuit")
+                End Sub)
+        users.loadfromdatabase()
+        Assert.Equal("777", users.member(4).pin)
+        Assert.Equal("355", users.member(3).pin)
+
+        ' protection cfr: no user has a password yet, so the login asks for one, which must be complex
+        Dim ok As Boolean
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.cfr)
+                    ok = users.login("Login")
+                End Sub,
+                Sub()
+                    EnterText("administrator")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' no password set yet
+                    EnterText("abcdefgh")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picQuit") ' not complex
+                    EnterText("Abcd12#x")
+                    EnterText("Abcd12#x")
+                End Sub)
+        Assert.True(ok)
+        Assert.Equal("administrator", users.loggedinuser().name)
+        Assert.Equal(1L, syslog.count("username='administrator' AND text='User logged in.'")) ' the CFR audit
+        users.loadfromdatabase()
+        Assert.Equal("Abcd12#x", users.member(2).pin)
+    End Sub
+
+    <Fact>
+    Public Sub ProtectionLevelChangeResetsTheUsersAndTheCustomSettingsApply()
+        FreshUsers()
+        RunOnUi(Sub()
+                    users.add(New classusers.classmember With {.name = "bob12", .actualname = "Bob Jones", .usertype = "operator", .pin = "456"})
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenuSetupUsersSettings
+                    f.ShowDialog()
+                End Sub,
+                Sub()
+                    Touch(WaitForForm(Of frmMenuSetupUsersSettings)(), "picMenu0") ' protection level
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList3") ' high
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' users are reset
+                    Dim custom As frmMenuSetupUsersSettingsCustom = WaitForForm(Of frmMenuSetupUsersSettingsCustom)()
+                    Touch(custom, "picMenu1") ' PIN length
+                    EnterNumber("6")
+                    Touch(custom, "picMenu3") ' change each ... days
+                    EnterNumber("30")
+                    Touch(custom, "picQuit")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' users are reset again
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersSettings)(), "picQuit")
+                End Sub)
+        users.loadfromdatabase()
+        Assert.Equal(classusers.protectionlevels.high, users.protectionlevel)
+        Assert.Equal(classusers.selectiontypes.userpin, users.selectiontype)
+        Assert.Equal(6, CInt(users.pinlength))
+        Assert.Equal(30, users.maxage)
+        Assert.Equal(5, CInt(users.userlockout))
+        Assert.Equal(New String() {"unknown user", "engineer", "administrator", "calibrator", "operator"}, users.member.Select(Function(m) m.name).ToArray())
+        Assert.Equal("000123", users.member(4).pin)
+    End Sub
+
+    <Fact>
+    Public Sub UserTypeIsAddedWithItsRightsAndApprovalAndDeleted()
+        FreshUsers()
+        Dim added As classusers.classusertype = Nothing
+        RunOnUi(Sub()
+                    ' an earlier type was deleted, so the list's places no longer match the types' rows
+                    users.addtype(New classusers.classusertype With {.name = "temp1"})
+                    users.addtype(New classusers.classusertype With {.name = "temp2"})
+                    users.removetype(5)
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenuSetupUsersSettings
+                    f.ShowDialog()
+                End Sub,
+                Sub()
+                    Dim settings As frmMenuSetupUsersSettings = WaitForForm(Of frmMenuSetupUsersSettings)()
+                    Touch(settings, "picMenu1") ' user types
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picOptA")
+                    EnterText("qcstaff")
+                    Dim rights As frmMenuSetupUsersRights = WaitForForm(Of frmMenuSetupUsersRights)()
+                    Touch(rights, "picMenu5") ' data
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList1")
+                    Touch(rights, "picMenu6") ' setup
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList1")
+                    PressAndClose(rights, "picQuit")
+                    Touch(WaitForForm(Of frmMenuSetupUsersSettingsUsertypes)(), "picMenu2") ' approval level
+                    PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList1") ' reviewer
+                    PressAndClose(WaitForForm(Of frmMenuSetupUsersSettingsUsertypes)(), "picQuit")
+                    added = users.usertype.Last()
+                    Assert.Equal("qcstaff", added.name)
+                    Assert.Equal(classusers.enumrights.DATA Or classusers.enumrights.SETUP, added.rights)
+                    Assert.Equal(classusers.enumapprovals.REVIEWER, added.approval)
+                    ' the new type, fifth in the list, is deleted again
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picList4")
+                    Touch(WaitForForm(Of frmMenuSetupUsersSettingsUsertypes)(), "picMenu3")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picQuit")
+                    PressAndClose(settings, "picQuit")
+                End Sub)
+        users.loadfromdatabase()
+        Assert.Equal(New String() {"administrator", "calibrator", "operator", "temp2"}, users.usertype.Skip(2).Select(Function(t) t.name).ToArray())
+        Assert.Equal(classusers.enumrights.READ Or classusers.enumrights.CHANGEMETHOD Or classusers.enumrights.ZERO, users.usertype(4).rights)
+    End Sub
+
+    <Fact>
+    Public Sub HiddenServiceMenuOpensOnTheKeyedAndTheHeldCode()
+        FreshUsers()
+        Dim opened As Integer = 0
+        RunOnUi(Sub()
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenu
+                    f.ShowDialog()
+                End Sub,
+                Sub()
+                    Dim menu As frmMenu = WaitForForm(Of frmMenu)()
+                    For Each k As Keys In New Keys() {Keys.D9, Keys.D1, Keys.D2, Keys.D9}
+                        Key(menu, k)
+                    Next
+                    PressAndClose(WaitForForm(Of frmMenuService)(10), "picQuit")
+                    For Each item As Integer In New Integer() {2, 5, 1, 4}
+                        HoldItem(menu, "picMenu" & (item - 1), 2500)
+                    Next
+                    PressAndClose(WaitForForm(Of frmMenuService)(10), "picQuit")
+                    PressAndClose(menu, "picQuit")
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BadgePairedInSetupLogsItsUserInWhoCannotOpenSetup()
+        Const badge As String = "0A1B2C3D4E"
+        Dim tagfile As String = Path.Combine(Path.GetTempPath(), "adp600-rfid-tag")
+        File.WriteAllText(tagfile, "")
+        Environment.SetEnvironmentVariable("ADP600_RFID_TAG", tagfile)
+        Try
+            FreshUsers()
+            ' protection low (PIN only); the administrator's PIN is changed, so Menu asks for a login
+            RunOnUi(Sub() users.changepin(classusers.special.maintenance),
+                    Sub()
+                        EnterPin("246")
+                        EnterPin("246")
+                    End Sub)
+            RunProgram(Sub()
+                           Press(WaitForForm(Of frmMenuSetupWizardLang)(120), "picLang0")
+                           PressAndClose(WaitForForm(Of frmMenuSetupWizard)(), "picQuit")
+                           Dim main As frmMeasurementDisplay = WaitForForm(Of frmMeasurementDisplay)()
+                           ' the administrator pairs the operator's badge: Menu > Setup > Users > operator > Advanced > Pair
+                           Press(main, "picButMenu")
+                           EnterPin("246")
+                           Touch(WaitForForm(Of frmMenu)(), "picMenu2")
+                           Touch(WaitForForm(Of frmMenuSetup)(), "picMenu2")
+                           PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picList2")
+                           Touch(WaitForForm(Of frmMenuSetupUsersUser)(), "picMenu3")
+                           Touch(WaitForForm(Of frmMenuSetupUsersUserAdvanced)(), "picMenu2")
+                           WaitForForm(Of frmMenuSetupUsersUserPairRFID)()
+                           File.WriteAllText(tagfile, badge)
+                           PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picQuit") ' paired
+                           File.WriteAllText(tagfile, "") ' the badge is taken away
+                           PressAndClose(WaitForForm(Of frmMenuSetupUsersUserAdvanced)(), "picQuit")
+                           PressAndClose(WaitForForm(Of frmMenuSetupUsersUser)(), "picQuit")
+                           PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picQuit")
+                           PressAndClose(WaitForForm(Of frmMenuSetup)(), "picQuit")
+                           PressAndClose(WaitForForm(Of frmMenu)(), "picQuit")
+                           Assert.Equal(badge, users.member(4).tagid)
+                           ' the administrator stays logged in (keep logged in) until the header is touched
+                           Assert.Equal("administrator", users.loggedinuser().name)
+                           Touch(main, "picHeader")
+                           WaitUntil(Function() users.loggedin = 0, 10, "the logout")
+
+                           ' the operator presents the badge at the login: logged in without a PIN
+                           Press(main, "picButMenu")
+                           WaitForForm(Of frm_UIPasswordEntry)()
+                           File.WriteAllText(tagfile, badge)
+                           Dim menu As frmMenu = WaitForForm(Of frmMenu)()
+                           Assert.Equal("operator", users.loggedinuser().name)
+                           ' without the setup right the Setup item does not open
+                           Touch(menu, "picMenu2")
+                           Thread.Sleep(1500)
+                           Assert.DoesNotContain(OpenForms(), Function(f) TypeOf f Is frmMenuSetup AndAlso f.Visible)
+                           PressAndClose(menu, "picQuit")
+                           Hold(main, "picButMenu", 2500)
+                           Press(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                       End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("ADP600_RFID_TAG", Nothing)
+        End Try
+    End Sub
+
+    ' ---- helpers: the user's hand on the login and entry dialogs
+
+    ''' <summary>A loaded instrument with nobody logged in, as at power-up (earlier tests of this process may have left a login).</summary>
+    Private Sub FreshUsers()
+        LoadedInstrument()
+        users.logoutuser()
+    End Sub
+
+    ''' <summary>Sets the protection level as Users > Settings does once its reset is confirmed.</summary>
+    Private Sub ProtectionLevel(ByVal level As classusers.protectionlevels)
+        users.protectionlevel = level
+        users.setpresetprotectionlevel()
+        users.initialisemembers()
+        users.savesettingtodatabase()
+    End Sub
+
+    ''' <summary>Types on the text entry dialog's keyboard and presses Select.</summary>
+    Private Sub EnterText(ByVal text As String)
+        Dim f As frm_UIAlphaEntry = WaitForForm(Of frm_UIAlphaEntry)()
+        Dim box As Control = Ctl(f, "txtValue")
+        f.Invoke(Sub()
+                     For Each ch As Char In text
+                         ' the form previews the key (a first key clears the text offered), then the box takes the character
+                         GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, New Object() {New KeyEventArgs(CType(AscW(Char.ToUpper(ch)), Keys))})
+                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, New Object() {New KeyPressEventArgs(ch)})
+                     Next
+                 End Sub)
+        PressAndClose(f, "picSelect")
+    End Sub
+
+    ''' <summary>Keys the digits on the PIN pad and presses Select.</summary>
+    Private Sub EnterPin(ByVal pin As String)
+        Dim f As frm_UIPasswordEntry = WaitForForm(Of frm_UIPasswordEntry)()
+        For Each ch As Char In pin
+            Key(f, Keys.D0 + (AscW(ch) - AscW("0"c)))
+        Next
+        PressAndClose(f, "picSelect")
+    End Sub
+
+    ''' <summary>Keys the number on the on-screen number pad and presses Select.</summary>
+    Private Sub EnterNumber(ByVal number As String)
+        Dim f As frm_UINumericEntry = WaitForForm(Of frm_UINumericEntry)()
+        For Each ch As Char In number
+            Touch(f, f.Controls.Cast(Of Control)().First(Function(c) c.Name.StartsWith("picNum") AndAlso CStr(c.Tag) = ch).Name)
+        Next
+        PressAndClose(f, "picSelect")
+    End Sub
+
+    ''' <summary>Presses the control and waits until its dialog has closed.</summary>
+    Private Sub PressAndClose(ByVal f As Form, ByVal name As String)
+        Dim closed As New ManualResetEvent(False)
+        Dim handler As FormClosedEventHandler = Sub(s, e) closed.Set()
+        AddHandler f.FormClosed, handler
+        Touch(f, name)
+        Dim done As Boolean = closed.WaitOne(10000)
+        RemoveHandler f.FormClosed, handler
+        If Not done Then Throw New TimeoutException(f.Name & " did not close on " & name)
+    End Sub
+
+    ''' <summary>The form's control of that name; the menu screens make their picture boxes in code without a Name.</summary>
+    Private Function Find(ByVal f As Form, ByVal name As String) As Control
+        Dim c As Control = f.Controls.Find(name, True).FirstOrDefault()
+        If c Is Nothing Then c = CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(f, Nothing), Control)
+        Return c
+    End Function
+
+    Private Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {e})
+    End Sub
+
+    ''' <summary>A touch (down, click, up) on the form's control of that name, as the harness's Press.</summary>
+    Private Sub Touch(ByVal f As Form, ByVal name As String)
+        Dim c As Control = Find(f, name)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
+        f.BeginInvoke(Sub()
+                          Raise(c, "OnMouseDown", e)
+                          Raise(c, "OnClick", EventArgs.Empty)
+                          Raise(c, "OnMouseUp", e)
+                      End Sub)
+        Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>A touch held on the menu item, as the harness's Hold.</summary>
+    Private Sub HoldItem(ByVal f As Form, ByVal name As String, ByVal milliseconds As Integer)
+        Dim c As Control = Find(f, name)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
+        Dim before As Integer = OpenForms().Count
+        f.BeginInvoke(Sub() Raise(c, "OnMouseDown", e))
+        Thread.Sleep(milliseconds)
+        If OpenForms().Count = before Then f.BeginInvoke(Sub() Raise(c, "OnMouseUp", e))
+        Thread.Sleep(300)
+    End Sub
+End Class
