@@ -31,4 +31,7 @@ for i in $(seq 50); do [ -e "$bin/COM2" ] && [ -e "$com2" ] && break; sleep 0.1;
 cd "$bin"
 export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$repo/stubs/device${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so:$repo/stubs/cepaths/libcepaths.so mono ADP600.exe "$@")
+# The instrument serves port 23 on its Ethernet address and broadcasts LIMS output: it runs in a network of its own
+# with loopback only (unless this shell's network already is one), so nothing it sends leaves this machine.
+[ "$(ip -o link show | grep -vc ': lo:')" -eq 0 ] || run=(unshare -n sh -c 'ip link set lo up && exec "$0" "$@"' "${run[@]}")
 if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 1024x1024x24" "${run[@]}"; fi

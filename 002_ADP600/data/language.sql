@@ -194,7 +194,7 @@ INSERT INTO NAMES (number, T044) VALUES
  (203, 'Sort Order'),
  (204, 'Filter'),
  (205, ' s'),
- (206, ' users'),
+ (206, ' min'),
  (212, 'OD'),
  (214, 'LIMS Output'),
  (215, 'USB'),

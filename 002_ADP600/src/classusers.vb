@@ -237,7 +237,7 @@ Public Class classusers
 
             ' look for last user if within time
             If users.rememberlastuser > 0 And _
-               test.Minutes <= users.rememberlastuser And _
+               test.TotalMinutes <= users.rememberlastuser And _
                users.lastloggedin <> 0 Then
                 alphain.text = users.member(users.lastloggedin).name
             Else

@@ -157,6 +157,8 @@ Public Class UsersTests
         Assert.True(ok)
         Assert.Equal("administrator", users.loggedinuser().name)
         Assert.Equal(1L, syslog.count("username='administrator' AND text='User logged in.'")) ' the CFR audit
+        users.logoutuser()
+        Assert.Equal(1L, syslog.count("username='administrator' AND text='User logged out.'"))
         users.loadfromdatabase()
         Assert.Equal("Abcd12#x", users.member(2).pin)
     End Sub
@@ -319,6 +321,222 @@ Public Class UsersTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ExpiredPinMustBeChangedToANewOneAndTheLastUserIsOfferedForAWhile()
+        FreshUsers()
+        Dim results As New List(Of Boolean)
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.high) ' PIN max age 120 days, remember last user 10 min
+                    users.member(4).lastpinchange = Now.AddDays(-200)
+                    users.member(4).save()
+                    For attempt As Integer = 1 To 2
+                        results.Add(users.login("Login"))
+                    Next
+                End Sub,
+                Sub()
+                    ' the old PIN again is refused, and so is the login
+                    EnterText("operator")
+                    EnterPin("0123")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' expired
+                    EnterPin("0123")
+                    EnterPin("0123")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' used before
+                    ' a new one lets the user in
+                    EnterText("operator")
+                    EnterPin("0123")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    EnterPin("5678")
+                    EnterPin("5678")
+                End Sub)
+        Assert.Equal(New Boolean() {False, True}, results.ToArray())
+        Assert.Equal("operator", users.loggedinuser().name)
+        users.loadfromdatabase()
+        Assert.Equal("5678", users.member(4).pin)
+        Assert.Equal("0123", users.member(4).prevpins(0))
+        Assert.True(users.member(4).lastpinchange > Now.AddMinutes(-5))
+
+        ' the next login offers the user who logged out last, but not an hour later
+        users.logoutuser()
+        Dim offered As New List(Of String)
+        Dim ok As Boolean
+        RunOnUi(Sub() ok = users.login("Login"),
+                Sub()
+                    Dim entry As frm_UIAlphaEntry = WaitForForm(Of frm_UIAlphaEntry)()
+                    offered.Add(Ctl(entry, "txtValue").Text)
+                    PressAndClose(entry, "picSelect")
+                    EnterPin("5678")
+                End Sub)
+        Assert.True(ok)
+        Assert.Equal("operator", users.loggedinuser().name)
+        users.logoutuser()
+        users.timeloggedin = Now.AddMinutes(-65)
+        RunOnUi(Sub() ok = users.login("Login"),
+                Sub()
+                    Dim entry As frm_UIAlphaEntry = WaitForForm(Of frm_UIAlphaEntry)()
+                    offered.Add(Ctl(entry, "txtValue").Text)
+                    PressAndClose(entry, "picQuit")
+                End Sub)
+        Assert.False(ok)
+        Assert.Equal(New String() {"operator", ""}, offered.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub MainMenuLeftIdleReturnsByItself()
+        FreshUsers()
+        Dim result As DialogResult
+        RunOnUi(Sub()
+                    users.loginuser(classusers.special.maintenance)
+                    users.keeploggedin = 2 ' seconds
+                    Dim f As New frmMenu
+                    result = f.ShowDialog()
+                End Sub,
+                Sub()
+                    Dim menu As frmMenu = WaitForForm(Of frmMenu)()
+                    WaitUntil(Function() menu.IsDisposed OrElse Not menu.Visible, 20, "the menu's idle exit")
+                End Sub)
+        Assert.Equal(DialogResult.OK, result)
+        Assert.NotEqual(0, CInt(menus.quittomeasurementdisplay And classmenu.enumquittomeasdisplay.idleexit))
+    End Sub
+
+    <Fact>
+    Public Sub NewUserAtHighProtectionIsReviewedThenRenamedAndItsInfoShown()
+        FreshUsers()
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.high)
+                    users.loginuser(classusers.special.maintenance)
+                    Call New frmMenuSetup().listUsers()
+                End Sub,
+                Sub()
+                    For Each answer As String In New String() {"picNo", "picYes"}
+                        PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picOptA")
+                        EnterText("carol1")
+                        EnterText("Carol Jones")
+                        EnterPin("2468")
+                        EnterPin("2468")
+                        PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList2") ' operator
+                        PressAndClose(WaitForForm(Of frmMenuSetupUsersCFRReview)(), answer)
+                    Next
+                    ' the new user's screen: a name taken by another is refused, a free one taken
+                    Dim user As frmMenuSetupUsersUser = WaitForForm(Of frmMenuSetupUsersUser)()
+                    Touch(user, "picMenu0")
+                    EnterText("operator")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    Touch(user, "picMenu0")
+                    EnterText("carol2")
+                    ' Advanced > User info
+                    Touch(user, "picMenu3")
+                    Dim advanced As frmMenuSetupUsersUserAdvanced = WaitForForm(Of frmMenuSetupUsersUserAdvanced)()
+                    Touch(advanced, "picMenu3")
+                    Dim info As frmMenuSetupUsersUserInfo = WaitForForm(Of frmMenuSetupUsersUserInfo)()
+                    OnUi(info, Sub() info.Refresh())
+                    PressAndClose(info, "picQuit")
+                    PressAndClose(advanced, "picQuit")
+                    PressAndClose(user, "picQuit")
+                    PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picQuit")
+                End Sub)
+        users.loadfromdatabase()
+        Assert.Equal(New String() {"unknown user", "engineer", "administrator", "calibrator", "operator", "carol2"}, users.member.Select(Function(m) m.name).ToArray())
+        Assert.Equal("Carol Jones", users.member(5).actualname)
+        Assert.Equal("2468", users.member(5).pin)
+        Assert.Equal(1L, syslog.count("text='User carol1 created.'"))
+        Assert.Equal(1L, syslog.count("text='User carol1 renamed to carol2.'"))
+    End Sub
+
+    <Fact>
+    Public Sub UserListAndUserTypeListArePrintedToPdf()
+        FreshUsers()
+        Dim folder As String = "/SDMemory/ADP600/User/PDFs"
+        RunOnUi(Sub()
+                    ProtectionLevel(classusers.protectionlevels.med)
+                    users.addtype(New classusers.classusertype With {.name = "qcstaff", .rights = classusers.enumrights.DATA, .approval = classusers.enumapprovals.REVIEWER})
+                    config.record.mode = 1
+                    config.record.printer = 3 ' PDF
+                    users.loginuser(classusers.special.maintenance)
+                    Dim f As New frmMenuSetupUsersSettings
+                    f.ShowDialog()
+                End Sub,
+                Sub()
+                    Dim settings As frmMenuSetupUsersSettings = WaitForForm(Of frmMenuSetupUsersSettings)()
+                    Touch(settings, "picMenu2")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    Touch(settings, "picMenu3")
+                    PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                    PressAndClose(settings, "picQuit")
+                End Sub)
+        Dim userlist As String = PdfText(Directory.GetFiles(folder, "*_UserList.pdf", SearchOption.AllDirectories).Single())
+        For Each value As String In New String() {"administrator", "Calibrator", "operator", "****"}
+            Assert.Contains(value, userlist)
+        Next
+        Dim typelist As String = PdfText(Directory.GetFiles(folder, "*_UserTypeList.pdf", SearchOption.AllDirectories).Single())
+        For Each value As String In New String() {"administrator", "calibrator", "operator", "qcstaff", "reviewer"}
+            Assert.Contains(value, typelist)
+        Next
+        Assert.Equal(1L, syslog.count("text LIKE 'User List created (File %, MD5 %'"))
+        Assert.Equal(1L, syslog.count("text LIKE 'User Type List created (File %, MD5 %'"))
+    End Sub
+
+    <Fact>
+    Public Sub CustomSettingsSwitchToNetworkAuthorisationOnlyOnceTheServerAnswersAndVerifiesTheNewAdministrator()
+        FreshUsers()
+        TCPServerStop() ' the instrument's own server on port 23 is not wanted here
+        Dim nua As Authenticator = Nothing
+        Try
+            RunOnUi(Sub()
+                        ProtectionLevel(classusers.protectionlevels.med)
+                        users.netauthserverip = Net.IPAddress.Loopback
+                        users.savesettingtodatabase()
+                        users.loginuser(classusers.special.maintenance)
+                        Dim f As New frmMenuSetupUsersSettings
+                        f.ShowDialog()
+                    End Sub,
+                    Sub()
+                        Dim settings As frmMenuSetupUsersSettings = WaitForForm(Of frmMenuSetupUsersSettings)()
+                        Touch(settings, "picMenu0") ' protection level: medium again, to its custom settings
+                        PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList2")
+                        Dim custom As frmMenuSetupUsersSettingsCustom = WaitForForm(Of frmMenuSetupUsersSettingsCustom)()
+                        For Each server As Boolean In New Boolean() {False, True}
+                            Touch(custom, "picMenu0") ' selection
+                            PressAndClose(WaitForForm(Of frm_UIListDialog)(), "picList4") ' network authorisation
+                            Touch(custom, "picMenu5") ' shared password
+                            EnterText("labsecret")
+                            If server Then
+                                Touch(custom, "picMenu1") ' keep logged in
+                                EnterNumber("120")
+                                Touch(custom, "picMenu2") ' remember last user
+                                EnterNumber("15")
+                                nua = New Authenticator("labsecret")
+                            End If
+                            Touch(custom, "picQuit") ' the connection test
+                            If Not server Then
+                                ' nobody answers: the settings stay as they were
+                                PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
+                                WaitUntil(Function() users.selectiontype = classusers.selectiontypes.userpin, 10, "the settings put back")
+                            End If
+                        Next
+                        PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' the server answered: save
+                        PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' users are reset
+                        PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' an administrator known to the server
+                        EnterText("joebloggs")
+                        EnterText("Joe Bloggs")
+                        EnterText("password")
+                        PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picOption0") ' verified
+                        PressAndClose(settings, "picQuit")
+                    End Sub)
+        Finally
+            If nua IsNot Nothing Then nua.Dispose()
+        End Try
+        users.loadfromdatabase()
+        Assert.Equal(classusers.selectiontypes.networkauthorisation, users.selectiontype)
+        Assert.Equal("labsecret", users.netauthsharedpass)
+        Assert.Equal("127.0.0.1", users.netauthserverip.ToString())
+        Assert.Equal(120, users.keeploggedin)
+        Assert.Equal(15, users.rememberlastuser)
+        Dim admin As classusers.classmember = users.member(users.findname("joebloggs"))
+        Assert.Equal("administrator", admin.usertype)
+        Assert.Equal(1L, syslog.count("text='User network authentication password changed.'"))
+        Assert.Equal(1L, syslog.count("text='Pin length changed.  Users reset.'"))
+    End Sub
+
     ' ---- helpers: the user's hand on the login and entry dialogs
 
     ''' <summary>A loaded instrument with nobody logged in, as at power-up (earlier tests of this process may have left a login).</summary>
@@ -411,4 +629,43 @@ Public Class UsersTests
         If OpenForms().Count = before Then f.BeginInvoke(Sub() Raise(c, "OnMouseUp", e))
         Thread.Sleep(300)
     End Sub
+
+    Private Shared Function PdfText(ByVal file As String) As String
+        Dim p As Process = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & file & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim text As String = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Return text
+    End Function
+
+    ''' <summary>
+    ''' 001, the network user authenticator, started (mono-service, as its README does) in demo mode for this
+    ''' machine's instrument, with a HOME of its own; stopped on Dispose.
+    ''' </summary>
+    Private Class Authenticator
+        Implements IDisposable
+        Private ReadOnly proc As Process
+
+        Public Sub New(ByVal sharedpassword As String)
+            Dim src As String = Path.GetFullPath(Path.Combine(DataDir, "..", "..", "001_NetworkUserAuthenticator", "src"))
+            Dim exe As String = Path.Combine(src, "bin", "Debug", "net48", "NetworkUserAuthenticator.exe")
+            If Not File.Exists(exe) Then Process.Start(New ProcessStartInfo("dotnet", "build """ & src & """ -nologo -v:q") With {.UseShellExecute = False}).WaitForExit()
+            Dim home As String = Path.Combine(Path.GetTempPath(), "adp600-nua-users")
+            If Directory.Exists(home) Then Directory.Delete(home, True)
+            Directory.CreateDirectory(home)
+            Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -l:" & Path.Combine(home, "lock") & " """ & exe & """ debug=off sharedpassword=" & sharedpassword & " instruments=127.0.0.1 demomode=on")
+            psi.UseShellExecute = False
+            psi.WorkingDirectory = home
+            psi.EnvironmentVariables("HOME") = home
+            psi.EnvironmentVariables.Remove("LD_PRELOAD")
+            proc = Process.Start(psi)
+            ' a probe connection would hold the service (it waits for data): watch for its listening socket instead
+            WaitUntil(Function() File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1).EndsWith(":0017") AndAlso f(3) = "0A"), 60, "001 to listen on port 23")
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Process.Start("kill", "-TERM " & proc.Id).WaitForExit()
+            If Not proc.WaitForExit(10000) Then proc.Kill()
+            proc.WaitForExit()
+        End Sub
+    End Class
 End Class
