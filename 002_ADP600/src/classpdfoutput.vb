@@ -129,6 +129,7 @@ Partial Public Class classpdfoutput
                 fntNormalBold = New CJKFont(CType(fntNormalFace, CJKFontFace), fntNormalSize)
                 CType(fntNormalBold, CJKFont).Bold = True
             End If
+            fntNormalNonProp = fntNormal
 
             ' Recorded only after the fonts are built, so a later call with the same language
             ' reuses them.
