@@ -636,6 +636,8 @@ Public Class classscales
             ' The file is created before the Try, so an error opening it reaches the caller
             ' instead of returning False.
             Dim file As New System.IO.StreamWriter(filename, False)
+            ' Lines end in CR LF as on the instrument, where loadfromfile splits on CR.
+            file.NewLine = vbCrLf
 
             tmp = (Me.dform And &HF0) >> 4
 

@@ -135,6 +135,8 @@ Public Class classtcs
             ' An exception while opening the file is not caught here. Only write errors turn into
             ' False.
             Dim sr As New System.IO.StreamWriter(filename, False)
+            ' Lines end in CR LF as on the instrument, where loadfromfile splits on CR.
+            sr.NewLine = vbCrLf
 
             Try
                 sr.WriteLine("Title = " & Me.name)
