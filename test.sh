@@ -12,6 +12,8 @@ for p in stubs/*/*.vbproj; do dotnet build "$p" -nologo -v:q -clp:ErrorsOnly || 
 tests=(001_NetworkUserAuthenticator/tests/NetworkUserAuthenticator.Tests.vbproj)
 [ -f 002_ADP600/tests/ADP600.Tests.vbproj ] && tests+=(002_ADP600/tests/ADP600.Tests.vbproj)
 passed=0; failed=0; summary=""
+# the program's module state makes STATS.SDF under /SDMemory as soon as a test touches it: the storage must be there
+bash 002_ADP600/data/install.sh > /dev/null || status=1
 for p in "${tests[@]}"; do
   if ! dotnet build "$p" -nologo -v:q -clp:ErrorsOnly; then status=1; failed=$((failed+1)); continue; fi
   runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
@@ -32,6 +34,7 @@ for p in "${tests[@]}"; do
     [ -n "$p_" ] || { status=1; failed=$((failed+1)); summary+="$c left no results; its last lines:"$'\n'"$(grep -v '^ *at \|X11 Error\|^  *Error:\|Request:\|Resource ID:\|Serial:\|Hwnd:\|Control:' "$out" | tail -25)"$'\n'; }
     fails=$(grep '\[FAIL\]' "$out" | sed 's/^ */  /'); [ -z "$fails" ] || summary+="$fails"$'\n'
     rm -f "$out"
+    pkill -f 'socat pty,raw,echo=0,link=COM2 ' # the COM2 line a test class made
   done
 done
 [ "$failed" -eq 0 ] || status=1

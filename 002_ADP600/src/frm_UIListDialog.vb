@@ -727,6 +727,7 @@ Public Class frm_UIListDialog
     ''' </summary>
     Private Sub updateScrollbar(ByVal buttonstate As Integer)
         drawscrollbar(bmscrollbar, buttonstate, globals.alist.topitem, globals.alist.items.Count, 7)
-        picScrollbar.Image = bmscrollbar
+        ' A copy: Closing disposes bmscrollbar while the box may still be painted.
+        picScrollbar.Image = New Bitmap(bmscrollbar)
     End Sub
 End Class

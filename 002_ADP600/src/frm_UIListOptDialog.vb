@@ -801,6 +801,7 @@ Public Class frm_UIListOptDialog
     ''' </summary>
     Private Sub updateScrollbar(ByVal buttonstate As Integer)
         drawscrollbar(bmscrollbar, buttonstate, alist.topitem, alist.items.Count, 6)
-        picScrollbar.Image = bmscrollbar
+        ' A copy: Closing disposes bmscrollbar while the box may still be painted.
+        picScrollbar.Image = New Bitmap(bmscrollbar)
     End Sub
 End Class

@@ -2004,6 +2004,8 @@ Partial Friend Module globals
         Else
             Dim imageFormat As System.Drawing.Imaging.ImageFormat
             imageFormat = System.Drawing.Imaging.ImageFormat.Png
+            ' Each read of My.Resources.menuicons makes a new full-size bitmap: read it once.
+            Dim menuicons As Bitmap = My.Resources.menuicons
             For itemx = 0 To UBound(bmmenuicons, 1) - 1
                 For itemy = 0 To 9
                     bmmenuicons(itemx, itemy) = New Bitmap(50, 50)
@@ -2012,7 +2014,7 @@ Partial Friend Module globals
                     trgtrect = New Rectangle(itemy * 50, itemx * 50, 50, 50)
                     ' Here the rectangle named srcrect is the destination and trgtrect is the
                     ' region of the sprite sheet.
-                    tempg.DrawImage(My.Resources.menuicons, srcrect, trgtrect, GraphicsUnit.Pixel)
+                    tempg.DrawImage(menuicons, srcrect, trgtrect, GraphicsUnit.Pixel)
                     bmmenuicons(itemx, itemy).Save("\SDMemory\ADP600\Cache\MenuIcons\i" & itemx.ToString("000") & "b" & itemy.ToString("000") & ".png", imageFormat)
                 Next
                 DrawPopupMessage(g, "Please wait, updating graphics (" & ((itemx / UBound(bmmenuicons, 1)) * 100).ToString("0") & "%)...", ftmenuvalue, "", True, True, False, True, 218)

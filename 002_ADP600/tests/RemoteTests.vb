@@ -67,6 +67,11 @@ Public Class RemoteTests
                              Assert.Equal("[37-660.01.05.0]", com.ReadTo(vbLf & vbCr))
                              com.Write(Chr(2))
                              Assert.Equal("<Terminal Off<", com.ReadLine())
+                             ' CR while the instrument waits to auto-zero is told it is not ready
+                             optics.autozero = 1
+                             com.Write(vbCr)
+                             Assert.Equal("not ready", com.ReadLine())
+                             optics.autozero = 0
                          End Using
                          Using link As SerialPc = New SerialPc(UsbLink)
                              link.Write("r")
