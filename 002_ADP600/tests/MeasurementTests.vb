@@ -82,11 +82,7 @@ Public Class MeasurementTests
     ''' touch's tick can come after the lift, so the test gives the tick itself).
     ''' </summary>
     Private Shared Sub PowerOff(ByVal main As frmMeasurementDisplay)
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-        main.BeginInvoke(Sub()
-                             GetType(frmMeasurementDisplay).GetField("keyHeldDown", flags).SetValue(main, "MENU")
-                             GetType(Timer).GetMethod("OnTick", flags).Invoke(GetType(frmMeasurementDisplay).GetField("_timerButtonHeld", flags).GetValue(main), New Object() {EventArgs.Empty})
-                         End Sub)
+        Held(main, "MENU")
         Press(WaitForForm(Of frm_UIPopupMessage)(), "picOption0")
     End Sub
 
@@ -326,6 +322,60 @@ Public Class MeasurementTests
                 PowerOff(main)
             End Sub)
     End Sub
+
+    ''' <summary>
+    ''' M10: a held Zero, Record, Read or Data opens its menu (the administrator quietly while the PIN is 000);
+    ''' a user without the right (the operator has no data rights) is told so and the menu stays shut.
+    ''' </summary>
+    <Fact>
+    Public Sub HeldButtonsOpenTheirMenusOnlyForAUserWithTheRight()
+        Fresh(1)
+        Run(Sub()
+                Dim main As frmMeasurementDisplay = MainScreen()
+                Held(main, "ZERO")
+                Press(Screen(Of frmMenuCalibration)(), "picQuit")
+                Held(main, "RECORD")
+                Press(Screen(Of frmMenuSetupRecording)(), "picQuit")
+                Held(main, "READ")
+                Press(Screen(Of frmMenuSetupReading)(), "picQuit")
+                Held(main, "DATA")
+                Press(Screen(Of frmMenuDataSaved)(), "picQuit")
+                WaitUntil(Function() Not OpenForms().Any(Function(f) f.Visible AndAlso f.Name.StartsWith("frmMenu")), 10, "the menus to close")
+
+                users.loggedin = 4
+                Held(main, "DATA")
+                Press(WaitForForm(Of frm_UIPopupMessage)(), "picQuit")
+                WaitUntil(Function() Db("syslog.sdf", "SELECT group_concat(text) FROM syslog").Contains("User attempted to log into Saved Results with insufficient rights."), 10, "the refusal logged")
+                Assert.False(OpenForms().OfType(Of frmMenuDataSaved)().Any(Function(f) f.Visible))
+                PowerOff(main)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A button held its time: the held-button timer's tick with the key down (under load a held touch's tick
+    ''' can come after the lift, so the test gives the tick itself).
+    ''' </summary>
+    Private Shared Sub Held(ByVal main As frmMeasurementDisplay, ByVal key As String)
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        main.BeginInvoke(Sub()
+                             GetType(frmMeasurementDisplay).GetField("keyHeldDown", flags).SetValue(main, key)
+                             GetType(Timer).GetMethod("OnTick", flags).Invoke(GetType(frmMeasurementDisplay).GetField("_timerButtonHeld", flags).GetValue(main), New Object() {EventArgs.Empty})
+                         End Sub)
+    End Sub
+
+    ''' <summary>The open screen of this type, its unnamed controls named after the form's fields.</summary>
+    Private Shared Function Screen(Of T As Form)() As T
+        Dim f As T = WaitForForm(Of T)()
+        f.Invoke(Sub()
+                     For Each p As Reflection.PropertyInfo In GetType(T).GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+                         If GetType(Control).IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters().Length = 0 Then
+                             Dim c As Control = TryCast(p.GetValue(f), Control)
+                             If c IsNot Nothing AndAlso c.Name = "" Then c.Name = p.Name
+                         End If
+                     Next
+                 End Sub)
+        Return f
+    End Function
 
     ''' <summary>The refractometer on the network: answers its version (DC2 '0') and a reading (CR).</summary>
     Private Shared Sub Refractometer(ByVal listener As Net.Sockets.TcpListener, ByVal reading As String)
