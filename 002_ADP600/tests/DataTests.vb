@@ -30,11 +30,11 @@ Public Class DataTests
                     Press(s, "picOption")
                     Dim o As frmMenuDataSavedOptions = Screen(Of frmMenuDataSavedOptions)()
                     Press(o, "picMenu0")
-                    Choose(lang.values(110))
+                    Choose(lang.values(110), 30)
                     Press(o, "picMenu1")
                     Dim f As frmMenuDataSavedOptionsFilter = Screen(Of frmMenuDataSavedOptionsFilter)()
                     Press(f, "picMenu2")
-                    Choose("operator")
+                    Choose("operator", 30)
                     Press(f, "picQuit")
                     Press(Screen(Of frmMenuDataSavedOptions)(), "picQuit")
                     WaitUntil(Function() Batches(s).SequenceEqual({"b3", "b1"}), 10, "the operator's results, newest first")
@@ -103,19 +103,19 @@ Public Class DataTests
                     Dim s As frmMenuDataSaved = Screen(Of frmMenuDataSaved)()
                     ' no disk
                     ExportNow(s)
-                    Answer(lang.dialogsnext(218, 1), "picQuit")
+                    Answer(lang.dialogsnext(218, 1), "picQuit", 30)
                     ' two disks
                     Directory.CreateDirectory(Usb)
                     Directory.CreateDirectory(Usb2)
                     ExportNow(s)
-                    Answer(lang.dialogsnext(224, 2), "picQuit")
+                    Answer(lang.dialogsnext(224, 2), "picQuit", 30)
                     ' one disk, but the filter selects no result (none is exported yet)
                     Directory.Delete(Usb2)
                     Press(s, "picOption")
                     Press(Screen(Of frmMenuDataSavedOptions)(), "picMenu1")
                     Dim f As frmMenuDataSavedOptionsFilter = Screen(Of frmMenuDataSavedOptionsFilter)()
                     Press(f, "picMenu6")
-                    Choose(lang.values(3)) ' exported: yes
+                    Choose(lang.values(3), 30) ' exported: yes
                     Press(f, "picQuit")
                     Press(Screen(Of frmMenuDataSavedOptions)(), "picQuit")
                     WaitUntil(Function() Batches(s).Count = 0, 10, "an empty list")
@@ -141,8 +141,8 @@ Public Class DataTests
                     Assert.Equal({"b2", "b4"}, Batches(s))
                     Press(s, "picOption")
                     Press(Screen(Of frmMenuDataSavedOptions)(), "picMenu5")
-                    Answer(lang.dialogsnext(608, 2), "picOption0")
-                    Answer(lang.dialogs(612), "picOption0")
+                    Answer(lang.dialogsnext(608, 2), "picOption0", 30)
+                    Answer(lang.dialogs(612), "picOption0", 30)
                     WaitUntil(Function() Batches(s).Count = 0, 10, "an empty list")
                     Press(s, "picQuit")
                     Press(Screen(Of frmMenuData)(), "picQuit")
@@ -161,9 +161,9 @@ Public Class DataTests
                     Dim r As frmMenuDataSavedResult = Screen(Of frmMenuDataSavedResult)()
                     ' no log printer yet: choose one, the PDF file
                     Press(r, "picPrint")
-                    Answer(lang.dialogs(381), "picOption0")
-                    Choose("PDF")
-                    Answer(lang.dialogs(23), "picOption0")
+                    Answer(lang.dialogs(381), "picOption0", 30)
+                    Choose("PDF", 30)
+                    Answer(lang.dialogs(23), "picOption0", 30)
                     ' sign: the same user again (administrator, PIN 000), pass, a comment
                     Press(r, "picSignatures")
                     Dim g As frmMenuDataSavedResultSignatures = Screen(Of frmMenuDataSavedResultSignatures)()
@@ -173,7 +173,7 @@ Public Class DataTests
                         Key(pin, Keys.D0)
                     Next
                     Press(pin, "picSelect")
-                    Answer(lang.dialogsnext(613, 1), "picOption0")
+                    Answer(lang.dialogsnext(613, 1), "picOption0", 30)
                     Typ(WaitForForm(Of frm_UIAlphaEntry)(), "looks fine")
                     WaitUntil(Function() Not OpenForms().OfType(Of frm_UIAlphaEntry)().Any(Function(x) x.Visible), 10, "the comment entry closed")
                     Press(g, "picQuit")
@@ -208,25 +208,25 @@ Public Class DataTests
                     Dim ev As frmMenuDataSyslogEvent = Screen(Of frmMenuDataSyslogEvent)()
                     Press(ev, "picComment")
                     Typ(WaitForForm(Of frm_UIAlphaEntry)(), "it's checked")
-                    Answer(lang.dialogsnext(619, 4), "picOption0")
+                    Answer(lang.dialogsnext(619, 4), "picOption0", 30)
                     Press(ev, "picQuit")
                     ' the administrator's events only
                     Press(l, "picOption")
                     Press(Screen(Of frmMenuDataSyslogOptions)(), "picMenu1")
                     Dim f As frmMenuDataSyslogOptionsFilter = Screen(Of frmMenuDataSyslogOptionsFilter)()
                     Press(f, "picMenu1")
-                    Choose("administrator")
+                    Choose("administrator", 30)
                     Press(f, "picQuit")
                     Press(Screen(Of frmMenuDataSyslogOptions)(), "picQuit")
                     WaitUntil(Function() Texts(l).SequenceEqual({"Files copied to USB."}), 10, "the administrator's events")
                     ' export them, then clear the exported ones
                     Press(l, "picOption")
                     Press(Screen(Of frmMenuDataSyslogOptions)(), "picMenu2")
-                    Answer(lang.dialogsnext(605, 2), "picOption0")
+                    Answer(lang.dialogsnext(605, 2), "picOption0", 30)
                     WaitUntil(Function() Files(Exported(Usb & "/PY00001"), "*_syslog.csv").Count = 1, 30, "the log export")
                     Press(l, "picOption")
                     Press(Screen(Of frmMenuDataSyslogOptions)(), "picMenu4")
-                    Answer(lang.dialogsnext(608, 2), "picOption0")
+                    Answer(lang.dialogsnext(608, 2), "picOption0", 30)
                     WaitUntil(Function() EventTexts().Contains("Exported items cleared from system log."), 30, "the clear")
                     Press(l, "picQuit")
                     Press(Screen(Of frmMenuData)(), "picQuit")
@@ -254,7 +254,7 @@ Public Class DataTests
                 Sub()
                     Dim m As frmMenuData = Screen(Of frmMenuData)()
                     Press(m, "picMenu2")
-                    Answer(lang.dialogsnext(227, 1), "picQuit")
+                    Answer(lang.dialogsnext(227, 1), "picQuit", 30)
                     Directory.CreateDirectory(Usb)
                     Press(m, "picMenu2")
                     WaitUntil(Function() EventTexts().Contains("Files copied to USB."), 30, "the copy")
@@ -278,11 +278,11 @@ Public Class DataTests
                 Sub()
                     Dim m As frmMenuData = Screen(Of frmMenuData)()
                     Press(m, "picMenu4")
-                    Answer(lang.dialogsnext(663, 1), "picOption1") ' export without clearing
-                    Answer(lang.dialogsnext(218, 1), "picQuit")
+                    Answer(lang.dialogsnext(663, 1), "picOption1", 30) ' export without clearing
+                    Answer(lang.dialogsnext(218, 1), "picQuit", 30)
                     Directory.CreateDirectory(Usb)
                     Press(m, "picMenu4")
-                    Answer(lang.dialogsnext(663, 1), "picOption0") ' export and clear
+                    Answer(lang.dialogsnext(663, 1), "picOption0", 30) ' export and clear
                     WaitUntil(Function() EventTexts().Any(Function(t) t.StartsWith("System Log exported")), 30, "the export")
                     Press(m, "picQuit")
                 End Sub)
@@ -342,11 +342,11 @@ Public Class DataTests
         Sql(EventsDb, "CREATE TEMP TABLE t AS SELECT * FROM syslog LIMIT 1; DELETE FROM syslog; WITH RECURSIVE n(k) AS (SELECT 1 UNION ALL SELECT k+1 FROM n WHERE k<11000) INSERT INTO syslog SELECT t.* FROM t, n; UPDATE syslog SET i=rowid-1")
         Dim full As Boolean
         RunOnUi(Sub() full = result.capacitywarnings(),
-                Sub() Answer(lang.dialogsnext(649, 4), "picOption0"))
+                Sub() Answer(lang.dialogsnext(649, 4), "picOption0", 30))
         Assert.True(full)
         full = False
         RunOnUi(Sub() full = syslog.capacitywarnings(),
-                Sub() Answer(lang.dialogsnext(637, 4), "picOption0"))
+                Sub() Answer(lang.dialogsnext(637, 4), "picOption0", 30))
         Assert.True(full)
         ' the log stays at 11,000 events: each new one drops the oldest
         Assert.Equal({"11000|2|11001"}, Sql(EventsDb, "SELECT count(*), min(i), max(i) FROM syslog"))
@@ -415,7 +415,7 @@ Public Class DataTests
         Press(Screen(Of frmMenuDataSavedOptions)(), "picMenu4")
         Dim x As frmMenuDataSavedOptionsExport = Screen(Of frmMenuDataSavedOptionsExport)()
         Press(x, row)
-        Choose(choice)
+        Choose(choice, 30)
         Press(x, "picQuit")
         Press(Screen(Of frmMenuDataSavedOptions)(), "picQuit")
         Screen(Of frmMenuDataSaved)()
@@ -425,7 +425,7 @@ Public Class DataTests
     Private Shared Sub ExportNow(ByVal s As frmMenuDataSaved)
         Press(s, "picOption")
         Press(Screen(Of frmMenuDataSavedOptions)(), "picMenu3")
-        Answer(lang.dialogsnext(605, 2), "picOption0")
+        Answer(lang.dialogsnext(605, 2), "picOption0", 30)
     End Sub
 
     ''' <summary>The batches of the rows the saved-results list shows.</summary>
@@ -478,57 +478,4 @@ Public Class DataTests
         Assert.Equal(0, p.ExitCode)
         Return output.Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
-
-    ''' <summary>The open screen with its code-made controls (menu rows, Quit, Home) named after the members that hold them.</summary>
-    Private Shared Function Screen(Of T As Form)(Optional ByVal seconds As Integer = 60) As T
-        Dim f As T = WaitForForm(Of T)(seconds)
-        f.Invoke(Sub()
-                     For Each p As PropertyInfo In GetType(T).GetProperties(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
-                         If GetType(Control).IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters().Length = 0 Then
-                             Dim c As Control = TryCast(p.GetValue(f), Control)
-                             If c IsNot Nothing AndAlso c.Name = "" Then c.Name = p.Name
-                         End If
-                     Next
-                 End Sub)
-        Return f
-    End Function
-
-    ''' <summary>Picks the entry with this text in the list dialog that opens.</summary>
-    Private Shared Sub Choose(ByVal text As String)
-        Dim index As Integer = -1
-        Dim f As frm_UIListDialog = Nothing
-        WaitUntil(Function()
-                      f = OpenForms().OfType(Of frm_UIListDialog)().LastOrDefault(Function(x) x.Visible)
-                      Try
-                          index = alist.items.Cast(Of classalist.classitem)().ToList().FindIndex(Function(i) i.value = text)
-                      Catch ex As InvalidOperationException
-                          index = -1
-                      End Try
-                      Return f IsNot Nothing AndAlso index >= 0
-                  End Function, 30, "a list showing " & text)
-        Thread.Sleep(300)
-        Press(f, "picList" & (index - alist.topitem))
-    End Sub
-
-    ''' <summary>Waits for the message and answers it with the named button.</summary>
-    Private Shared Sub Answer(ByVal message As String, ByVal button As String)
-        Dim f As frm_UIPopupMessage = Nothing
-        WaitUntil(Function()
-                      f = OpenForms().OfType(Of frm_UIPopupMessage)().LastOrDefault(Function(x) x.Visible)
-                      Return f IsNot Nothing AndAlso msgpopup.message IsNot Nothing AndAlso msgpopup.message.StartsWith(message)
-                  End Function, 30, "the message " & message)
-        Thread.Sleep(300)
-        Press(f, button)
-    End Sub
-
-    ''' <summary>Text typed on the text entry's keyboard (its text box takes the keys), then Enter.</summary>
-    Private Shared Sub Typ(ByVal f As Form, ByVal text As String)
-        Dim box As Control = Ctl(f, "txtValue")
-        f.Invoke(Sub()
-                     For Each ch As Char In text
-                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, New Object() {New KeyPressEventArgs(ch)})
-                     Next
-                 End Sub)
-        Press(f, "picSelect")
-    End Sub
 End Class

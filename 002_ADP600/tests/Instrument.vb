@@ -131,7 +131,7 @@ Public Module Instrument
         Return c
     End Function
 
-    Private Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+    Public Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
         GetType(Control).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {e})
     End Sub
 
@@ -169,4 +169,120 @@ Public Module Instrument
                       End Sub)
         Thread.Sleep(300)
     End Sub
+
+    ''' <summary>
+    ''' The open form of this type with its controls named after the members that hold them (the menu
+    ''' screens make their rows, Quit and Home in code, without names), so that Press can find them.
+    ''' </summary>
+    Public Function Screen(Of T As Form)(Optional ByVal seconds As Integer = 60) As T
+        Dim f As T = WaitForForm(Of T)(seconds)
+        f.Invoke(Sub()
+                     For Each p As PropertyInfo In GetType(T).GetProperties(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+                         If GetType(Control).IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters().Length = 0 Then
+                             Dim c As Control = TryCast(p.GetValue(f), Control)
+                             If c IsNot Nothing AndAlso c.Name = "" Then c.Name = p.Name
+                         End If
+                     Next
+                 End Sub)
+        Return f
+    End Function
+
+    ''' <summary>Taps the row of the open list that shows this text (scrolling down to it).</summary>
+    Public Sub Choose(ByVal text As String, Optional ByVal seconds As Integer = 60)
+        Dim index As Integer = -1
+        Dim f As frm_UIListDialog = Nothing
+        WaitUntil(Function()
+                      f = OpenForms().OfType(Of frm_UIListDialog)().LastOrDefault(Function(x) x.Visible)
+                      Try
+                          index = alist.items.Cast(Of classalist.classitem)().ToList().FindIndex(Function(i) i.value = text)
+                      Catch ex As InvalidOperationException
+                          index = -1
+                      End Try
+                      Return f IsNot Nothing AndAlso index >= 0
+                  End Function, seconds, "a list showing " & text)
+        Thread.Sleep(300)
+        For i As Integer = 1 To index
+            If index - alist.topitem <= 6 Then Exit For
+            Press(f, "picButDown")
+        Next
+        Press(f, "picList" & (index - alist.topitem))
+    End Sub
+
+    ''' <summary>Waits for the message and answers it with the named button.</summary>
+    Public Sub Answer(ByVal message As String, ByVal button As String, Optional ByVal seconds As Integer = 60)
+        Dim f As frm_UIPopupMessage = Nothing
+        WaitUntil(Function()
+                      f = OpenForms().OfType(Of frm_UIPopupMessage)().LastOrDefault(Function(x) x.Visible)
+                      Return f IsNot Nothing AndAlso msgpopup.message IsNot Nothing AndAlso msgpopup.message.StartsWith(message)
+                  End Function, seconds, "the message " & message)
+        Thread.Sleep(300)
+        Press(f, button)
+    End Sub
+
+    ''' <summary>Text typed on the text entry's keyboard (its text box takes the keys), then Enter.</summary>
+    Public Sub Typ(ByVal f As Form, ByVal text As String)
+        Dim box As Control = Ctl(f, "txtValue")
+        f.Invoke(Sub()
+                     For Each ch As Char In text
+                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, New Object() {New KeyPressEventArgs(ch)})
+                     Next
+                 End Sub)
+        Press(f, "picSelect")
+    End Sub
+
+    ''' <summary>Runs a program of this machine and returns what it printed; it must succeed.</summary>
+    Public Function Run(ByVal program As String, ByVal arguments As String) As String
+        Dim p As Process = Process.Start(New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As String = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Assert.Equal(0, p.ExitCode)
+        Return output
+    End Function
+
+    ''' <summary>Runs SQL on a database file (sqlite3) and returns its output.</summary>
+    Public Function Sqlite(ByVal database As String, ByVal statement As String) As String
+        Return Run("sqlite3", """" & database & """ """ & statement & """").Trim()
+    End Function
+
+    ''' <summary>A setting as CONFIG.SDF holds it.</summary>
+    Public Function StoredConfig(ByVal lookup As String) As String
+        Return Sqlite("/SDMemory/ADP600/Databases/CONFIG.SDF", "SELECT value FROM config WHERE lookup='" & lookup & "'")
+    End Function
+
+    ''' <summary>The text of a PDF file, laid out as on the page (pdftotext).</summary>
+    Public Function PdfText(ByVal file As String) As String
+        Return Run("pdftotext", "-layout """ & file & """ -")
+    End Function
+
+    ''' <summary>
+    ''' 001, the network user authenticator, started as its README does (mono-service) in demo mode for this
+    ''' machine's instrument, with settings of its own under a HOME of its own; stopped on Dispose.
+    ''' </summary>
+    Public Class Authenticator
+        Implements IDisposable
+        Private ReadOnly proc As Process
+
+        Public Sub New(ByVal sharedpassword As String, Optional ByVal seconds As Integer = 60)
+            Dim src As String = Path.GetFullPath(Path.Combine(DataDir, "..", "..", "001_NetworkUserAuthenticator", "src"))
+            Dim exe As String = Path.Combine(src, "bin", "Debug", "net48", "NetworkUserAuthenticator.exe")
+            If Not File.Exists(exe) Then Process.Start(New ProcessStartInfo("dotnet", "build """ & src & """ -nologo -v:q") With {.UseShellExecute = False}).WaitForExit()
+            Dim home As String = Path.Combine(Path.GetTempPath(), "adp600-nua")
+            If Directory.Exists(home) Then Directory.Delete(home, True)
+            Directory.CreateDirectory(home)
+            Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -l:" & Path.Combine(home, "lock") & " """ & exe & """ debug=off sharedpassword=" & sharedpassword & " instruments=127.0.0.1 demomode=on")
+            psi.UseShellExecute = False
+            psi.WorkingDirectory = home
+            psi.EnvironmentVariables("HOME") = home
+            psi.EnvironmentVariables.Remove("LD_PRELOAD")
+            proc = Process.Start(psi)
+            ' a probe connection would hold the service (it waits for data): watch for its listening socket instead
+            WaitUntil(Function() File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1).EndsWith(":0017") AndAlso f(3) = "0A"), seconds, "001 to listen on port 23")
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Process.Start("kill", "-TERM " & proc.Id).WaitForExit()
+            If Not proc.WaitForExit(10000) Then proc.Kill()
+            proc.WaitForExit()
+        End Sub
+    End Class
 End Module

@@ -15,11 +15,7 @@ Public Class MeasurementTests
 
     ''' <summary>Runs SQL on one of the instrument's database files (sqlite3) and returns its output.</summary>
     Private Shared Function Db(ByVal file As String, ByVal sql As String) As String
-        Dim p As Process = Process.Start(New ProcessStartInfo("sqlite3", Databases & file & " """ & sql & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim output As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Assert.Equal(0, p.ExitCode)
-        Return output.Trim()
+        Return Sqlite(Databases & file, sql)
     End Function
 
     ''' <summary>
@@ -363,20 +359,6 @@ Public Class MeasurementTests
                          End Sub)
     End Sub
 
-    ''' <summary>The open screen of this type, its unnamed controls named after the form's fields.</summary>
-    Private Shared Function Screen(Of T As Form)() As T
-        Dim f As T = WaitForForm(Of T)()
-        f.Invoke(Sub()
-                     For Each p As Reflection.PropertyInfo In GetType(T).GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-                         If GetType(Control).IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters().Length = 0 Then
-                             Dim c As Control = TryCast(p.GetValue(f), Control)
-                             If c IsNot Nothing AndAlso c.Name = "" Then c.Name = p.Name
-                         End If
-                     Next
-                 End Sub)
-        Return f
-    End Function
-
     ''' <summary>The refractometer on the network: answers its version (DC2 '0') and a reading (CR).</summary>
     Private Shared Sub Refractometer(ByVal listener As Net.Sockets.TcpListener, ByVal reading As String)
         Try
@@ -406,20 +388,4 @@ Public Class MeasurementTests
         Threading.Thread.Sleep(300)
     End Sub
 
-    ''' <summary>Picks the entry with this text in the list dialog that opens.</summary>
-    Private Shared Sub Choose(ByVal text As String)
-        Dim index As Integer = -1
-        Dim f As frm_UIListDialog = Nothing
-        WaitUntil(Function()
-                      f = OpenForms().OfType(Of frm_UIListDialog)().LastOrDefault(Function(x) x.Visible)
-                      Try
-                          index = alist.items.Cast(Of classalist.classitem)().ToList().FindIndex(Function(i) i.value = text)
-                      Catch ex As InvalidOperationException
-                          index = -1
-                      End Try
-                      Return f IsNot Nothing AndAlso index >= 0
-                  End Function, 60, "a list showing " & text)
-        Threading.Thread.Sleep(300)
-        Press(f, "picList" & (index - alist.topitem))
-    End Sub
 End Class

@@ -181,7 +181,7 @@ Public Class RemoteTests
         Dim log As String = If(Environment.GetEnvironmentVariable("ADP600_CEPROGRAMS_LOG"), "/tmp/adp600-ceprograms.log")
         If File.Exists(log) Then File.Delete(log)
 
-        Using New Authenticator(users.netauthsharedpass)
+        Using New Authenticator(users.netauthsharedpass, 30)
             userauthenticator.testconnection()
             userauthenticator.waittotestconnection()
             Assert.Equal(classUserAuthenticator.enumuserauthprogress.connected, userauthenticator.status)
@@ -239,38 +239,6 @@ Public Class RemoteTests
         RemoveHandler f.FormClosed, handler
         Assert.True(done, "the entry closed")
     End Sub
-
-    ''' <summary>
-    ''' 001, the network user authenticator, started as its README does (mono-service) in demo mode for this
-    ''' machine's instrument, with settings of its own under a HOME of its own; stopped on Dispose.
-    ''' </summary>
-    Private Class Authenticator
-        Implements IDisposable
-        Private ReadOnly proc As Process
-
-        Public Sub New(ByVal sharedpassword As String)
-            Dim src As String = Path.GetFullPath(Path.Combine(DataDir, "..", "..", "001_NetworkUserAuthenticator", "src"))
-            Dim exe As String = Path.Combine(src, "bin", "Debug", "net48", "NetworkUserAuthenticator.exe")
-            If Not File.Exists(exe) Then Process.Start(New ProcessStartInfo("dotnet", "build """ & src & """ -nologo -v:q") With {.UseShellExecute = False}).WaitForExit()
-            Dim home As String = Path.Combine(Path.GetTempPath(), "adp600-nua")
-            If Directory.Exists(home) Then Directory.Delete(home, True)
-            Directory.CreateDirectory(home)
-            Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -l:" & Path.Combine(home, "lock") & " """ & exe & """ debug=off sharedpassword=" & sharedpassword & " instruments=127.0.0.1 demomode=on")
-            psi.UseShellExecute = False
-            psi.WorkingDirectory = home
-            psi.EnvironmentVariables("HOME") = home
-            psi.EnvironmentVariables.Remove("LD_PRELOAD")
-            proc = Process.Start(psi)
-            ' a probe connection would hold the service (it waits for data): watch for its listening socket instead
-            WaitUntil(Function() File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1).EndsWith(":0017") AndAlso f(3) = "0A"), 30, "001 to listen on port 23")
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Process.Start("kill", "-TERM " & proc.Id).WaitForExit()
-            If Not proc.WaitForExit(10000) Then proc.Kill()
-            proc.WaitForExit()
-        End Sub
-    End Class
 
     ''' <summary>
     ''' Runs the program on a fresh instrument with its Ethernet up (where the test may bring it up), the sample

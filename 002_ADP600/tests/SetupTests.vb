@@ -7,17 +7,6 @@ Public Class SetupTests
 
 #Region "The finger on the Setup screens"
 
-    ''' <summary>Text typed on the text entry's keyboard (its text box takes the keys), then Enter.</summary>
-    Private Shared Sub Typ(ByVal f As Form, ByVal text As String)
-        Dim box As Control = Ctl(f, "txtValue")
-        f.Invoke(Sub()
-                     For Each ch As Char In text
-                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, New Object() {New KeyPressEventArgs(ch)})
-                     Next
-                 End Sub)
-        Press(f, "picSelect")
-    End Sub
-
     ''' <summary>A number typed on the number pad (digit, point and sign keys), then Enter.</summary>
     Private Shared Sub Num(ByVal f As Form, ByVal value As String, Optional ByVal enter As Boolean = True)
         Dim pads As String() = {"4A", "3A", "3B", "3C", "2A", "2B", "2C", "1A", "1B", "1C"}
@@ -42,21 +31,6 @@ Public Class SetupTests
         Next
         Press(f, "picSelect")
     End Sub
-
-    ''' <summary>
-    ''' The open screen of this type, its controls made in code (menu rows, Quit, Home) named as their
-    ''' fields so that Press finds them.
-    ''' </summary>
-    Private Shared Function Screen(Of T As Form)() As T
-        Dim f As T = WaitForForm(Of T)()
-        For Each p As PropertyInfo In GetType(T).GetProperties(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If GetType(Control).IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters.Length = 0 Then
-                Dim c As Control = TryCast(p.GetValue(f), Control)
-                If c IsNot Nothing AndAlso c.Name = "" Then c.Name = p.Name
-            End If
-        Next
-        Return f
-    End Function
 
     ''' <summary>
     ''' A touch on a menu row's name, at its left end (a touch on the value at its right end steps the
@@ -143,13 +117,6 @@ Public Class SetupTests
                     globals.instrument.softwareinfo.CollectData() ' as the measurement screen does on loading
                     show().ShowDialog()
                 End Sub, steps)
-    End Sub
-
-    ''' <summary>Runs sqlite3 on a database file.</summary>
-    Private Shared Sub Sqlite(ByVal file As String, ByVal sql As String)
-        Dim p As Process = Process.Start(New ProcessStartInfo("sqlite3", """" & file & """ """ & sql & """") With {.UseShellExecute = False})
-        p.WaitForExit()
-        Assert.Equal(0, p.ExitCode)
     End Sub
 
     ''' <summary>A USB disk holding a scale file as an instrument exports it (CRLF lines).</summary>

@@ -596,76 +596,26 @@ Public Class UsersTests
         If Not done Then Throw New TimeoutException(f.Name & " did not close on " & name)
     End Sub
 
-    ''' <summary>The form's control of that name; the menu screens make their picture boxes in code without a Name.</summary>
-    Private Function Find(ByVal f As Form, ByVal name As String) As Control
-        Dim c As Control = f.Controls.Find(name, True).FirstOrDefault()
-        If c Is Nothing Then c = CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(f, Nothing), Control)
-        Return c
-    End Function
-
-    Private Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {e})
-    End Sub
-
-    ''' <summary>A touch (down, click, up) on the form's control of that name, as the harness's Press.</summary>
-    Private Sub Touch(ByVal f As Form, ByVal name As String)
-        Dim c As Control = Find(f, name)
-        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
-        f.BeginInvoke(Sub()
-                          Raise(c, "OnMouseDown", e)
-                          Raise(c, "OnClick", EventArgs.Empty)
-                          Raise(c, "OnMouseUp", e)
-                      End Sub)
-        Thread.Sleep(300)
-    End Sub
-
-    ''' <summary>A touch held on the menu item, as the harness's Hold.</summary>
-    Private Sub HoldItem(ByVal f As Form, ByVal name As String, ByVal milliseconds As Integer)
-        Dim c As Control = Find(f, name)
-        Dim e As New MouseEventArgs(MouseButtons.Left, 1, c.Width \ 2, c.Height \ 2, 0)
-        Dim before As Integer = OpenForms().Count
-        f.BeginInvoke(Sub() Raise(c, "OnMouseDown", e))
-        Thread.Sleep(milliseconds)
-        If OpenForms().Count = before Then f.BeginInvoke(Sub() Raise(c, "OnMouseUp", e))
-        Thread.Sleep(300)
-    End Sub
-
-    Private Shared Function PdfText(ByVal file As String) As String
-        Dim p As Process = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & file & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim text As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Return text
-    End Function
-
     ''' <summary>
-    ''' 001, the network user authenticator, started (mono-service, as its README does) in demo mode for this
-    ''' machine's instrument, with a HOME of its own; stopped on Dispose.
+    ''' Gives the form's control of that name its Name where the form made it in code without one (the menu
+    ''' screens' picture boxes), so that the harness's Press and Hold find it.
     ''' </summary>
-    Private Class Authenticator
-        Implements IDisposable
-        Private ReadOnly proc As Process
+    Private Sub Named(ByVal f As Form, ByVal name As String)
+        If f.Controls.Find(name, True).Any() Then Return
+        Dim c As Control = CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(f, Nothing), Control)
+        f.Invoke(Sub() c.Name = name)
+    End Sub
 
-        Public Sub New(ByVal sharedpassword As String)
-            Dim src As String = Path.GetFullPath(Path.Combine(DataDir, "..", "..", "001_NetworkUserAuthenticator", "src"))
-            Dim exe As String = Path.Combine(src, "bin", "Debug", "net48", "NetworkUserAuthenticator.exe")
-            If Not File.Exists(exe) Then Process.Start(New ProcessStartInfo("dotnet", "build """ & src & """ -nologo -v:q") With {.UseShellExecute = False}).WaitForExit()
-            Dim home As String = Path.Combine(Path.GetTempPath(), "adp600-nua-users")
-            If Directory.Exists(home) Then Directory.Delete(home, True)
-            Directory.CreateDirectory(home)
-            Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -l:" & Path.Combine(home, "lock") & " """ & exe & """ debug=off sharedpassword=" & sharedpassword & " instruments=127.0.0.1 demomode=on")
-            psi.UseShellExecute = False
-            psi.WorkingDirectory = home
-            psi.EnvironmentVariables("HOME") = home
-            psi.EnvironmentVariables.Remove("LD_PRELOAD")
-            proc = Process.Start(psi)
-            ' a probe connection would hold the service (it waits for data): watch for its listening socket instead
-            WaitUntil(Function() File.ReadAllLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).Any(Function(f) f(1).EndsWith(":0017") AndAlso f(3) = "0A"), 60, "001 to listen on port 23")
-        End Sub
+    ''' <summary>A touch on the form's control of that name (the harness's Press).</summary>
+    Private Sub Touch(ByVal f As Form, ByVal name As String)
+        Named(f, name)
+        Press(f, name)
+    End Sub
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Process.Start("kill", "-TERM " & proc.Id).WaitForExit()
-            If Not proc.WaitForExit(10000) Then proc.Kill()
-            proc.WaitForExit()
-        End Sub
-    End Class
+    ''' <summary>A touch held on the menu item (the harness's Hold).</summary>
+    Private Sub HoldItem(ByVal f As Form, ByVal name As String, ByVal milliseconds As Integer)
+        Named(f, name)
+        Hold(f, name, milliseconds)
+    End Sub
+
 End Class
