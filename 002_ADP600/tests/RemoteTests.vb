@@ -222,19 +222,13 @@ Public Class RemoteTests
         Return ok
     End Function
 
-    ''' <summary>Types into the text entry dialog (its keyboard path) and presses Select.</summary>
+    ''' <summary>Types into the text entry dialog (its keyboard path), presses Select and waits for it to close.</summary>
     Private Shared Sub Type(ByVal text As String)
         Dim f As frm_UIAlphaEntry = WaitForForm(Of frm_UIAlphaEntry)()
-        Dim box As Control = Ctl(f, "txtValue")
-        f.Invoke(Sub()
-                     For Each ch As Char In text
-                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, New Object() {New KeyPressEventArgs(ch)})
-                     Next
-                 End Sub)
         Dim closed As New ManualResetEvent(False)
         Dim handler As FormClosedEventHandler = Sub(s, e) closed.Set()
         AddHandler f.FormClosed, handler
-        Press(f, "picSelect")
+        Typ(f, text)
         Dim done As Boolean = closed.WaitOne(10000)
         RemoveHandler f.FormClosed, handler
         Assert.True(done, "the entry closed")
