@@ -49,6 +49,7 @@ Partial Class frmMenuDataSaved
         Me.listviewItems.FullRowSelect = True
         Me.listviewItems.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.listviewItems.Location = New System.Drawing.Point(0, 77)
+        Me.listviewItems.MultiSelect = False
         Me.listviewItems.Name = "listviewItems"
         Me.listviewItems.Size = New System.Drawing.Size(480, 504)
         Me.listviewItems.TabIndex = 20

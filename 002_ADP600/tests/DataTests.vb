@@ -335,6 +335,34 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub DownPastTheFirstPageScrollsOneRowAPressAndViewOpensTheSelectedEntry()
+        Prepare()
+        ' 40 copies of the first result (batches r1 to r40) and of the first event (texts e1 to e40)
+        Sql(ResultsDb, "CREATE TEMP TABLE t AS SELECT * FROM results LIMIT 1; DELETE FROM results; WITH RECURSIVE n(k) AS (SELECT 1 UNION ALL SELECT k+1 FROM n WHERE k<40) INSERT INTO results SELECT t.* FROM t, n; UPDATE results SET i=rowid-1, batch='r'||rowid")
+        Sql(EventsDb, "CREATE TEMP TABLE t AS SELECT * FROM syslog LIMIT 1; DELETE FROM syslog; WITH RECURSIVE n(k) AS (SELECT 1 UNION ALL SELECT k+1 FROM n WHERE k<40) INSERT INTO syslog SELECT t.* FROM t, n; UPDATE syslog SET i=rowid-1, text='e'||rowid")
+        RunOnUi(AddressOf DataMenu,
+                Sub()
+                    Press(Screen(Of frmMenuData)(), "picMenu0")
+                    Dim s As frmMenuDataSaved = Screen(Of frmMenuDataSaved)()
+                    WalkDown(s, s.listviewItems, s.labStatus, 2, "r", 32)
+                    Press(s, "picView")
+                    Dim r As frmMenuDataSavedResult = Screen(Of frmMenuDataSavedResult)()
+                    Assert.Equal("r35", frmMenuDataSaved.loadeditem.batch)
+                    Press(r, "picQuit")
+                    Press(s, "picQuit")
+                    Press(Screen(Of frmMenuData)(), "picMenu1")
+                    Dim l As frmMenuDataSyslog = Screen(Of frmMenuDataSyslog)()
+                    WalkDown(l, l.listviewItems, l.labStatus, 4, "e", 28)
+                    Press(l, "picView")
+                    Dim ev As frmMenuDataSyslogEvent = Screen(Of frmMenuDataSyslogEvent)()
+                    Assert.Equal("e35", ev.eventtext)
+                    Press(ev, "picQuit")
+                    Press(l, "picQuit")
+                    Press(Screen(Of frmMenuData)(), "picQuit")
+                End Sub)
+    End Sub
+
+    <Fact>
     Public Sub TenThousandSavedResultsOrEventsFillTheStoreAndTheOldestEventMakesRoom()
         Prepare()
         ' copies of the recorded results up to 10,000, and of the power-up event up to 11,000
@@ -407,6 +435,31 @@ Public Class DataTests
     Private Shared Sub DataMenu()
         Dim f As New frmMenuData
         f.ShowDialog()
+    End Sub
+
+    ''' <summary>
+    ''' 34 presses of Down on a list of 40 (oldest first) with pages of the given rows: each moves the one
+    ''' selected row down by one, from the page's last row on the list scrolls by one, and the status counts
+    ''' the selected row.
+    ''' </summary>
+    Private Shared Sub WalkDown(ByVal f As Form, ByVal lv As ListView, ByVal status As Label, ByVal column As Integer, ByVal prefix As String, ByVal page As Integer)
+        For k As Integer = 1 To 34
+            Press(f, "picDown")
+            Dim top As Integer = Math.Max(0, k - page + 1)
+            ' the selected rows, the top row, the selected entries, the status
+            Dim want As String = (k - top) & "|" & prefix & (top + 1) & "|" & prefix & (k + 1) & "|"
+            Dim count As String = String.Format(lang.dialogs(206).ToString, k + 1, 40)
+            Dim shown As String = ""
+            Try
+                WaitUntil(Function()
+                              f.Invoke(Sub() shown = String.Join(",", lv.SelectedIndices.Cast(Of Integer)()) & "|" & lv.Items(0).SubItems(column).Text & "|" &
+                                                     String.Join(",", lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(column).Text)) & "|" & status.Text)
+                              Return shown.StartsWith(want) AndAlso shown.EndsWith(count)
+                          End Function, 10)
+            Catch ex As TimeoutException
+                Assert.Equal("press " & k & ": " & want & "…" & count, "press " & k & ": " & shown)
+            End Try
+        Next
     End Sub
 
     ''' <summary>Options > Export settings: the row's list, the entry with this text.</summary>
