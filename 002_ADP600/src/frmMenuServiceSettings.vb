@@ -228,6 +228,8 @@ Partial Public Class frmMenuServiceSettings
             ' The three lamp timings follow as number entries, each only after the previous one
             ' was entered. The service config is saved here only if all three were.
             numin.showdialog(menus.item(menus.curpos).name, "Lamp off secs:", config.service.lampidleoffsecs, 128, "", False, False, False)
+        Else
+            numin.action = classnumin.actionresults.quit
         End If
         If numin.action = classnumin.actionresults.entered Then
             config.service.lampidleoffsecs = numin.value

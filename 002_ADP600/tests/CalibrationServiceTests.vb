@@ -334,6 +334,33 @@ Public Class CalibrationServiceTests
     End Sub
 
     <Fact>
+    Public Sub MiscellaneousSettingsSaveTheLampTimingsEnteredAndBackOnTheFirstPageLeavesThem()
+        Loaded()
+        modpolarimeter.initialiseports() ' the polarimeter link, which the Service menu switches the lamp on through
+        RunOnUi(Sub() Call New frmMenuService().ShowDialog(),
+                Sub()
+                    Press(Screen(Of frmMenuService)(), "picMenu2")
+                    Dim settings As frmMenuServiceSettings = Screen(Of frmMenuServiceSettings)()
+                    ' the eight lists left as they are, then the three lamp timings
+                    Press(settings, "picMenu4")
+                    For i As Integer = 1 To 8
+                        Choose("Next Setting...")
+                    Next
+                    For Each value As String In {"601", "31", "32"}
+                        Enter(value)
+                    Next
+                    WaitUntil(Function() config.service.lamponwarmupuvsecs = 32, 10, "the last lamp timing")
+                    ' again, and Back on the first page
+                    Press(settings, "picMenu4")
+                    WaitUntil(Function() alist.title = "Disable Setup When Reading", 10, "the first page")
+                    Press(WaitForForm(Of frm_UIListDialog)(), "picQuit")
+                    Press(Screen(Of frmMenuServiceSettings)(), "picQuit")
+                    Press(Screen(Of frmMenuService)(), "picQuit")
+                End Sub)
+        Assert.Equal("601|31|32", StoredConfig("service_lampidleoffsecs") & "|" & StoredConfig("service_lamponwarmupvissecs") & "|" & StoredConfig("service_lamponwarmupuvsecs"))
+    End Sub
+
+    <Fact>
     Public Sub InstrumentDetailsCheckTheSerialNumberAndAModelChangeChangesTheFilterList()
         Loaded()
         modpolarimeter.initialiseports() ' the polarimeter link, which the Service menu switches the lamp on through
