@@ -31,7 +31,12 @@ for i in $(seq 50); do [ -e "$bin/COM2" ] && [ -e "$com2" ] && break; sleep 0.1;
 cd "$bin"
 export MONO_IOMAP=all LANG=C.UTF-8 LD_LIBRARY_PATH=$repo/stubs/device${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 run=(env LD_PRELOAD=$repo/stubs/serialport/libptylines.so:$repo/stubs/cepaths/libcepaths.so mono ADP600.exe "$@")
-# The instrument serves port 23 on its Ethernet address and broadcasts LIMS output: it runs in a network of its own
-# with loopback only (unless this shell's network already is one), so nothing it sends leaves this machine.
-[ "$(ip -o link show | grep -vc ': lo:')" -eq 0 ] || run=(unshare -n sh -c 'ip link set lo up && exec "$0" "$@"' "${run[@]}")
+# The instrument serves port 23 on its Ethernet address and broadcasts LIMS output. Unless this shell's network
+# already is a namespace of its own, it runs in a new one with the README's Ethernet (eth0 192.168.0.10/24 and a
+# default route on a veth pair whose both ends stay inside), so nothing it sends leaves this machine. The machine's
+# network is PID 1's or, where that can't be read (a sandbox's PID 1), that of PID 2, kthreadd: kernel threads are
+# always in the first network. Where neither can be read the shell is taken to be in the machine's network.
+machine=$(readlink /proc/1/ns/net || readlink /proc/2/ns/net || readlink /proc/self/ns/net) 2>/dev/null
+[ "$(readlink /proc/self/ns/net)" != "$machine" ] || run=(unshare -n sh -c 'ip link set lo up && ip link add eth0 type veth peer name eth0pc &&
+	ip addr add 192.168.0.10/24 dev eth0 && ip link set eth0 up && ip link set eth0pc up && ip route add default dev eth0 && exec "$0" "$@"' "${run[@]}")
 if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 1024x1024x24" "${run[@]}"; fi
