@@ -1,22 +1,30 @@
 -- language.SDF: the texts of the screens, menus and messages (structlang.loadlanguage).
--- English only (column T044). Each text table has one row for every number from 0 to the
+-- No translations ship: each language's text column holds the English texts of column T044
+-- (copied by the statements at the end). Each text table has one row for every number from 0 to the
 -- highest index the code uses: SQL.Get_Column stores row n at array(n) and sizes the array
 -- from the row count, so the numbers must run without gaps; unused numbers hold ''.
 
 -- Column 0: language (as loadlanguage is called), column 1: its text column; from column 2 the
 -- language names in the order of the structlang lang_ constants (selectablelanguages_string
--- indexes them by those constants). Only the English text column is shipped.
+-- indexes them by those constants). One row per language, in the same order (loadlanguage takes
+-- column 2+i of row i as the language's own name); every row holds the English names.
 CREATE TABLE Available (LANGUAGE nvarchar(20), CODE nvarchar(4), T044 nvarchar(30), T033 nvarchar(30),
  T034 nvarchar(30), T049 nvarchar(30), T351 nvarchar(30), T007 nvarchar(30), T086 nvarchar(30),
  T090 nvarchar(30), T081 nvarchar(30), T082 nvarchar(30));
 INSERT INTO Available VALUES ('ENGLISH', 'T044', 'English', 'French', 'Spanish', 'German', 'Portuguese',
  'Russian', 'Chinese', 'Turkish', 'Japanese', 'Korean');
+INSERT INTO Available SELECT l.column1, l.column2, T044, T033, T034, T049, T351, T007, T086, T090, T081, T082
+ FROM (VALUES ('FRENCH', 'T033'), ('SPANISH', 'T034'), ('GERMAN', 'T049'), ('PORTUGUESE', 'T351'),
+ ('RUSSIAN', 'T007'), ('CHINESE', 'T086'), ('TURKISH', 'T090'), ('JAPANESE', 'T081'), ('KOREAN', 'T082')) l,
+ Available WHERE LANGUAGE = 'ENGLISH';
 
 -- Read as key/value rows by loaddatabaseversion (exactly these four keys).
 CREATE TABLE Version (lookup nvarchar(20), value nvarchar(20));
 INSERT INTO Version VALUES ('code', 'ENG'), ('version', '1'), ('revision', '0'), ('build', '1');
 
-CREATE TABLE TITLES (number int PRIMARY KEY, T044 nvarchar(255));
+CREATE TABLE TITLES (number int PRIMARY KEY, T044 nvarchar(255), T033 nvarchar(255), T034 nvarchar(255),
+ T049 nvarchar(255), T351 nvarchar(255), T007 nvarchar(255), T086 nvarchar(255), T090 nvarchar(255),
+ T081 nvarchar(255), T082 nvarchar(255));
 INSERT INTO TITLES (number, T044) VALUES
  (0, 'Menu'),
  (1, 'Main Menu'),
@@ -47,7 +55,9 @@ INSERT INTO TITLES (number, T044) VALUES
 WITH RECURSIVE n(x) AS (SELECT 0 UNION ALL SELECT x + 1 FROM n WHERE x < 57)
  INSERT OR IGNORE INTO TITLES (number, T044) SELECT x, '' FROM n;
 
-CREATE TABLE NAMES (number int PRIMARY KEY, T044 nvarchar(255));
+CREATE TABLE NAMES (number int PRIMARY KEY, T044 nvarchar(255), T033 nvarchar(255), T034 nvarchar(255),
+ T049 nvarchar(255), T351 nvarchar(255), T007 nvarchar(255), T086 nvarchar(255), T090 nvarchar(255),
+ T081 nvarchar(255), T082 nvarchar(255));
 INSERT INTO NAMES (number, T044) VALUES
  (1, 'Calibration'),
  (3, 'Setup'),
@@ -353,7 +363,9 @@ INSERT INTO NAMES (number, T044) VALUES
 WITH RECURSIVE n(x) AS (SELECT 0 UNION ALL SELECT x + 1 FROM n WHERE x < 434)
  INSERT OR IGNORE INTO NAMES (number, T044) SELECT x, '' FROM n;
 
-CREATE TABLE VALUE (number int PRIMARY KEY, T044 nvarchar(255));
+CREATE TABLE VALUE (number int PRIMARY KEY, T044 nvarchar(255), T033 nvarchar(255), T034 nvarchar(255),
+ T049 nvarchar(255), T351 nvarchar(255), T007 nvarchar(255), T086 nvarchar(255), T090 nvarchar(255),
+ T081 nvarchar(255), T082 nvarchar(255));
 INSERT INTO VALUE (number, T044) VALUES
  (0, 'off'),
  (1, 'on'),
@@ -445,7 +457,9 @@ INSERT INTO VALUE (number, T044) VALUES
 WITH RECURSIVE n(x) AS (SELECT 0 UNION ALL SELECT x + 1 FROM n WHERE x < 186)
  INSERT OR IGNORE INTO VALUE (number, T044) SELECT x, '' FROM n;
 
-CREATE TABLE DIALOG (number int PRIMARY KEY, T044 nvarchar(255));
+CREATE TABLE DIALOG (number int PRIMARY KEY, T044 nvarchar(255), T033 nvarchar(255), T034 nvarchar(255),
+ T049 nvarchar(255), T351 nvarchar(255), T007 nvarchar(255), T086 nvarchar(255), T090 nvarchar(255),
+ T081 nvarchar(255), T082 nvarchar(255));
 INSERT INTO DIALOG (number, T044) VALUES
  (1, 'Enter PIN:'),
  (2, 'Delete this item? '),
@@ -509,7 +523,7 @@ INSERT INTO DIALOG (number, T044) VALUES
  (162, 'Logged out: {0}'),
  (163, 'User: {0}'),
  (164, 'Badge paired.'),
- (165, 'The badge could not be paired.'),
+ (165, 'This badge is already paired with another user.'),
  (195, 'This user is locked out. '),
  (196, 'Ask the administrator to unlock the account.'),
  (197, 'The PIN has expired. '),
@@ -537,7 +551,7 @@ INSERT INTO DIALOG (number, T044) VALUES
  (229, 'Restore the setup from this backup? '),
  (230, 'A backup of the current setup is made first. '),
  (231, 'The instrument must then be restarted.'),
- (234, 'Setup Wizard'),
+ (234, 'Backing up...'),
  (235, 'Select backup'),
  (236, 'Creating a backup '),
  (237, 'of the current setup...'),
@@ -579,11 +593,11 @@ INSERT INTO DIALOG (number, T044) VALUES
  (282, 'The operation failed.'),
  (284, 'Language'),
  (285, 'Date and Time'),
- (286, 'Users'),
+ (286, 'Method Settings'),
  (287, 'Recording'),
- (289, 'Follow the steps to set up the instrument. '),
- (290, 'Touch a step to change its settings. '),
- (291, 'Press Back when finished.'),
+ (289, 'Touch each step, '),
+ (290, 'then press Back.'),
+ (291, ''),
  (292, 'The lower limit must be below the upper limit. '),
  (293, 'The limit is deleted if you leave now.'),
  (294, 'Stabilising: {0} s'),
@@ -591,9 +605,9 @@ INSERT INTO DIALOG (number, T044) VALUES
  (296, 'Temperature within {0}: {1} of {2}'),
  (297, 'The calibrator PIN no longer protects the instrument.'),
  (298, 'Enter a value from {0} to {1}.'),
- (299, 'The file is not a valid scale file.'),
- (300, '{0} already exists. '),
- (301, 'It was not added.'),
+ (299, 'The file is not a valid scale or TC file.'),
+ (300, '{0} was added from the USB disk. '),
+ (301, 'It can now be selected in a method.'),
  (302, '{0} was added. '),
  (303, 'It can now be selected in a method.'),
  (304, 'The file already exists. '),
@@ -650,11 +664,11 @@ INSERT INTO DIALOG (number, T044) VALUES
  (460, 'Annually'),
  (461, 'Once every 18 months'),
  (462, 'Once every 2 years'),
- (465, 'Copy to USB'),
+ (465, 'Users'),
  (470, 'Cloning setup...'),
  (474, 'No backup with a compatible setup was found.'),
- (475, 'Method '),
- (476, 'Settings'),
+ (475, 'Copy to '),
+ (476, 'USB'),
  (477, 'Copying file {0} of {1}'),
  (478, 'Copy the software to a USB disk '),
  (479, 'and install it on a PC '),
@@ -709,8 +723,8 @@ INSERT INTO DIALOG (number, T044) VALUES
  (624, 'Testing connection...'),
  (625, 'The authentication server '),
  (626, 'is not operational.'),
- (627, 'The connection test passed. '),
- (628, 'The server accepted the test account.'),
+ (627, 'The server answered the connection test. '),
+ (628, 'Press OK to keep the settings.'),
  (631, 'The PIN must have at least {0} characters. '),
  (632, 'Please enter a longer PIN.'),
  (633, 'PIN changed.'),
@@ -744,28 +758,30 @@ INSERT INTO DIALOG (number, T044) VALUES
  (661, 'Copying'),
  (662, 'Moving'),
  (663, 'Clear the saved results after export? '),
- (664, 'Cancel stops the export.'),
+ (664, 'Back cancels the export.'),
  (665, 'Value:'),
  (666, 'The entry contains characters that are not allowed.'),
  (667, 'Touch the screen to continue'),
  (668, 'The users are recreated for network authorisation. '),
  (669, 'An administrator account '),
  (670, 'must be checked on the server.'),
- (671, 'The administrator account '),
- (672, 'could not be verified.'),
- (673, 'The administrator account was verified.'),
- (674, 'Use this account as the administrator? '),
+ (671, 'The administrator name is already used '),
+ (672, 'by a user of the instrument.'),
+ (673, 'The administrator account could not be verified.'),
+ (674, 'The administrator account was verified. '),
  (675, 'The other users are removed.'),
  (676, 'Check the server address '),
  (677, 'and the shared password.'),
  (678, 'The connection test failed. '),
- (679, 'The server rejected '),
- (680, 'the test account.'),
+ (679, 'The server did not '),
+ (680, 'respond.'),
  (681, 'Marking as exported');
 WITH RECURSIVE n(x) AS (SELECT 0 UNION ALL SELECT x + 1 FROM n WHERE x < 681)
  INSERT OR IGNORE INTO DIALOG (number, T044) SELECT x, '' FROM n;
 
-CREATE TABLE KEYREFS (number int PRIMARY KEY, T044 nvarchar(255));
+CREATE TABLE KEYREFS (number int PRIMARY KEY, T044 nvarchar(255), T033 nvarchar(255), T034 nvarchar(255),
+ T049 nvarchar(255), T351 nvarchar(255), T007 nvarchar(255), T086 nvarchar(255), T090 nvarchar(255),
+ T081 nvarchar(255), T082 nvarchar(255));
 INSERT INTO KEYREFS (number, T044) VALUES
  (0, ''),
  (1, 'Back'),
@@ -827,3 +843,15 @@ INSERT INTO MENUSETUP (number, LOOKUP, DATA) VALUES
  (76, 'advanced specific rotation-m', '11,6,54,53,178,177,310,236,1,1,1,1,1,0');
 WITH RECURSIVE n(x) AS (SELECT 0 UNION ALL SELECT x + 1 FROM n WHERE x < 76)
  INSERT OR IGNORE INTO MENUSETUP (number, LOOKUP, DATA) SELECT x, '', '0,0' FROM n;
+
+-- The other languages' columns: the English texts (no translations ship).
+UPDATE TITLES SET T033 = T044, T034 = T044, T049 = T044, T351 = T044, T007 = T044, T086 = T044, T090 = T044,
+ T081 = T044, T082 = T044;
+UPDATE NAMES SET T033 = T044, T034 = T044, T049 = T044, T351 = T044, T007 = T044, T086 = T044, T090 = T044,
+ T081 = T044, T082 = T044;
+UPDATE VALUE SET T033 = T044, T034 = T044, T049 = T044, T351 = T044, T007 = T044, T086 = T044, T090 = T044,
+ T081 = T044, T082 = T044;
+UPDATE DIALOG SET T033 = T044, T034 = T044, T049 = T044, T351 = T044, T007 = T044, T086 = T044, T090 = T044,
+ T081 = T044, T082 = T044;
+UPDATE KEYREFS SET T033 = T044, T034 = T044, T049 = T044, T351 = T044, T007 = T044, T086 = T044, T090 = T044,
+ T081 = T044, T082 = T044;

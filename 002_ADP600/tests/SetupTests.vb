@@ -381,6 +381,7 @@ Public Class SetupTests
                      Dim r As frmMenuSetupReading = Screen(Of frmMenuSetupReading)()
                      Row(r, 0)
                      ImportScaleFromUsb("tenfold.usc")
+                     Assert.StartsWith("tenfold was added", msgpopup.message)
                      Dim l As frm_UIListOptDialog = OptList()
                      Assert.Equal("tenfold", CType(alist.items(0), classalist.classitem).value)
                      ' the same file again: refused
@@ -464,7 +465,8 @@ Public Class SetupTests
                  Sub()
                      Dim s As frmMenuSetupSystem = Screen(Of frmMenuSetupSystem)()
                      Row(s, 0)
-                     PickText("english") ' the only language the language database holds
+                     PickText("german") ' its column holds the English texts
+                     Answer()
                      Row(s, 1)
                      Pick(1)
                      WaitUntil(Function() File.Exists(log), 10, "the remote display started")
@@ -477,7 +479,9 @@ Public Class SetupTests
                  End Sub)
         Assert.Contains("cerdisp.exe -c", File.ReadAllText(log))
         config.loadfromdatabase()
-        Assert.Equal("ENGLISH", config.disp.language.ToUpper)
+        Assert.Equal("GERMAN", config.disp.language.ToUpper)
+        Assert.Equal("Language", lang.names(31))
+        Assert.Contains("Language changed to german.", Sqlite("/SDMemory/ADP600/Databases/syslog.sdf", "SELECT text FROM syslog"))
         Assert.Equal(1, CInt(config.disp.remotedisp))
         Assert.Equal(40, config.disp.backlight)
         Assert.Equal(5, config.disp.screensaver)
