@@ -6,8 +6,9 @@ Namespace My
         ''' The measurement screen is shown modally: power-off (hold Menu) closes it with DialogResult OK,
         ''' and the polarimeter is then put to rest before the program ends. Software update, remote
         ''' development and the packing preset set dontshutdown and call Application.Exit from nested modal
-        ''' windows, whose loops Mono leaves open: the program ends as the measurement screen closes, without
-        ''' the power-off shutdown.
+        ''' windows, whose loops Mono leaves open: the program ends once Application.Exit has closed the
+        ''' measurement screen (posted: ending inside it, which holds Mono's list of forms, stalls the end),
+        ''' without the power-off shutdown.
         ''' </summary>
         Protected Overrides Sub OnRun()
             OnCreateMainForm()
