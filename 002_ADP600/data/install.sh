@@ -16,6 +16,10 @@ mkdir -p "$db" "$base/Cache" "$base/Temp" "$base/Pictures/Screensavers" \
 	"$base/User/Pictures" "$base/User/Scales" "$base/User/TCs" \
 	"$base/User Guides" "$base/User Software"
 
+# The screensaver's built-in pictures (*.jpg, the 480x800 screen): a blank placeholder while there is none.
+[ -n "$(find "$base/Pictures/Screensavers" -maxdepth 1 -name '*.jpg' -print -quit)" ] ||
+	cp "$here/screensaver.jpg" "$base/Pictures/Screensavers/"
+
 # exists NAME: true when a file of that name, in any letter case, is in the Databases folder
 exists() {
 	[ -n "$(find "$db" -maxdepth 1 -iname "$1" -print -quit)" ]

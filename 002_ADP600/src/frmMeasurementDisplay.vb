@@ -87,6 +87,7 @@ Partial Public Class frmMeasurementDisplay
         timerButtonHeld.Interval = 2000
         lang.loadlanguage(config.disp.language)
         timerUpdateHeader.Enabled = True
+        frmBlankScreen.timerDrawInfoHeader.Enabled = True
 
         If config.service.startuplock Then frmUnlockScreen.ShowDialog()
         If config.service.setupwizard Then frmMenuSetupWizard.ShowDialog()

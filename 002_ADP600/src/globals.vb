@@ -2156,7 +2156,8 @@ Partial Friend Module globals
             g.DrawLine(New Pen(buttoncolours(colour, buttonstate, globals.buttonpart.bottom)), arrowx + 26, 13, arrowx + 26, bmtarget.Height - 14)
             nameend = arrowx - 6
         End If
-        drawbuttontext(g, value, ftmenubutton, buttonstate, colour, New Rectangle(valuex, 0, valuewidth + 1, bmtarget.Height), False, True)
+        ' drawbuttontext draws nothing in an area no wider than "...", so a short value gets at least that room.
+        drawbuttontext(g, value, ftmenubutton, buttonstate, colour, New Rectangle(valuex, 0, Math.Max(valuewidth, stringwidth("...", ftmenubutton, g)) + 1, bmtarget.Height), False, True)
         drawbuttontext(g, text, ftmenubutton, buttonstate, colour, New Rectangle(namex, 0, nameend - namex, bmtarget.Height), False, True)
         g.Dispose()
     End Sub

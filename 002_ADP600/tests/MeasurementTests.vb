@@ -288,9 +288,11 @@ Public Class MeasurementTests
     End Sub
 
     ''' <summary>
+    ''' The header's clock: the date and time go on being drawn while the screen stays open (its clock
+    ''' part, blanked here, shows again the time as drawHeaderTime draws it now);
     ''' M05 the method chosen from the list;
     ''' M11 the backup reminder before a read (ignored: the read goes on, reminded again in 3 h);
-    ''' S07 the screensaver logs out and a touch ends it.
+    ''' S07 the screensaver logs out, shows its picture (the shipped blank one) and a touch ends it.
     ''' </summary>
     <Fact>
     Public Sub MethodBackupReminderAndScreensaver()
@@ -298,6 +300,8 @@ Public Class MeasurementTests
         Db("CONFIG.SDF", "INSERT INTO methods SELECT 'sucrose test', active, scale, tc, settemp, resol, stab_mode, stab_parameter, stab_value, stab_noof, limits_0_parameter, limits_0_lower, limits_0_upper, limits_1_parameter, limits_1_lower, limits_1_upper, limits_2_parameter, limits_2_lower, limits_2_upper, eqconst_0, eqconst_1, eqconst_2, eqconst_3, eqconst_4, eqconst_5, secmode, secscale, sectc, secresol, resoltemp, multi, tubelength, range, wavelength, scans, 2 FROM methods WHERE name = 'normal'")
         Run(Sub()
                 Dim main As frmMeasurementDisplay = MainScreen()
+                OnUi(main, Sub() headerinfographic.Clear(Drawing.Color.Black))
+                WaitUntil(Function() ClockShown(main), 10, "the header's date and time")
                 Press(main, "picButMethod")
                 Choose("sucrose test")
                 WaitUntil(Function() methods.items(methods.selected).name = "sucrose test", 10, "the method")
@@ -313,6 +317,7 @@ Public Class MeasurementTests
                 main.BeginInvoke(Sub() GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(GetType(frmMeasurementDisplay).GetField("_timerScreensaver", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(main), New Object() {EventArgs.Empty}))
                 Dim saver As frmScreensaver = WaitForForm(Of frmScreensaver)()
                 Assert.Equal(0, users.loggedin)
+                Assert.Equal(New Drawing.Size(480, 800), CType(GetType(frmScreensaver).GetField("bmSource", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(saver), Drawing.Bitmap).Size) ' not the 624 x 1040 error picture
                 saver.BeginInvoke(Sub() GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(saver, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 240, 400, 0)}))
                 WaitUntil(Function() Not saver.Visible, 10, "the screensaver to end")
                 PowerOff(main)
@@ -358,6 +363,19 @@ Public Class MeasurementTests
                              GetType(Timer).GetMethod("OnTick", flags).Invoke(GetType(frmMeasurementDisplay).GetField("_timerButtonHeld", flags).GetValue(main), New Object() {EventArgs.Empty})
                          End Sub)
     End Sub
+
+    ''' <summary>The clock part of the screen's header (130 x 39 at x 350) shows the date and time as drawHeaderTime draws them now.</summary>
+    Private Shared Function ClockShown(ByVal main As frmMeasurementDisplay) As Boolean
+        Dim same As Boolean
+        OnUi(main, Sub()
+                       Using clock As New Drawing.Bitmap(130, 39), g As Drawing.Graphics = Drawing.Graphics.FromImage(clock)
+                           drawHeaderTime(g, COLOUR_HEADER_SUCCESS)
+                           Dim header As Drawing.Bitmap = CType(CType(Ctl(main, "picHeader"), PictureBox).Image, Drawing.Bitmap)
+                           same = Enumerable.Range(0, 130 * 39).All(Function(i) header.GetPixel(350 + i Mod 130, i \ 130).ToArgb() = clock.GetPixel(i Mod 130, i \ 130).ToArgb())
+                       End Using
+                   End Sub)
+        Return same
+    End Function
 
     ''' <summary>The refractometer on the network: answers its version (DC2 '0') and a reading (CR).</summary>
     Private Shared Sub Refractometer(ByVal listener As Net.Sockets.TcpListener, ByVal reading As String)

@@ -47,6 +47,20 @@ Public Class SetupTests
         Thread.Sleep(300)
     End Sub
 
+    ''' <summary>Something is drawn on the row's face at its right end, where a one-character value stands.</summary>
+    Private Shared Function ValueShown(ByVal f As Form, ByVal n As Integer) As Boolean
+        Dim colours As New HashSet(Of Integer)
+        OnUi(f, Sub()
+                    Dim row As Drawing.Bitmap = CType(CType(Ctl(f, "picMenu" & n), PictureBox).Image, Drawing.Bitmap)
+                    For x As Integer = row.Width - 23 To row.Width - 14
+                        For y As Integer = 13 To row.Height - 14
+                            colours.Add(row.GetPixel(x, y).ToArgb())
+                        Next
+                    Next
+                End Sub)
+        Return colours.Count > 1
+    End Function
+
     ''' <summary>Presses the control and waits until the screen has closed (it may open again at once).</summary>
     Private Shared Sub PressClosing(ByVal f As Form, ByVal name As String)
         Dim closed As Boolean = False
@@ -227,6 +241,9 @@ Public Class SetupTests
                      ' the wizard's method step edits the first method
                      Press(WaitForForm(Of frmMenuSetupWizard)(), "picNormal")
                      Dim m As frmMenuSetupMethodItem = Screen(Of frmMenuSetupMethodItem)()
+                     ' its one-character Scans value is shown
+                     Assert.Equal("1", menus.item(4).value)
+                     WaitUntil(Function() ValueShown(m, 4), 10, "the Scans value drawn")
                      Row(m, 5)
                      Dim a As frmMenuSetupMethodItemAdvanced = Screen(Of frmMenuSetupMethodItemAdvanced)()
                      ' a reading limit whose low end must stay below its high end
