@@ -78,6 +78,12 @@ Public Class Service
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If proc Is Nothing OrElse proc.HasExited Then Return
+        ' mono-service catches TERM only once OnStart has returned, after the socket listens: a TERM before that
+        ' ends it outright and leaves its lock file, and the next start with this HOME refuses at once
+        Dim until As Date = Now.AddSeconds(30)
+        While Now < until AndAlso (Convert.ToInt64(File.ReadAllLines("/proc/" & proc.Id & "/status").First(Function(l) l.StartsWith("SigCgt:")).Substring(7).Trim(), 16) And &H4000) = 0
+            Threading.Thread.Sleep(100)
+        End While
         Process.Start("kill", "-TERM " & proc.Id).WaitForExit()
         If Not proc.WaitForExit(10000) Then proc.Kill()
         proc.WaitForExit()

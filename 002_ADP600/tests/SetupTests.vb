@@ -320,6 +320,9 @@ Public Class SetupTests
 
     <Fact>
     Public Sub PortsReopenTheSerialPortAndWriteTheNetworkAddressesRebindTheAdapterAndRestartTheTcpServer()
+        ' Mono's registry keeps the addresses an earlier run entered (registry.sh seeds only what is missing): the
+        ' same addresses entered again change nothing, and nothing is rebound
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("Comm\FEC1\Parms\Tcpip", False)
         LoadedInstrument()
         Dim log As String = "/tmp/adp600-ceprograms.log"
         If File.Exists(log) Then File.Delete(log)
