@@ -62,9 +62,27 @@ Public Module Instrument
             steps()
             If Not ui.Join(timeoutSeconds * 1000) Then Throw New TimeoutException("the program's code did not return")
         Catch ex As Exception
-            Throw New Exception("open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot(), ex)
+            Dim failed As New Exception("open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot(), ex)
+            CloseLeftOpen(ui)
+            Throw failed
         End Try
         If failure IsNot Nothing Then Throw New Exception("the program failed", failure)
+    End Sub
+
+    ''' <summary>
+    ''' After failed steps: the program's screens left open (and its threads waiting in them) would meet the next
+    ''' test's steps, so the topmost is closed, as Back would, until the program's code has returned.
+    ''' </summary>
+    Private Sub CloseLeftOpen(ByVal ui As Thread)
+        Dim until As Date = Now.AddSeconds(60)
+        While ui.IsAlive AndAlso Now < until
+            Dim f As Form = OpenForms().LastOrDefault(Function(x) x.Visible)
+            Try
+                If f IsNot Nothing Then f.BeginInvoke(Sub() f.Close())
+            Catch ex As Exception ' closed meanwhile
+            End Try
+            ui.Join(2000)
+        End While
     End Sub
 
     ''' <summary>
