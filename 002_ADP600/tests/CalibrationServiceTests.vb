@@ -71,7 +71,7 @@ Public Class CalibrationServiceTests
                        Enter("1")
                        Press(menu, "picQuit")
                        Press(Screen(Of frmMenu)(), "picQuit")
-                       Assert.Equal("1", StoredConfig("calib_warningfreq"))
+                       WaitUntil(Function() StoredConfig("calib_warningfreq") = "1", 10, "the warning frequency stored on leaving the menu")
                        Read(main)
                        Assert.Equal(10.0, result.average.reading, 3)
                        cal.lastspanday = Now.AddDays(-2)
