@@ -574,6 +574,8 @@ Public Class CalibrationServiceTests
     Private Shared Sub Loaded()
         LoadedInstrument()
         menus.quittomeasurementdisplay = classmenu.enumquittomeasdisplay.no
+        digipolfullread.busy = False ' nor a read that a failed test's program left waiting for its ended screen
+        digipolfullread.stage = classThreadFullRead.stages.idle
     End Sub
 
     ''' <summary>The power-up screen's loading again, on the storage as it is now.</summary>
@@ -594,6 +596,7 @@ Public Class CalibrationServiceTests
         digipol.lampstatus = 0
         digipol.errors = ""
         digipolfullread.stage = classThreadFullRead.stages.idle
+        digipolfullread.busy = False
         Dim statistics As New stats.classStatsReading()
     End Sub
 

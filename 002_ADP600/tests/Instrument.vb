@@ -48,24 +48,38 @@ Public Module Instrument
     ''' </summary>
     Public Sub RunOnUi(ByVal program As Action, ByVal steps As Action, Optional ByVal timeoutSeconds As Integer = 120)
         Dim failure As Exception = Nothing
+        Dim before As List(Of Form) = OpenForms()
         Dim ui As New Thread(Sub()
                                  Try
                                      program()
                                  Catch ex As Exception
                                      failure = ex
+                                     If programthread Is Thread.CurrentThread Then programfailure = ex
                                  End Try
                              End Sub)
         ui.SetApartmentState(ApartmentState.STA)
         ui.IsBackground = True
+        programthread = ui
         ui.Start()
         Try
             steps()
             If Not ui.Join(timeoutSeconds * 1000) Then Throw New TimeoutException("the program's code did not return")
         Catch ex As Exception
-            Throw New Exception("open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot(), ex)
+            Dim message As String = "open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot()
+            ' the screens the failed steps left open would take the next test's presses: their program ends here
+            Dim left As Form = OpenForms().Except(before).LastOrDefault()
+            If left IsNot Nothing AndAlso ui.IsAlive Then left.BeginInvoke(Sub() Application.ExitThread())
+            ui.Join(10000)
+            Throw New Exception(message, ex)
+        Finally
+            programthread = Nothing
+            programfailure = Nothing
         End Try
         If failure IsNot Nothing Then Throw New Exception("the program failed", failure)
     End Sub
+
+    ''' <summary>What ended the program's UI thread while the steps ran: the steps' waits stop there.</summary>
+    Private programthread As Thread, programfailure As Exception
 
     ''' <summary>
     ''' A fresh storage loaded as at power-up: the power-up screen's own loading (databases, settings,
@@ -98,6 +112,7 @@ Public Module Instrument
     Public Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60, Optional ByVal what As String = "condition")
         Dim until As Date = Now.AddSeconds(seconds)
         While Not condition()
+            If programfailure IsNot Nothing Then Throw New Exception("the program failed", programfailure)
             If Now > until Then Throw New TimeoutException("waited " & seconds & " s for " & what)
             Thread.Sleep(100)
         End While
