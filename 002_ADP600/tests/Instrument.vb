@@ -68,8 +68,11 @@ Public Module Instrument
             Dim message As String = "open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot()
             ' the screens the failed steps left open would take the next test's presses: their program ends here
             Dim left As Form = OpenForms().Except(before).LastOrDefault()
-            If left IsNot Nothing AndAlso ui.IsAlive Then left.BeginInvoke(Sub() Application.ExitThread())
-            ui.Join(10000)
+            Try
+                If left IsNot Nothing AndAlso ui.IsAlive Then left.BeginInvoke(Sub() Application.ExitThread())
+                ui.Join(10000)
+            Catch
+            End Try
             Throw New Exception(message, ex)
         Finally
             programthread = Nothing
