@@ -53,10 +53,12 @@ Public Module Instrument
                                      program()
                                  Catch ex As Exception
                                      failure = ex
+                                     If programthread Is Thread.CurrentThread Then programfailure = ex
                                  End Try
                              End Sub)
         ui.SetApartmentState(ApartmentState.STA)
         ui.IsBackground = True
+        programthread = ui
         ui.Start()
         Try
             steps()
@@ -65,9 +67,15 @@ Public Module Instrument
             Dim failed As New Exception("open: " & String.Join(", ", OpenForms().Select(Function(f) f.Name & If(f.Visible, "", "(hidden)"))) & "; screen: " & Screenshot(), ex)
             CloseLeftOpen(ui)
             Throw failed
+        Finally
+            programthread = Nothing
+            programfailure = Nothing
         End Try
         If failure IsNot Nothing Then Throw New Exception("the program failed", failure)
     End Sub
+
+    ''' <summary>What ended the program's UI thread while the steps ran: the steps' waits stop there.</summary>
+    Private programthread As Thread, programfailure As Exception
 
     ''' <summary>
     ''' After failed steps: the program's screens left open (and its threads waiting in them) would meet the next
@@ -116,6 +124,7 @@ Public Module Instrument
     Public Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60, Optional ByVal what As String = "condition")
         Dim until As Date = Now.AddSeconds(seconds)
         While Not condition()
+            If programfailure IsNot Nothing Then Throw New Exception("the program failed", programfailure)
             If Now > until Then Throw New TimeoutException("waited " & seconds & " s for " & what)
             Thread.Sleep(100)
         End While
