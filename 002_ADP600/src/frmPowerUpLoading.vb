@@ -169,8 +169,10 @@ Public Class frmPowerUpLoading
 
         ' The hidden area must still be held when loading reaches this point, about a second in.
         ' The restore runs before the databases below are loaded.
+        ' The dialogs below run on the splash's own thread: a modal dialog disables and redraws every
+        ' open form, and this thread drawing the splash beside its timers can crash the program.
         If backuprestordown = 1 Then
-            backuprestoresettings()
+            Me.Invoke(New MethodInvoker(AddressOf backuprestoresettings))
         End If
         backuprestordown = 2
 
@@ -224,7 +226,7 @@ Public Class frmPowerUpLoading
         ' The logo must still be held when loading reaches this point for the service menu to
         ' open.
         If logodown = True Then
-            startupmenu()
+            Me.Invoke(New MethodInvoker(AddressOf startupmenu))
         End If
 
         progress = PROGRESS_FINISHED

@@ -142,7 +142,7 @@ Public Module Instrument
     End Function
 
     Public Function OpenForms() As List(Of Form)
-        SyncLock GetType(Application)
+        SyncLock Application.OpenForms ' the lock Mono's own adding and removing of forms takes
             Return Application.OpenForms.Cast(Of Form)().ToList()
         End SyncLock
     End Function
