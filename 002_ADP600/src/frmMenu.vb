@@ -479,6 +479,7 @@ Public Class frmMenu
                                 DialogResult = Windows.Forms.DialogResult.OK
                             Else
                                 SetupMenuItems()
+                                globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                                 timerUpdateHeader_Tick(Nothing, Nothing)
                             End If
                             hiddenmenuentered = ""

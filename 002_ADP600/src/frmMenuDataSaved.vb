@@ -911,9 +911,18 @@ Public Class frmMenuDataSaved
         e.Handled = True
     End Sub
 
+    ''' <summary>
+    ''' The keys are the form's (KeyPreview): an input key skips the list's own navigation (Mono's ListView
+    ''' moves its selection before the form sees the key), so only uppressed and downpressed move it.
+    ''' </summary>
+    Private Sub listviewItems_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs) Handles listviewItems.PreviewKeyDown
+        e.IsInputKey = True
+    End Sub
+
     Private Sub listviewItems_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles listviewItems.SelectedIndexChanged
 
         timerIdleExit.Enabled = False
+        If selecteditem() >= 0 Then listviewItems.Items.Item(selecteditem()).EnsureVisible()
 
         Dim itemcount As Long
         Dim itemindex As Integer

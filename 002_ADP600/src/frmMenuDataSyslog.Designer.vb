@@ -48,6 +48,7 @@ Partial Class frmMenuDataSyslog
         Me.listviewItems.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular)
         Me.listviewItems.FullRowSelect = True
         Me.listviewItems.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
+        Me.listviewItems.HideSelection = False
         Me.listviewItems.Location = New System.Drawing.Point(0, 77)
         Me.listviewItems.MultiSelect = False
         Me.listviewItems.Name = "listviewItems"

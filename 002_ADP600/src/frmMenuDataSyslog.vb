@@ -813,11 +813,20 @@ Public Class frmMenuDataSyslog
     End Function
 
     ''' <summary>
+    ''' The keys are the form's (KeyPreview): an input key skips the list's own navigation (Mono's ListView
+    ''' moves its selection before the form sees the key), so only uppressed and downpressed move it.
+    ''' </summary>
+    Private Sub listviewItems_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs) Handles listviewItems.PreviewKeyDown
+        e.IsInputKey = True
+    End Sub
+
+    ''' <summary>
     ''' Recomputes icursor, the absolute position in the filtered log, as the number of matching
     ''' rows ahead of the selected one. Oldest first with matching ids 10, 20 and 50, and 50
     ''' selected, the count is 2 and the status reads 3 of N.
     ''' </summary>
     Private Sub listviewItems_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles listviewItems.SelectedIndexChanged
+        If selecteditem() >= 0 Then listviewItems.Items(selecteditem()).EnsureVisible()
         If Not ignoreindexchange Then
             globals.menus.kickIdleExit(timerIdleExit)
             Dim count As Int64

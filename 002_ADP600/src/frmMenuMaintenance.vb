@@ -449,6 +449,7 @@ Public Class frmMenuMaintenance
                             DialogResult = System.Windows.Forms.DialogResult.OK
                         Else
                             SetupMenuItems(False)
+                            menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                             timerUpdateHeader_Tick(Nothing, Nothing)
                         End If
                         hiddenmenuentered = ""

@@ -753,6 +753,7 @@ Partial Public Class frmMenuServiceSettings
                             Me.DialogResult = DialogResult.OK
                         Else
                             Me.SetupMenuItems()
+                            Call menus.drawbuttons(Me.picQuit, Me.picHome, Me.picMenuItems, menus.toppos)
                             timerUpdateHeader_Tick(Nothing, Nothing)
                         End If
 

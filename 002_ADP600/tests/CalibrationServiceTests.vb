@@ -368,9 +368,8 @@ Public Class CalibrationServiceTests
                 Sub()
                     Press(Screen(Of frmMenuService)(), "picMenu2")
                     Dim settings As frmMenuServiceSettings = Screen(Of frmMenuServiceSettings)()
-                    For Each k As Keys In {Keys.D9, Keys.D4, Keys.D1, Keys.D8}
-                        Key(settings, k)
-                    Next
+                    Dim own As String = Rows(settings)
+                    Typed(settings, "9", "4", "1", "8")
                     Dim details As frmMenuServiceSettingsInstr = Screen(Of frmMenuServiceSettingsInstr)()
                     ' a note added to the list of additional notes
                     Press(details, "picMenu3")
@@ -402,7 +401,10 @@ Public Class CalibrationServiceTests
                     Choose("546")
                     Press(Screen(Of frm_UIListDialog)(), "picQuit")
                     WaitUntil(Function() globals.instrument.model = "ADP690", 10, "the 690 model")
-                    Press(details, "picHome")
+                    ' Back: the Service Settings show their own rows again
+                    Press(details, "picQuit")
+                    WaitUntil(Function() Rows(settings) = own, 10, "the Service Settings' rows")
+                    Press(settings, "picHome")
                 End Sub)
         Assert.Equal({"589", "546"}, digipol.filters.available())
         Assert.Equal("589,546", Sqlite(Storage & "/Databases/sensor.sdf", "SELECT group_concat(wavelength) FROM filters"))

@@ -349,6 +349,10 @@ Public Class DataTests
                     Dim r As frmMenuDataSavedResult = Screen(Of frmMenuDataSavedResult)()
                     Assert.Equal("r35", frmMenuDataSaved.loadeditem.batch)
                     Press(r, "picQuit")
+                    Highlighted(s, s.listviewItems, 2, "r35")
+                    Press(s, "picOption")
+                    Press(Screen(Of frmMenuDataSavedOptions)(), "picQuit")
+                    Highlighted(s, s.listviewItems, 2, "r35")
                     Press(s, "picQuit")
                     Press(Screen(Of frmMenuData)(), "picMenu1")
                     Dim l As frmMenuDataSyslog = Screen(Of frmMenuDataSyslog)()
@@ -357,6 +361,10 @@ Public Class DataTests
                     Dim ev As frmMenuDataSyslogEvent = Screen(Of frmMenuDataSyslogEvent)()
                     Assert.Equal("e35", ev.eventtext)
                     Press(ev, "picQuit")
+                    Highlighted(l, l.listviewItems, 4, "e35")
+                    Press(l, "picOption")
+                    Press(Screen(Of frmMenuDataSyslogOptions)(), "picQuit")
+                    Highlighted(l, l.listviewItems, 4, "e35")
                     Press(l, "picQuit")
                     Press(Screen(Of frmMenuData)(), "picQuit")
                 End Sub)
@@ -438,28 +446,62 @@ Public Class DataTests
     End Sub
 
     ''' <summary>
-    ''' 34 presses of Down on a list of 40 (oldest first) with pages of the given rows: each moves the one
-    ''' selected row down by one, from the page's last row on the list scrolls by one, and the status counts
-    ''' the selected row.
+    ''' 34 presses of Down on a list of 40 (oldest first) with pages of the given rows, by the keyboard's Down
+    ''' key (odd presses) and the Down button (even ones): each moves the one selected row down by one and
+    ''' keeps it in the list's view, from the page's last row on the list scrolls by one, and the status
+    ''' counts the selected row.
     ''' </summary>
     Private Shared Sub WalkDown(ByVal f As Form, ByVal lv As ListView, ByVal status As Label, ByVal column As Integer, ByVal prefix As String, ByVal page As Integer)
         For k As Integer = 1 To 34
-            Press(f, "picDown")
+            If k Mod 2 = 1 Then
+                Typed(f, "Down")
+            Else
+                Press(f, "picDown")
+            End If
             Dim top As Integer = Math.Max(0, k - page + 1)
-            ' the selected rows, the top row, the selected entries, the status
-            Dim want As String = (k - top) & "|" & prefix & (top + 1) & "|" & prefix & (k + 1) & "|"
+            ' the selected rows, the top row, the selected entries, the selected row in view, the status
+            Dim want As String = (k - top) & "|" & prefix & (top + 1) & "|" & prefix & (k + 1) & "|True|"
             Dim count As String = String.Format(lang.dialogs(206).ToString, k + 1, 40)
             Dim shown As String = ""
             Try
                 WaitUntil(Function()
                               f.Invoke(Sub() shown = String.Join(",", lv.SelectedIndices.Cast(Of Integer)()) & "|" & lv.Items(0).SubItems(column).Text & "|" &
-                                                     String.Join(",", lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(column).Text)) & "|" & status.Text)
+                                                     String.Join(",", lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(column).Text)) & "|" &
+                                                     lv.SelectedItems.Cast(Of ListViewItem)().All(Function(i) i.Bounds.Top >= 0 AndAlso i.Bounds.Bottom <= lv.ClientSize.Height) & "|" & status.Text)
                               Return shown.StartsWith(want) AndAlso shown.EndsWith(count)
                           End Function, 10)
             Catch ex As TimeoutException
                 Assert.Equal("press " & k & ": " & want & "…" & count, "press " & k & ": " & shown)
             End Try
         Next
+    End Sub
+
+    ''' <summary>
+    ''' The entry is the one selected row, and the screen shows it highlighted: most of the row's top line is
+    ''' not the list's background.
+    ''' </summary>
+    Private Shared Sub Highlighted(ByVal f As Form, ByVal lv As ListView, ByVal column As Integer, ByVal entry As String)
+        Dim shown As String = ""
+        Try
+            WaitUntil(Function()
+                          Dim line As New Drawing.Rectangle
+                          f.Invoke(Sub()
+                                       shown = String.Join(",", lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(column).Text))
+                                       If shown <> "" Then line = lv.RectangleToScreen(lv.SelectedItems(0).Bounds)
+                                   End Sub)
+                          If shown <> entry Then Return False
+                          Using bm As New Drawing.Bitmap(line.Width, 1)
+                              Using g As Drawing.Graphics = Drawing.Graphics.FromImage(bm)
+                                  g.CopyFromScreen(line.X, line.Y + 1, 0, 0, bm.Size)
+                              End Using
+                              Dim background As Integer = Enumerable.Range(0, bm.Width).Count(Function(i) bm.GetPixel(i, 0).ToArgb() = lv.BackColor.ToArgb())
+                              shown &= ", " & background & " of " & bm.Width & " pixels of its top line the background"
+                              Return background < bm.Width \ 2
+                          End Using
+                      End Function, 10)
+        Catch ex As TimeoutException
+            Assert.Equal(entry & " selected and highlighted", shown)
+        End Try
     End Sub
 
     ''' <summary>Options > Export settings: the row's list, the entry with this text.</summary>

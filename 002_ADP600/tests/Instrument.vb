@@ -198,6 +198,33 @@ Public Module Instrument
     End Sub
 
     ''' <summary>
+    ''' Keys typed on a keyboard of the X display (XTest, keysym names such as "Down" or "9"): each goes, as a
+    ''' real keyboard's, through the X server to the program's focused control, its release too (to the screen
+    ''' its press opened, if it opened one), with the pointer over the form.
+    ''' </summary>
+    Public Sub Typed(ByVal f As Form, ByVal ParamArray keysyms() As String)
+        Dim x As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim middle As Drawing.Point = CType(f.Invoke(Function() f.PointToScreen(New Drawing.Point(f.Width \ 2, f.Height \ 2))), Drawing.Point)
+        XTestFakeMotionEvent(x, -1, middle.X, middle.Y, IntPtr.Zero)
+        For Each k As String In keysyms
+            For Each down As Boolean In {True, False}
+                XTestFakeKeyEvent(x, XKeysymToKeycode(x, XStringToKeysym(k)), down, IntPtr.Zero)
+            Next
+            XFlush(x)
+            Thread.Sleep(300)
+        Next
+        XCloseDisplay(x)
+    End Sub
+
+    Public Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
+    Public Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+    Public Declare Function XStringToKeysym Lib "libX11.so.6" (ByVal name As String) As IntPtr
+    Public Declare Function XKeysymToKeycode Lib "libX11.so.6" (ByVal display As IntPtr, ByVal keysym As IntPtr) As Byte
+    Public Declare Function XFlush Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+    Public Declare Function XTestFakeKeyEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal keycode As Integer, ByVal down As Boolean, ByVal delay As IntPtr) As Integer
+    Public Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal screen As Integer, ByVal x As Integer, ByVal y As Integer, ByVal delay As IntPtr) As Integer
+
+    ''' <summary>
     ''' The open form of this type with its controls named after the members that hold them (the menu
     ''' screens make their rows, Quit and Home in code, without names), so that Press can find them.
     ''' </summary>
@@ -212,6 +239,20 @@ Public Module Instrument
                      Next
                  End Sub)
         Return f
+    End Function
+
+    ''' <summary>What the menu screen's first three rows show (their faces as PNG): whose rows are drawn.</summary>
+    Public Function Rows(ByVal f As Form) As String
+        Dim faces As New List(Of String)
+        OnUi(f, Sub()
+                    For n As Integer = 0 To 2
+                        Using png As New MemoryStream()
+                            CType(Ctl(f, "picMenu" & n), PictureBox).Image.Save(png, Drawing.Imaging.ImageFormat.Png)
+                            faces.Add(Convert.ToBase64String(png.ToArray()))
+                        End Using
+                    Next
+                End Sub)
+        Return String.Join("|", faces)
     End Function
 
     ''' <summary>Taps the row of the open list that shows this text (scrolling down to it).</summary>

@@ -248,11 +248,12 @@ Public Class UsersTests
                     f.ShowDialog()
                 End Sub,
                 Sub()
-                    Dim menu As frmMenu = WaitForForm(Of frmMenu)()
-                    For Each k As Keys In New Keys() {Keys.D9, Keys.D1, Keys.D2, Keys.D9}
-                        Key(menu, k)
-                    Next
+                    Dim menu As frmMenu = Screen(Of frmMenu)()
+                    Dim own As String = Rows(menu)
+                    Typed(menu, "9", "1", "2", "9")
                     PressAndClose(WaitForForm(Of frmMenuService)(10), "picQuit")
+                    ' Back: the main menu shows its own rows again, not the Service menu's
+                    WaitUntil(Function() Rows(menu) = own, 10, "the main menu's rows")
                     For Each item As Integer In New Integer() {2, 5, 1, 4}
                         HoldItem(menu, "picMenu" & (item - 1), 2500)
                     Next
