@@ -47,9 +47,9 @@ Public Class frmMenuSetupSystemTime
         ' The label of item 3 is chosen here and not in UpdateMenuValues, so a change of time
         ' server needs SetupMenuItems to run again.
         If globals.config.datetime.timeserver = "" Then
-            globals.menus.item(3).setup(globals.lang.names(38), 0)     'Local time offset
+            globals.menus.item(3).setup(globals.lang.names(38), 0)     'Set date and time
         Else
-            globals.menus.item(3).setup(globals.lang.names(411), 1)     'Use network time?
+            globals.menus.item(3).setup(globals.lang.names(411), 1)     'Local time offset
         End If
 
 

@@ -178,7 +178,7 @@ Public Class frmMenuSetupUsersSettingsCustom
                 Case globals.lang.names(154) 'remember last user
                     globals.menus.togglesetting(globals.users.rememberlastuser, 0, 720, globals.menus.action)
 
-                Case globals.lang.names(155) 'password prohibited
+                Case globals.lang.names(155) 'PIN reset only
                     globals.menus.togglesetting(globals.users.pinresetonly, 0, 1, globals.menus.action)
 
                 Case globals.lang.names(156) 'recycling
@@ -393,7 +393,7 @@ Public Class frmMenuSetupUsersSettingsCustom
             globals.menus.item(2).setup(globals.lang.names(166), 3, "", 0) 'keep logged in
             globals.menus.item(3).setup(globals.lang.names(153), 3, "", 0) 'change each password
             globals.menus.item(4).setup(globals.lang.names(154), 3, "", 0) 'remember last user
-            globals.menus.item(5).setup(globals.lang.names(155), 3, "", 0) 'password prohibited
+            globals.menus.item(5).setup(globals.lang.names(155), 3, "", 0) 'PIN reset only
             globals.menus.item(6).setup(globals.lang.names(156), 3, "", 0) 'recycling
             globals.menus.item(7).setup(globals.lang.names(157), 3, "", 0) 'failed attempts
             globals.menus.item(8).setup(globals.lang.names(158), 3, "", 0) 'fast change

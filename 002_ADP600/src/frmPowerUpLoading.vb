@@ -557,7 +557,7 @@ Public Class frmPowerUpLoading
         headerinfographic.FillRectangle(New SolidBrush(COLOUR_HEADER_SUCCESS), 0, 0, headerinfobitmap.Width, 74)
         drawHeaderTime(headerinfographic, COLOUR_HEADER_SUCCESS, True)
 
-        ' Result 1 opens restore and result 2 opens service tools. Any other result just continues
+        ' Result 1 opens restore and result 2 opens the default settings. Any other result just continues
         ' power-up.
         Dim result As Integer = msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(481, 5), lang.keyrefsmuli({42, 43}), 9, True, False, False, False, False, True)
         If result = 1 Then
