@@ -152,9 +152,7 @@ Partial Public Class classpdfoutput
                         pdfPage.Canvas.DrawText(users.member(i).lastpinchange.ToString(config.datetime.currentdateformat + " HH:mm:ss"), fntmetadata, Nothing, brushBlack, headerpos(7), currY, 0, O2S.Components.PDF4NET.Graphics.PDFTextAlign.MiddleLeft)
                         ' A userlockout of zero or less means no user is shown as locked out.
                         If users.userlockout > 0 And users.member(i).failedlogin >= users.userlockout Then
-                            ' This needs lang.values(2) to convert to a number. If the conversion
-                            ' fails, the error falls into the Catch above.
-                            pdfPage.Canvas.DrawText(CDbl(lang.values(2)) + 1, fntmetadata, Nothing, brushBlack, headerpos(8), currY, 0, O2S.Components.PDF4NET.Graphics.PDFTextAlign.MiddleLeft)
+                            pdfPage.Canvas.DrawText(lang.values(3), fntmetadata, Nothing, brushBlack, headerpos(8), currY, 0, O2S.Components.PDF4NET.Graphics.PDFTextAlign.MiddleLeft)
                         Else
                             pdfPage.Canvas.DrawText(lang.values(2), fntmetadata, Nothing, brushBlack, headerpos(8), currY, 0, O2S.Components.PDF4NET.Graphics.PDFTextAlign.MiddleLeft)
                         End If

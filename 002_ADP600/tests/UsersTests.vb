@@ -452,6 +452,8 @@ Public Class UsersTests
                     users.addtype(New classusers.classusertype With {.name = "qcstaff", .rights = classusers.enumrights.DATA, .approval = classusers.enumapprovals.REVIEWER})
                     config.record.mode = 1
                     config.record.printer = 3 ' PDF
+                    users.userlockout = 3
+                    users.member(4).failedlogin = 3 ' the operator is locked out
                     users.loginuser(classusers.special.maintenance)
                     Dim f As New frmMenuSetupUsersSettings
                     f.ShowDialog()
@@ -468,6 +470,9 @@ Public Class UsersTests
         For Each value As String In New String() {"administrator", "Calibrator", "operator", "****"}
             Assert.Contains(value, userlist)
         Next
+        ' the last column, Locked Out: the operator alone
+        Dim lockedout As Func(Of String, String) = Function(user) userlist.Split(ControlChars.Lf).Single(Function(l) l.Contains(" " & user & " ")).TrimEnd().Split(" "c).Last()
+        Assert.Equal({"no", "no", "yes"}, {lockedout("administrator"), lockedout("calibrator"), lockedout("operator")})
         Dim typelist As String = PdfText(Directory.GetFiles(folder, "*_UserTypeList.pdf", SearchOption.AllDirectories).Single())
         For Each value As String In New String() {"administrator", "calibrator", "operator", "qcstaff", "reviewer"}
             Assert.Contains(value, typelist)
