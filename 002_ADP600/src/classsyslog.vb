@@ -629,7 +629,7 @@ Public Class classsyslog
             result = True
         ElseIf noevents >= WARNEVENTS Then
             ' Between WARNEVENTS and LIMITEVENTS, the result is True unless the dialog returns 1.
-            If Not msgpopup.showdialog(lang.names(13), lang.dialogsnext(645, 3) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs(16), 7, False, False, False, False, False, True) = 1 Then
+            If Not msgpopup.showdialog(lang.names(196), lang.dialogsnext(645, 3) & vbNewLine & vbNewLine & lang.dialogsnext(642, 2), lang.keyrefs(16), 7, False, False, False, False, False, True) = 1 Then
                 result = True
             End If
             syslog.add(classsyslog.types.LOGENTRY_INFO, "System Log approaching full message displayed.")
