@@ -14,6 +14,7 @@ Public Class NetworkUserAuthenticator
     Public WithEvents timerListen As System.Threading.Timer
     Public serverSocket As New TcpListener(IPAddress.Any, 23)
     Dim wrapper As classSimple3Des = Nothing
+    Private stopping As Boolean = False
     Dim demousers() As String = {"joebloggs", "janedoe"}
     Dim demopassword() As String = {"password", "changeme"}
     Private components As System.ComponentModel.IContainer
@@ -168,9 +169,8 @@ Public Class NetworkUserAuthenticator
             serverSocket.Start()
             msg("Server Started - " & My.Application.Info.Version.ToString, EventLogEntryType.Information)
         Catch ex As Exception
-            msg("Unable to open network socket.", EventLogEntryType.Information)
-            Console.ReadKey()
-            End
+            msg("Unable to open network socket. " & ex.Message, EventLogEntryType.Error)
+            Throw
         End Try
 
         Listen()
@@ -179,6 +179,8 @@ Public Class NetworkUserAuthenticator
     Protected Overrides Sub OnStop()
         ' Insert code here to perform cleanup operations for your service.
         msg("Stopping service", EventLogEntryType.Information)
+        stopping = True
+        serverSocket.Stop()
         timerListen.Dispose()
         Me.EventLog1.Close()
     End Sub
@@ -198,6 +200,7 @@ Public Class NetworkUserAuthenticator
         Dim sleeptime As TimeSpan
         Dim valid As Boolean = True
 
+        If stopping Then Exit Sub
         timerListen = New Threading.Timer(AddressOf timerListenCallback)
         If serverSocket.Pending Then
             clientSocket = serverSocket.AcceptTcpClient()
@@ -215,7 +218,11 @@ Public Class NetworkUserAuthenticator
 
                     msg("Waiting for data", EventLogEntryType.Information)
                     'start listen code 
+                    Dim waitStart As DateTime = DateTime.Now
                     While sit.DataAvailable = False
+                        If (clientSocket.Client.Poll(0, SelectMode.SelectRead) AndAlso clientSocket.Available = 0) OrElse DateTime.Now - waitStart > TimeSpan.FromSeconds(30) Then
+                            Throw New System.IO.IOException("No data received from client.")
+                        End If
                         Threading.Thread.Sleep(100)
                     End While
 
@@ -285,7 +292,7 @@ Public Class NetworkUserAuthenticator
                     msg("Connection closed", EventLogEntryType.Information)
                     sit.Close()
                 Catch ex As Exception
-                    MsgBox(ex.ToString)
+                    msg(ex.ToString, EventLogEntryType.Error)
                 End Try
             End If
 
@@ -295,6 +302,8 @@ Public Class NetworkUserAuthenticator
         End If
         sleeptime = New TimeSpan(0, 0, 1)
         sleepMilli = Convert.ToInt32(sleeptime.TotalMilliseconds)
-        timerListen.Change(sleepMilli, -1)
+        If Not stopping Then
+            timerListen.Change(sleepMilli, -1)
+        End If
     End Sub
 End Class

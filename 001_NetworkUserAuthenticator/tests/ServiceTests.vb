@@ -22,6 +22,10 @@ Public Class ServiceTests
         Service.ForgetSettings()
         Using New Service("sharedpassword=k", "instruments=127.0.0.9,127.0.0.1")
             Assert.Equal("OK, Network User Authorisation Server version 1.0.0.0", Service.Handshake("k"))
+            ' an instrument that connects and hangs up without a word must not keep the next one waiting
+            Using New Net.Sockets.TcpClient("127.0.0.1", 23)
+            End Using
+            Assert.Equal("OK, Network User Authorisation Server version 1.0.0.0", Service.Handshake("k"))
         End Using
         Using New Service("sharedpassword=k", "instruments=127.0.0.9")
             Assert.Equal("", Service.Exchange(New Byte() {ascii_constants.ENQ}))
