@@ -10,9 +10,10 @@ Public Module ldap
     Public Function AuthenticateUser(ByVal path As String, ByVal user As String, ByVal pass As String, Optional ByRef exmessage As String = "") As enum_authenticateresult
         Dim de As New DirectoryEntry(path, user, pass, AuthenticationTypes.Secure)
         Try
-            Dim ds As New DirectorySearcher(de)
-            Dim myResults As SearchResult = ds.FindOne
-            Return enum_authenticateresult.testedandpassed
+            Using ds As New DirectorySearcher(de)
+                Dim myResults As SearchResult = ds.FindOne
+                Return enum_authenticateresult.testedandpassed
+            End Using
         Catch ex As Exception
             exmessage = ex.Message
             If ex.Message.Contains("unknown user name or bad password.") Or _
@@ -21,6 +22,8 @@ Public Module ldap
                 Return enum_authenticateresult.testedandfailed
             End If
             Return enum_authenticateresult.servernotoperational
+        Finally
+            de.Dispose()
         End Try
     End Function
 
