@@ -87,16 +87,19 @@ Public Class BSProgressBar
             If noofsegments <> lastsegments And _visible Then
                 If noofsegments = 0 Then
                     drawProgressBar(g)
+                    lastsegments = noofsegments
                 Else
                     drawblocks(g)
                     lastsegments = noofsegments
                 End If
-            ElseIf noofsegments = 0 And lastsegments = 0 Then
+            ElseIf noofsegments = 0 And lastsegments = 0 And _visible Then
+                Dim savedvalue As Single = _value
                 _value = _maximum
                 calc_noofsegments()
                 lastsegments = noofsegments
                 noofsegments = 0
                 drawblocks(g)
+                _value = savedvalue
             End If
         End Set
     End Property
@@ -115,7 +118,9 @@ Public Class BSProgressBar
     Private Sub drawProgressBar(ByVal g As Graphics)
         If _visible = False Then Exit Sub
         gb.Clear(Me.BackColor)
-        gb.DrawRectangle(New Pen(Me.ForeColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+        Using borderPen As New Pen(Me.ForeColor, 1)
+            gb.DrawRectangle(borderPen, 0, 0, Me.Width - 1, Me.Height - 1)
+        End Using
         drawblocks(gb)
         g.DrawImage(bmmeasbuff, 0, 0)
     End Sub
@@ -139,7 +144,9 @@ Public Class BSProgressBar
         If val > max Then val = max
 
         g.FillRectangle(backCBrush, outline)
-        gb.DrawRectangle(New Pen(Me.ForeColor, 1), outline.X, outline.Y, outline.Width - 1, outline.Height - 1)
+        Using borderPen As New Pen(Me.ForeColor, 1)
+            gb.DrawRectangle(borderPen, outline.X, outline.Y, outline.Width - 1, outline.Height - 1)
+        End Using
 
         'Now draw the segments
         If min - max <> 0 Then
@@ -224,6 +231,12 @@ Public Class BSProgressBar
     Private Sub BSProgressBar_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         segmentwidth = (Me.Height - 4) * 0.75
         segmentheight = Me.Height - 4
+        If Me.Width > 0 And Me.Height > 0 Then
+            gb.Dispose()
+            bmmeasbuff.Dispose()
+            bmmeasbuff = New Bitmap(Me.Width, Me.Height)
+            gb = Graphics.FromImage(bmmeasbuff)
+        End If
     End Sub
 
     Private Sub calc_noofsegments()
@@ -253,5 +266,11 @@ Public Class BSProgressBar
 
         'Create the Graphics Object
         g = Me.CreateGraphics()
+    End Sub
+
+    Private Sub BSProgressBar_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If g IsNot Nothing Then g.Dispose()
+        gb.Dispose()
+        bmmeasbuff.Dispose()
     End Sub
 End Class
