@@ -74,16 +74,22 @@ Public Class BSVertProgressBar
                 ' Unlike the horizontal bar, reaching zero blocks triggers a full Refresh.
                 If noofsegments = 0 Then
                     Me.Refresh()
+                    lastsegments = noofsegments
                 Else
-                    drawblocks(g)
+                    Using sg As Graphics = Me.CreateGraphics()
+                        drawblocks(sg)
+                    End Using
                     lastsegments = noofsegments
                 End If
             ElseIf noofsegments = 0 And lastsegments = 0 Then
                 _value = _maximum
                 calc_noofsegments()
+                _value = Value
                 lastsegments = noofsegments
                 noofsegments = 0
-                drawblocks(g)
+                Using sg As Graphics = Me.CreateGraphics()
+                    drawblocks(sg)
+                End Using
             End If
         End Set
     End Property
@@ -100,7 +106,9 @@ Public Class BSVertProgressBar
 
         If _visible = False Then Exit Sub
         e.Graphics.Clear(Me.BackColor)
-        e.Graphics.DrawRectangle(New Pen(Me.ForeColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+        Using p As New Pen(Me.ForeColor, 1)
+            e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
+        End Using
         drawblocks(e.Graphics)
 
     End Sub
@@ -114,18 +122,20 @@ Public Class BSVertProgressBar
 
         segnum = 0
 
-        While segnum < noofsegments
-            g.FillRectangle(New SolidBrush(Me.ForeColor), 3, (Me.Height - (segnum + 1) * (segmentheight + 1) - 2), segmentwidth, segmentheight)
-            segnum = segnum + 1
-        End While
+        Using fgBrush As New SolidBrush(Me.ForeColor), bgBrush As New SolidBrush(Me.BackColor), fgPen As New Pen(Me.ForeColor, 1), bgPen As New Pen(Me.BackColor, 1)
+            While segnum < noofsegments
+                g.FillRectangle(fgBrush, 3, (Me.Height - (segnum + 1) * (segmentheight + 1) - 2), segmentwidth, segmentheight)
+                segnum = segnum + 1
+            End While
 
-        While segnum <= lastsegments
-            g.FillRectangle(New SolidBrush(Me.BackColor), 3, (Me.Height - (segnum + 1) * (segmentheight + 1) - 2), segmentwidth, segmentheight)
-            segnum = segnum + 1
-        End While
-        g.DrawLine(New Pen(Me.BackColor, 1), 2, 2, Me.Width - 4, 2)
-        g.DrawRectangle(New Pen(Me.ForeColor, 1), 1, 1, Me.Width - 3, Me.Height - 3)
-        g.DrawRectangle(New Pen(Me.BackColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+            While segnum <= lastsegments
+                g.FillRectangle(bgBrush, 3, (Me.Height - (segnum + 1) * (segmentheight + 1) - 2), segmentwidth, segmentheight)
+                segnum = segnum + 1
+            End While
+            g.DrawLine(bgPen, 2, 2, Me.Width - 4, 2)
+            g.DrawRectangle(fgPen, 1, 1, Me.Width - 3, Me.Height - 3)
+            g.DrawRectangle(bgPen, 0, 0, Me.Width - 1, Me.Height - 1)
+        End Using
     End Sub
 
     Private noofsegments As Integer
@@ -151,7 +161,7 @@ Public Class BSVertProgressBar
     End Sub
 
     ''' <summary>
-    ''' Kept from construction so the value setter can draw outside a Paint event.
+    ''' Created at construction and released when the window handle is destroyed.
     ''' </summary>
     Dim g As Graphics
 
@@ -165,5 +175,10 @@ Public Class BSVertProgressBar
 
         'Create the Graphics Object
         g = Me.CreateGraphics()
+    End Sub
+
+    Private Sub BSVertProgressBar_HandleDestroyed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.HandleDestroyed
+        If g IsNot Nothing Then g.Dispose()
+        g = Nothing
     End Sub
 End Class
