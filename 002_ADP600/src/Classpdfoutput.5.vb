@@ -124,10 +124,12 @@ Partial Public Class classpdfoutput
         End If
 
         ' save file
-        pdfDoc.Save(strPath & filename)
-
-        'release memory
-        pdfDoc.Dispose()
+        Try
+            pdfDoc.Save(strPath & filename)
+        Finally
+            'release memory
+            pdfDoc.Dispose()
+        End Try
 
     End Function
 
