@@ -48,7 +48,7 @@ Module Declare_TX53_RFM340_DLL
 	' ******************************
 	' *** RUN APPLICATION AT EVENT
 
-	Public Declare Function CeRunAppAtEvent Lib "Coredll" (ByVal pwszAppName As String, ByVal lWhichEvent As Int64) As Boolean
+	Public Declare Function CeRunAppAtEvent Lib "Coredll" (ByVal pwszAppName As String, ByVal lWhichEvent As Int32) As Boolean
 
 	''' <summary>
 	''' These values follow the operating system's notification event numbering and are passed to
@@ -89,7 +89,7 @@ Module Declare_TX53_RFM340_DLL
 	Public Const RTS_CONTROL_TOGGLE As Integer = &H3
 
 	Declare Function keybd_event Lib "coredll.dll" Alias "keybd_event" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Int32, ByVal dwExtraInfo As Int32) As Boolean
-	Declare Sub mouse_event Lib "coredll.dll" Alias "mouse_event" (ByVal dwFlags As Long, ByVal dx As Long, ByVal dy As Long, ByVal cButtons As Long, ByVal dwExtraInfo As Long)
+	Declare Sub mouse_event Lib "coredll.dll" Alias "mouse_event" (ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, ByVal cButtons As Integer, ByVal dwExtraInfo As Integer)
 
 	''' <summary>
 	''' Press and release are separate events, so sending only one leaves the button held or
@@ -97,6 +97,8 @@ Module Declare_TX53_RFM340_DLL
 	''' </summary>
 	Public Const MOUSEEVENTF_LEFTDOWN As Integer = &H2
 	Public Const MOUSEEVENTF_LEFTUP As Integer = &H4
+	Private Const MOUSEEVENTF_MOVE As Integer = &H1
+	Private Const MOUSEEVENTF_ABSOLUTE As Integer = &H8000
 
 	' ******************************
 	' *** TX53-RFM340-DLL Version API
@@ -385,8 +387,8 @@ Module Declare_TX53_RFM340_DLL
 		Dim NewX As Long = CLng(x * 136.53125)
 		Dim NewY As Long = CLng(y * 240.9375)
 		' The down event must come before the up event; the pair forms one tap.
-		mouse_event(MOUSEEVENTF_LEFTDOWN, 0, 0, 0, 0)
-		mouse_event(MOUSEEVENTF_LEFTUP, 0, 0, 0, 0)
+		mouse_event(MOUSEEVENTF_LEFTDOWN Or MOUSEEVENTF_MOVE Or MOUSEEVENTF_ABSOLUTE, CInt(NewX), CInt(NewY), 0, 0)
+		mouse_event(MOUSEEVENTF_LEFTUP Or MOUSEEVENTF_MOVE Or MOUSEEVENTF_ABSOLUTE, CInt(NewX), CInt(NewY), 0, 0)
 	End Sub
 
 	' ******************************
