@@ -123,6 +123,7 @@ Public Class SQL
             Else
                 result = "N/F"
             End If
+            Reader.Close()
         End If
         Return (RTrim(result))
     End Function
@@ -168,6 +169,7 @@ Public Class SQL
             End If
             Count += 1
         End While
+        Reader.Close()
 
         If Count < array.Length Then Return (True)
         Return (False)
@@ -265,8 +267,10 @@ Public Class SQL
             End If
         Loop While RecordFound
 
+        Reader.Close()
         Watch.Stop()
 
+        If result <> "" Then RecordFound = -1
         Return (RecordFound)
 
     End Function
@@ -306,12 +310,17 @@ Public Class SQL
         SQL_Command.CommandText = "SELECT SERVERPROPERTY('productversion') as version"
         SQL_Command.Connection = SQL_Connection
 
-        Reader = SQL_Command.ExecuteReader()
+        Try
+            Reader = SQL_Command.ExecuteReader()
+        Catch ex As Exception
+            Return (False)
+        End Try
 
         While (Reader.Read() And Count < array.Length)
-            array(CInt(Reader.Item(0))) = Reader.Item(1).ToString()
+            array(Count) = Reader.Item(0).ToString()
             Count += 1
         End While
+        Reader.Close()
 
         If Count < array.Length Then Return (True)
         Return (False)
@@ -358,6 +367,7 @@ Public Class SQL
                 Loop
                 row += 1
             End While
+            Reader.Close()
             rows = row
             cols = col
         End If
@@ -440,6 +450,7 @@ Public Class SQL
 
 
         SQL_Command.CommandText = "CREATE TABLE " & tablename & " (" & tablefields & ");"
+        SQL_Command.Connection = SQL_Connection
 
         Try
             Sqlresult = SQL_Command.ExecuteNonQuery()
@@ -552,6 +563,8 @@ Public Class SQL
                 Return (CLng(Reader.Item(0)))
             Catch ex As Exception
                 Return (-1)
+            Finally
+                Reader.Close()
             End Try
         End If
 
@@ -581,6 +594,8 @@ Public Class SQL
             Return (CLng(Reader.Item(0)))
         Catch ex As Exception
             Return (-1)
+        Finally
+            Reader.Close()
         End Try
 
     End Function
@@ -631,6 +646,8 @@ Public Class SQL
             Return result
         Catch
             Return -1
+        Finally
+            Reader.Close()
         End Try
 
     End Function
@@ -669,7 +686,7 @@ Public Class SQL
             result = Get_Column_Max_Length(tablename, columnname)
             If result < 0 Then ok = False
         End If
-        If ok And result < 24 Then
+        If ok And result < Val(width) Then
             ok = Alter_Column(tablename, columnname, "nvarchar(" & width.ToString & ")")
         End If
         Return (ok)
