@@ -382,7 +382,7 @@ Partial Public Module modpolarimeter
             Dim path As String = "\SDMemory\ADP600\User\Logs"
 
             Dim currentdatetime As DateTime = Now()
-            Static controlchanged As Boolean = False
+            Static controlchanged As Boolean = True
 
             Try
                 If (Not System.IO.Directory.Exists(path)) Then
@@ -447,6 +447,8 @@ Partial Public Module modpolarimeter
                     outstring &= digitec.input1offset.ToString & ","
                     outstring &= digitec.input2offset.ToString
                     sw.WriteLine(outstring)
+                    sw.WriteLine("Time,TPCHAMBER,TPPROBE,status,setpoint,setto,settonudge,settonudgecount")
+                ElseIf writeheader Then
                     sw.WriteLine("Time,TPCHAMBER,TPPROBE,status,setpoint,setto,settonudge,settonudgecount")
                 End If
 
