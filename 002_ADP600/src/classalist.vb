@@ -91,7 +91,7 @@ Public Class classalist
             End If
 
             For Each currentitem In listitems
-                newitem = New classitem(currentitem, buttoncolouropt, 17)
+                newitem = New classitem(currentitem, buttoncolouropt, icon)
                 Me.items.Add(newitem)
             Next
         End If
