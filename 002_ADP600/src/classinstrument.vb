@@ -327,6 +327,7 @@ Public Class classinstrument
                 srcversion = regkey.GetValue("Major")
                 srcrevision = regkey.GetValue("Minor")
                 srctype = regkey.GetValue("Type")
+                regkey.Close()
             Else
                 value = "xx-xxx"
                 srcversion = 0
@@ -396,9 +397,10 @@ Public Class classinstrument
             End Function
             ''' <summary>
             ''' Revision 2 with release 7 gives "C.7". A release of -1 or showrelease False gives
-            ''' just the letter.
+            ''' just the letter. Without a revision (-1) there is no letter.
             ''' </summary>
             Public Function outputrev(Optional ByVal showrelease As Boolean = True) As String
+                If revision < 0 Then Return ""
                 If release > -1 Then
                     If showrelease Then
                         Return Chr(revision + 65) & "." & release.ToString
