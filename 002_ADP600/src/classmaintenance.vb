@@ -60,6 +60,7 @@ Public Class classMaintenance
         End If
         globals.maintenance.serviceinspection.lastservice = newevent
 
+        result = success
         If Not keepopen Then SQL.DB_Open(False, "", "")
         Return result
     End Function
@@ -218,6 +219,7 @@ Public Class classMaintenance
             Else
                 recommendedfrequency = CType(value, enumrecommendedfreqency)
             End If
+            temp = result <> 0
 
             SQL.DB_Open(False, "", "")
             Return temp
@@ -295,8 +297,10 @@ Public Class classMaintenance
 
             Public Function save() As Boolean
                 SQL.DB_Open(True, "\SDMemory\ADP600\Databases\instrument.sdf", "DB_PASSWORD_PLACEHOLDER")
-                SQL.Edit_Table("servicehistory", output(2), "i=" & 0)
+                Dim temp As Boolean
+                temp = SQL.Edit_Table("servicehistory", output(2), "i=" & 0)
                 SQL.DB_Open(False, "", "")
+                Return temp
             End Function
 
             ''' <summary>
