@@ -111,7 +111,10 @@ Public Class classmethods
                 If System.IO.File.Exists(tmpfilename) Then
                     tmppicture = New Bitmap(tmpfilename)
                     If tmppicture.Width = 50 And tmppicture.Height = 50 Then
+                        If idbitmap IsNot Nothing Then idbitmap.Dispose()
                         idbitmap = tmppicture
+                    Else
+                        tmppicture.Dispose()
                     End If
                     loadpicture = True
                 End If
@@ -120,7 +123,10 @@ Public Class classmethods
                 If System.IO.File.Exists(tmpfilename) Then
                     tmppicture = New Bitmap(tmpfilename)
                     If tmppicture.Width = 50 And tmppicture.Height = 50 Then
+                        If idbitmap IsNot Nothing Then idbitmap.Dispose()
                         idbitmap = tmppicture
+                    Else
+                        tmppicture.Dispose()
                     End If
                 End If
 
@@ -128,7 +134,10 @@ Public Class classmethods
                 If System.IO.File.Exists(tmpfilename) Then
                     tmppicture = New Bitmap(tmpfilename)
                     If tmppicture.Width = 50 And tmppicture.Height = 50 Then
+                        If idbitmap IsNot Nothing Then idbitmap.Dispose()
                         idbitmap = tmppicture
+                    Else
+                        tmppicture.Dispose()
                     End If
                     loadpicture = True
                 End If
@@ -137,7 +146,10 @@ Public Class classmethods
                 If System.IO.File.Exists(tmpfilename) Then
                     tmppicture = New Bitmap(tmpfilename)
                     If tmppicture.Width = 50 And tmppicture.Height = 50 Then
+                        If idbitmap IsNot Nothing Then idbitmap.Dispose()
                         idbitmap = tmppicture
+                    Else
+                        tmppicture.Dispose()
                     End If
                 End If
 
