@@ -133,6 +133,9 @@ Public Class classmsgpopup
         Me.waitforkeyrelease = waitforkeyrelease
         Me.exitonrfid = exitonrfid
         Me.exitontick = exitontick
+        Me.exitonftdiempty = False
+        Me.exitonftdisingle = False
+        Me.exitonidle = True
         frm_UIPopupMessage.ShowDialog()
 
         ' CByte accepts only 0 to 255, so OPTRFIDEMPTY (256) and OPTRFIDSINGLE (512) cannot pass
