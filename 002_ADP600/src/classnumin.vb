@@ -68,7 +68,7 @@ Public Class classnumin
         note = priornote
     End Function
     Public Function showdialoglimitedrange(_title As String, _caption As String, ByRef _value As Double, Optional _dform As Integer = displayformatEnum.displaydecimal, Optional _note As String = "", Optional _allowdecimal As Boolean = False, Optional _allowpolarity As Boolean = False, Optional _allowexponent As Boolean = False, Optional min As Double = Double.MinValue, Optional max As Double = Double.MaxValue, Optional dontallowzero As Boolean = False) As DialogResult
-        Dim priorvalue As Double = value
+        Dim priorvalue As Double = _value
         Dim error1 As Boolean
         Dim valuechanged As Boolean = False
         Dim priornote As String = _note
