@@ -121,6 +121,7 @@ Partial Public Class classpdfoutput
                 Dim wheretextlengthlimit As Integer = 39
                 Dim hitlistend As Long
 
+                Try
                 If Not abortoperation Then
                     SQL.DB_Open(True, "\SDMemory\ADP600\Databases\results.sdf", "<database-password>")
                     ' The loop asks for the smallest ID at or above hitlistend, or the largest ID
@@ -166,7 +167,7 @@ Partial Public Class classpdfoutput
 
                     ' From here on, hitlistend holds the ID that was actually found, which is the
                     ' row printed below.
-                    hitlistend = Convert.ToInt16(sqlresponse)
+                    hitlistend = Convert.ToInt64(sqlresponse)
 
                     'Load the next resultset.
                     result.loadfromdatabase(hitlistend, True, True)
@@ -266,14 +267,16 @@ Partial Public Class classpdfoutput
                     pdfDoc.Pages(i - 1).Canvas.DrawText(lang.names(337) + " " + i.ToString + lang.names(88) + pdfDoc.Pages.Count.ToString, fntsmallest, Nothing, brushBlack, pdfPage.Width - pageLeftMargin, currY, 0, PDFTextAlign.BaselineRight)
                 Next
 
-                picprogress.Visible = False
-
-                ' This closes the results database that was opened before the loop.
-                SQL.DB_Open(False, "", "")
-
                 outputsavedresultlist = True
 
-                outputfinished()
+                Finally
+                    picprogress.Visible = False
+
+                    ' This closes the results database that was opened before the loop.
+                    SQL.DB_Open(False, "", "")
+
+                    outputfinished()
+                End Try
             End If
 
         End If
