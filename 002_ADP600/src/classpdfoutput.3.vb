@@ -96,6 +96,8 @@ Partial Public Class classpdfoutput
                 usedtc = result.method.tc
             End If
         End If
+        g.Dispose()
+        testbitmap.Dispose()
         pdfPage.Canvas.DrawText(usedtc, fntNormal, Nothing, brushBlack, pageTabCPos, currY, 0, PDFTextAlign.vbaLeft)
 
         currY = currY + pageLineSpacing
@@ -118,7 +120,7 @@ Partial Public Class classpdfoutput
         ' A value of 1.005 is therefore omitted.
         If (result.method.scaleequation = 100 Or result.method.scaleequation = 101 Or result.method.scaleequation = 1) AndAlso (result.method.multi > 1.01 Or result.method.multi < 0.99) Then
             pdfPage.Canvas.DrawText(lang.names(175) & ":", fntNormal, Nothing, brushBlack, tabpos, currY, 0, PDFTextAlign.vbaLeft)
-            pdfPage.Canvas.DrawText(result.method.multi.ToString("0.0"), fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, PDFTextAlign.vbaLeft)
+            pdfPage.Canvas.DrawText(result.method.multi.ToString("0.0#"), fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, PDFTextAlign.vbaLeft)
             tabpos = pageTabBPos
         End If
 
