@@ -82,6 +82,7 @@ Partial Public Class classpdfoutput
                 Dim currentdateColumn As Integer = 31
                 Dim currentdateColumn2 As Integer = 39
                 Dim startat As Long
+                Try
                 If stopnow = False Then
                     DB_Open(True, "\SDMemory\ADP600\Databases\syslog.sdf", "<db-password>")
                     ' These starting values lie outside the range of real ids, so the first query
@@ -128,15 +129,6 @@ Partial Public Class classpdfoutput
                         commentline = 1
                     Else
                         commentline = 0
-                    End If
-
-                    ' This happens before the row is drawn, so an entry whose drawing throws has
-                    ' already been cleared or marked.
-                    If autoclear = True Then
-                        syslog.clearindividual(startat, True)
-                    Else
-                        'Marks the individual items with the exported field so they won't be exported again.
-                        Set_Text_Generic("exported", "syslog", "i=" + startat.ToString, 1)
                     End If
 
                     ' A row needs (2 + commentline) lines of 4.5 mm below currY and must stay
@@ -201,6 +193,14 @@ Partial Public Class classpdfoutput
                                 pdfPage.Canvas.DrawText(whatstring, fntUnderline, Nothing, brushGrey, parametercolumnX(5), currY, 0, PDFTextAlign.MiddleLeft)
                             End If
                         End If
+                        ' This happens after the row is drawn, so an entry whose drawing throws is
+                        ' left uncleared and unmarked.
+                        If autoclear = True Then
+                            syslog.clearindividual(startat, True)
+                        Else
+                            'Marks the individual items with the exported field so they won't be exported again.
+                            Set_Text_Generic("exported", "syslog", "i=" + startat.ToString, 1)
+                        End If
                     Catch ex As Exception
                         stopnow = True
                     End Try
@@ -222,12 +222,13 @@ Partial Public Class classpdfoutput
                     pdfDoc.Pages(i - 1).Canvas.DrawText(lang.names(337) + " " + i.ToString + lang.names(88) + pdfDoc.Pages.Count.ToString, fntFooter, Nothing, brushBlack, pdfPage.Width - pageLeftMargin, currY, 0, PDFTextAlign.BaselineRight)
                 Next
 
-                picprogress.Visible = False
-                ' The database is closed only on this path, after all rows have been read and
-                ' updated.
-                DB_Open(False, "", "")
-                status = True
-                outputfinished()
+                status = Not stopnow
+
+                Finally
+                    picprogress.Visible = False
+                    DB_Open(False, "", "")
+                    outputfinished()
+                End Try
 
             End If
         End If
