@@ -154,6 +154,7 @@ Partial Public Class classpdfoutput
             If Not Directory.Exists(path) Then
                 globals.msgpopup.showdialog(globals.lang.dialogs(9), globals.lang.dialogsnext(345, 1), "", 7, False, False, False, False, False, True)
                 success = False
+                Return success
             End If
         End If
 
@@ -291,6 +292,8 @@ Partial Public Class classpdfoutput
             outputreadinfo(result)
 
         End If
+
+        Return success
 
     End Function
 
