@@ -441,7 +441,7 @@ Partial Public Module modpolarimeter
                         where = where & "(i <= " & lastindex.ToString & ")"
                         SQL.Get_Text_Generic("max(i)", "results", where, returndata)
                     End If
-                    index = Convert.ToInt16(returndata)
+                    index = Convert.ToInt32(returndata)
                     ' After the first failed delete, no further deletes are attempted, but the
                     ' loop still runs to the count.
                     If success Then
@@ -491,8 +491,8 @@ Partial Public Module modpolarimeter
 
             For i = 0 To numberofrows - 1
                 ' Dates are parsed with the same format string used when a result is timestamped,
-                ' using the invariant culture so the device locale cannot change the parse.
-                dates(i) = DateTime.ParseExact(returnedarray(0, i), config.datetime.dateformatstring(0), Globalization.CultureInfo.InvariantCulture)
+                ' using the current culture, which is the culture the dates were written with.
+                dates(i) = DateTime.ParseExact(returnedarray(0, i), config.datetime.dateformatstring(0), Globalization.CultureInfo.CurrentCulture)
             Next
             ' Sorting as DateTime gives true chronological order, which sorting the date strings
             ' would not for most formats.
