@@ -101,7 +101,7 @@ Public Class classscales
             t = 0
             ' An unset entry compares equal to "" in VB, so the loop stops at the first unfilled
             ' slot of the 201.
-            While ScaleData(t) <> ""
+            While t < ScaleData.Length AndAlso ScaleData(t) <> ""
 
                 t = t + 1
 
@@ -113,7 +113,7 @@ Public Class classscales
                 scales = scales & ScaleData(N) & Chr(9)
             Next
 
-            scales = scales.Substring(0, scales.Length - 1) 'remove last tab
+            If t > 0 Then scales = scales.Substring(0, scales.Length - 1) 'remove last tab
         End If
 
         Return a
@@ -227,11 +227,12 @@ Public Class classscales
             ' replaced.
             .i = SQL.Max("scales", "i", "") + 1
 
-            ' Numbers are written unquoted with ToString, so the decimal separator of the current
-            ' culture ends up in the SQL text.
-            SQL.Add_To_Table("scales", "name,codeno,id,const_A,const_B,const_C,const_D,const_E,const_F,offset,equation,dform,rangemin,rangemax,rangeminri,rangemaxri,i", "'" + SQL.FormatString(.name) + "','" + SQL.FormatString(.codeno) + "','" + SQL.FormatString(.id) + "'," + .consts(0).ToString + "," + .consts(1).ToString + "," + _
-            .consts(2).ToString + "," + .consts(3).ToString + "," + .consts(4).ToString + "," + .consts(5).ToString + "," + .offset.ToString + "," + .equation.ToString + "," + .dform.ToString + "," + .rangemin.ToString + "," + _
-            .rangemax.ToString + "," + .rangeminri.ToString + "," + .rangemaxri.ToString + "," + .i.ToString)
+            ' Numbers are written unquoted with the invariant culture, so the decimal separator in
+            ' the SQL text is always a point.
+            Dim inv As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+            SQL.Add_To_Table("scales", "name,codeno,id,const_A,const_B,const_C,const_D,const_E,const_F,offset,equation,dform,rangemin,rangemax,rangeminri,rangemaxri,i", "'" + SQL.FormatString(.name) + "','" + SQL.FormatString(.codeno) + "','" + SQL.FormatString(.id) + "'," + .consts(0).ToString(inv) + "," + .consts(1).ToString(inv) + "," + _
+            .consts(2).ToString(inv) + "," + .consts(3).ToString(inv) + "," + .consts(4).ToString(inv) + "," + .consts(5).ToString(inv) + "," + .offset.ToString(inv) + "," + .equation.ToString(inv) + "," + .dform.ToString + "," + .rangemin.ToString(inv) + "," + _
+            .rangemax.ToString(inv) + "," + .rangeminri.ToString(inv) + "," + .rangemaxri.ToString(inv) + "," + .i.ToString)
 
         End With
 
@@ -251,9 +252,10 @@ Public Class classscales
 
             ' The row is found by the key of the entry being replaced, so changing i in newscale
             ' moves the key as well.
-            SQL.Edit_Table("scales", "name='" + SQL.FormatString(.name) + "',codeno='" + SQL.FormatString(.codeno) + "',id='" + SQL.FormatString(.id) + "',const_A=" + .consts(0).ToString + ",const_B=" + .consts(1).ToString + ",const_C=" + _
-            .consts(2).ToString + ",const_D=" + .consts(3).ToString + ",const_E=" + .consts(4).ToString + ",const_F=" + .consts(5).ToString + ",offset=" + .offset.ToString + ",equation=" + .equation.ToString + ",dform=" + .dform.ToString + ",rangemin=" + .rangemin.ToString + ",rangemax=" + _
-            .rangemax.ToString + ",rangeminri=" + .rangeminri.ToString + ",rangemaxri=" + .rangemaxri.ToString + ",i=" + .i.ToString, "i=" + globals.scales.items(scaleindex).i.ToString)
+            Dim inv As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+            SQL.Edit_Table("scales", "name='" + SQL.FormatString(.name) + "',codeno='" + SQL.FormatString(.codeno) + "',id='" + SQL.FormatString(.id) + "',const_A=" + .consts(0).ToString(inv) + ",const_B=" + .consts(1).ToString(inv) + ",const_C=" + _
+            .consts(2).ToString(inv) + ",const_D=" + .consts(3).ToString(inv) + ",const_E=" + .consts(4).ToString(inv) + ",const_F=" + .consts(5).ToString(inv) + ",offset=" + .offset.ToString(inv) + ",equation=" + .equation.ToString(inv) + ",dform=" + .dform.ToString + ",rangemin=" + .rangemin.ToString(inv) + ",rangemax=" + _
+            .rangemax.ToString(inv) + ",rangeminri=" + .rangeminri.ToString(inv) + ",rangemaxri=" + .rangemaxri.ToString(inv) + ",i=" + .i.ToString, "i=" + globals.scales.items(scaleindex).i.ToString)
 
 
         End With
@@ -479,9 +481,10 @@ Public Class classscales
             Dim retvalue As Boolean = False
 
             SQL.DB_Open(True, "\SDMemory\ADP600\Databases\CONFIG.SDF", "<database-password>")
-            retvalue = SQL.Edit_Table("scales", "name='" + SQL.FormatString(name) + "',codeno='" + SQL.FormatString(codeno) + "',id='" + SQL.FormatString(id) + "',const_A=" + consts(0).ToString + ",const_B=" + consts(1).ToString + ",const_C=" + _
-            consts(2).ToString + ",const_D=" + consts(3).ToString + ",const_E=" + consts(4).ToString + ",const_F=" + consts(5).ToString + ",offset=" + offset.ToString + ",equation=" + equation.ToString + ",dform=" + dform.ToString + ",rangemin=" + rangemin.ToString + ",rangemax=" + _
-            rangemax.ToString + ",rangeminri=" + rangeminri.ToString + ",rangemaxri=" + rangemaxri.ToString + ",i=" + i.ToString, "i=" + i.ToString)
+            Dim inv As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+            retvalue = SQL.Edit_Table("scales", "name='" + SQL.FormatString(name) + "',codeno='" + SQL.FormatString(codeno) + "',id='" + SQL.FormatString(id) + "',const_A=" + consts(0).ToString(inv) + ",const_B=" + consts(1).ToString(inv) + ",const_C=" + _
+            consts(2).ToString(inv) + ",const_D=" + consts(3).ToString(inv) + ",const_E=" + consts(4).ToString(inv) + ",const_F=" + consts(5).ToString(inv) + ",offset=" + offset.ToString(inv) + ",equation=" + equation.ToString(inv) + ",dform=" + dform.ToString + ",rangemin=" + rangemin.ToString(inv) + ",rangemax=" + _
+            rangemax.ToString(inv) + ",rangeminri=" + rangeminri.ToString(inv) + ",rangemaxri=" + rangemaxri.ToString(inv) + ",i=" + i.ToString, "i=" + i.ToString)
             SQL.DB_Open(False, "", "")
             Return retvalue
         End Function
@@ -508,7 +511,7 @@ Public Class classscales
             Dim retvalue As Boolean = False
             If System.IO.File.Exists(filename) Then
                 'open file for reading
-                Dim af As New System.IO.StreamReader(filename)
+                Using af As New System.IO.StreamReader(filename)
                 Dim l As String
                 l = af.ReadToEnd()
                 Dim lines() As String = l.Split(Chr(13))
@@ -526,7 +529,7 @@ Public Class classscales
                         c = Trim(b(0)).ToLower
                         ' Lines are split on CR only, so the LF of a CRLF pair starts the next
                         ' key. VB Trim strips spaces but not LF, so it is removed here.
-                        If c.Substring(0, 1) = Chr(10) Then c = c.Substring(1)
+                        If c.Length > 0 AndAlso c.Substring(0, 1) = Chr(10) Then c = c.Substring(1)
                         d = Trim(b(1)).ToLower
 
                         Select Case c
@@ -625,6 +628,7 @@ Public Class classscales
                 ' missing or unparsable key rejects the file. Equation has no bit and stays
                 ' optional.
                 If checksum = 2047 Then retvalue = True
+                End Using
             End If
             Return retvalue
 
