@@ -166,6 +166,7 @@ Public Class classsyslog
             Me.text = queue(0).text
             Me.type = queue(0).type
             Me.username = queue(0).username
+            Me.datetime = queue(0).datetime
             currentdate = queue(0).datetime
             Me.perform_add(currentdate)
             Me.queue.RemoveAt(0)
@@ -436,12 +437,19 @@ Public Class classsyslog
             SQL.DB_Open(True, "\SDMemory\ADP600\Databases\syslog.sdf", "<DB_PASSWORD>")
         End If
         numberofevents = SQL.Count("syslog", "i", "")
-        ' index is an offset from the lowest id, so this assumes ids have no gaps. Example:
-        ' min(i)=120 and index 3 read row i=123.
+        ' index is a 0-based position in id order, so gaps in the ids are skipped. Example:
+        ' ids 120, 121 and 125 with index 2 read row i=125.
         If index < numberofevents Then
             SQL.Get_Text_Generic("min(i)", "syslog", "i >= 0", temp)
             numberofevents = Convert.ToInt32(temp)
             numberofevents += index
+            Dim below As Long
+            Do
+                SQL.Get_Text_Generic("min(i)", "syslog", "i >= " & numberofevents.ToString, temp)
+                numberofevents = Convert.ToInt64(temp)
+                below = SQL.Count("syslog", "i", "i < " & numberofevents.ToString)
+                If below < index Then numberofevents += index - below
+            Loop While below < index
             SQL.Get_Text_Generic("type,datetime,username,text,exported,comment", "syslog", "i=" & numberofevents.ToString, temp)
             ' The fields come back tab-separated, in the order of the select list.
             templist = temp.Split(CChar(vbTab))
@@ -553,15 +561,17 @@ Public Class classsyslog
                     ' The Index column is the 0-based position in this export, not the row id. In
                     ' text and comment, degree signs become apostrophes, and the comment's
                     ' embedded date is reformatted.
-                    exportfile.WriteLine(counter.ToString & "," & templogenrydatetime.ToString(config.datetime.currentdateformat) & "," & templogenrydatetime.ToString("HH:mm:ss") & ",""" & tempstrings(1) & """,""" & tempstrings(2) & """,""" & tempstrings(3).Replace("°", "'") & """,""" & Me.commentcurrentdate(tempstrings(4)).Replace("°", "'") & """," & tempstrings(5))
+                    exportfile.WriteLine(counter.ToString & "," & templogenrydatetime.ToString(config.datetime.currentdateformat) & "," & templogenrydatetime.ToString("HH:mm:ss") & ",""" & tempstrings(1) & """,""" & tempstrings(2).Replace("""", """""") & """,""" & tempstrings(3).Replace("°", "'").Replace("""", """""") & """,""" & Me.commentcurrentdate(tempstrings(4)).Replace("°", "'").Replace("""", """""") & """," & tempstrings(5))
                 Catch ex As Exception
                     errorduringexport = True
                 End Try
                 ' Flag as exported status
-                If autoclear Then
-                    Me.clearindividual(CInt(i), True)
-                Else
-                    SQL.Set_Text_Generic("exported", "syslog", "i=" & i.ToString, 1)
+                If Not errorduringexport Then
+                    If autoclear Then
+                        Me.clearindividual(CInt(i), True)
+                    Else
+                        SQL.Set_Text_Generic("exported", "syslog", "i=" & i.ToString, 1)
+                    End If
                 End If
                 counter += 1
                 If filteroptions.order = classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst Then
@@ -608,7 +618,7 @@ Public Class classsyslog
             ' The comment is expected to hold an 8-character date right after its first comma.
             ' Example: with the comma at position 4, characters 5 to 12 are passed to
             ' datestrformat and the rest from position 13 is kept.
-            If comment.Contains(",") And comment.Length >= 17 Then
+            If comment.Contains(",") And comment.Length >= 17 AndAlso comment.IndexOf(",") + 9 <= comment.Length Then
                 substring = globals.config.datetime.datestrformat(comment.Substring(comment.IndexOf(",") + 1, 8))
                 newcomment = comment.Substring(0, comment.IndexOf(",") + 1) & substring & comment.Substring(comment.IndexOf(",") + 9)
             End If
