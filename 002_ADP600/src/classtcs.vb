@@ -288,7 +288,7 @@ Public Class classtcs
 
         SQL.DB_Open(False, "", "")
 
-        Return True
+        Return CBool(succes)
 
     End Function
     ''' <summary>
