@@ -106,7 +106,6 @@ Module colourandconnect
             process1 = Process.Start("services", "stop TEL0:")
         End If
 
-        process1.Start()
         process1.WaitForExit()
         process1.Dispose()
 
@@ -143,13 +142,14 @@ Module colourandconnect
 
     Public Sub drawHeader(ByRef bmtarget As Bitmap, ByVal titletext As String, Optional ByVal loggedout As Boolean = False, Optional ByVal titleonly As Boolean = False)
         Dim gr As Graphics = Graphics.FromImage(bmtarget)
+        Dim headerbrush As New SolidBrush(globalheadercolour)
         Dim iconoffset As Integer = 0
 
         If Not titleonly Then
-            gr.FillRectangle(New SolidBrush(globalheadercolour), 0, 0, 346, 74)
+            gr.FillRectangle(headerbrush, 0, 0, 346, 74)
             gr.FillRectangle(stdbrushblack, 346, 0, 4, 74)
         Else
-            gr.FillRectangle(New SolidBrush(globalheadercolour), 0, 0, 480, 74)
+            gr.FillRectangle(headerbrush, 0, 0, 480, 74)
         End If
 
         If globalheadericon <> 0 Then
@@ -160,9 +160,9 @@ Module colourandconnect
 
         If users.member.Count > 0 Then
             If users.member(2).pin = users.disablingpin() Then
-                gr.DrawString(titletext, ftmenubutton, New SolidBrush(Color.White), 16 + iconoffset, 31)
+                gr.DrawString(titletext, ftmenubutton, stdbrushwhite, 16 + iconoffset, 31)
             ElseIf loggedout Or instrument.cfrenabled <> 0 And users.loggedin > 0 And (titletext = lang.titles(13) Or titletext = lang.titles(1)) Or users.showloggeduser = 1 And users.loggedin <> 0 Then
-                gr.DrawString(titletext, ftmenubutton, New SolidBrush(Color.White), 16 + iconoffset, 20)
+                gr.DrawString(titletext, ftmenubutton, stdbrushwhite, 16 + iconoffset, 20)
 
                 Dim loggedname As String
                 If Not loggedout Or users.loggedin <> 0 Then
@@ -180,24 +180,27 @@ Module colourandconnect
                     sb.AppendFormat(lang.dialogs(162), loggedname)
                 End If
 
-                gr.DrawString(sb.ToString(), ftmenuvalue, New SolidBrush(Color.White), 16 + iconoffset, 41)
+                gr.DrawString(sb.ToString(), ftmenuvalue, stdbrushwhite, 16 + iconoffset, 41)
             Else
-                gr.DrawString(titletext, ftmenubutton, New SolidBrush(Color.White), 16 + iconoffset, 31)
+                gr.DrawString(titletext, ftmenubutton, stdbrushwhite, 16 + iconoffset, 31)
             End If
         Else
-            gr.DrawString(titletext, ftmenubutton, New SolidBrush(Color.White), 16 + iconoffset, 31)
+            gr.DrawString(titletext, ftmenubutton, stdbrushwhite, 16 + iconoffset, 31)
         End If
 
         If Not titleonly Then
             gr.DrawImage(headerinfobitmap, 350, 0)
         End If
+        headerbrush.Dispose()
+        gr.Dispose()
     End Sub
 
     Public Sub drawHeaderTwoLines(ByRef bmtarget As Bitmap, ByVal titletext1 As String, ByVal titletext2 As String)
         Dim gr As Graphics = Graphics.FromImage(bmtarget)
+        Dim headerbrush As New SolidBrush(globalheadercolour)
         Dim iconoffset As Integer = 0
 
-        gr.FillRectangle(New SolidBrush(globalheadercolour), 0, 0, 346, 74)
+        gr.FillRectangle(headerbrush, 0, 0, 346, 74)
 
         If globalheadericon <> 0 Then
             trimstring(gr, ftmenubutton, titletext1, "...", 258)
@@ -206,9 +209,11 @@ Module colourandconnect
             iconoffset = 68
         End If
 
-        gr.DrawString(titletext1, ftmenubutton, New SolidBrush(Color.White), 16 + iconoffset, 20)
-        gr.DrawString(titletext2, ftmenuvalue, New SolidBrush(Color.White), 16 + iconoffset, 41)
+        gr.DrawString(titletext1, ftmenubutton, stdbrushwhite, 16 + iconoffset, 20)
+        gr.DrawString(titletext2, ftmenuvalue, stdbrushwhite, 16 + iconoffset, 41)
         gr.DrawImage(headerinfobitmap, 350, 0)
+        headerbrush.Dispose()
+        gr.Dispose()
     End Sub
 
     Public Sub setSerialPorts()
@@ -242,6 +247,7 @@ Module colourandconnect
 
             If ipaddress Is Nothing Then ipaddress = config.record.printeripaddress
 
+            If NetworkPrinterPort IsNot Nothing Then NetworkPrinterPort.Close()
             NetworkPrinterPort = New Net.Sockets.TcpClient()
 
             If Not NetworkPrinterPort.Client.Connected() Then
@@ -299,10 +305,8 @@ Module colourandconnect
     End Function
 
     Public Sub closenetworkprinterconnection()
-        If NetworkPrinterPort.Client.Connected() Then
-            NetworkPrintedStream.Close()
-            NetworkPrinterPort.Close()
-        End If
+        If NetworkPrintedStream IsNot Nothing Then NetworkPrintedStream.Close()
+        NetworkPrinterPort.Close()
     End Sub
 
     Public Function colourblend(ByVal colourA As Color, ByVal colourB As Color) As Color
@@ -320,6 +324,7 @@ Module colourandconnect
         ftp.SetValue("DefaultDir", ftproot)
         users.refreshftpservice()
         ftp.Close()
+        Return True
 
     End Function
 
