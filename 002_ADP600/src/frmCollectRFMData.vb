@@ -45,6 +45,7 @@ Public Class frmCollectRFMData
         timerUpdateHeader.Enabled = True
 
         timerUpdateProgress.Enabled = False
+        g.Dispose()
     End Sub
 
     Private Sub frmCollectRFMData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -103,6 +104,7 @@ Public Class frmCollectRFMData
             g.DrawString("Reading failed. Press 'OK' to retry.", ftmenuvalue, sbtextonform, 78, 30)
         End If
 
+        g.Dispose()
         spincnt = spincnt + 1
         If spincnt > 7 Then
             spincnt = 0
@@ -114,7 +116,11 @@ Public Class frmCollectRFMData
             g2.Dispose()
         End If
 
+        Dim oldprogressbm As Image = picProgress.Image
         picProgress.Image = bm
+        If oldprogressbm IsNot Nothing Then
+            oldprogressbm.Dispose()
+        End If
 
         ' Finished closes the form on the UI thread because the worker thread must not touch the
         ' form.
@@ -140,7 +146,12 @@ Public Class frmCollectRFMData
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldbm As Image = picQuit.Image
         picQuit.Image = bm
+        If oldbm IsNot Nothing Then
+            oldbm.Dispose()
+        End If
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
@@ -148,7 +159,12 @@ Public Class frmCollectRFMData
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldbm As Image = picHome.Image
         picHome.Image = bm
+        If oldbm IsNot Nothing Then
+            oldbm.Dispose()
+        End If
     End Sub
 
     Private Sub updateOk(ByVal buttonstate As Integer)
@@ -156,7 +172,12 @@ Public Class frmCollectRFMData
         Dim bm As New Bitmap(picOk.Width, picOk.Height)
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(16), 25, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldbm As Image = picOk.Image
         picOk.Image = bm
+        If oldbm IsNot Nothing Then
+            oldbm.Dispose()
+        End If
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
@@ -380,12 +401,10 @@ Public Class frmCollectRFMData
         Try
             If stream.DataAvailable Then
                 stream.Flush()
-                success = stream.DataAvailable
                 stream.Read(readbuff, 0, readbuff.Length)
-                success = stream.DataAvailable
             End If
         Catch ex As Exception
-            Debugger.Break()
+            success = False
         End Try
 
         'Write the command
@@ -444,6 +463,7 @@ Public Class frmCollectRFMData
         g.DrawImage(picLowerPresser.Image, 0, y)
         g.DrawString(lang.dialogsnext(405, 1), ftmenubutton, sbtextonform, New RectangleF(picLowerPresser.Width + 16, y + 16, picInstructions.Width - picLowerPresser.Width - 16, 50), New StringFormat(StringFormatFlags.NoClip))
 
+        g.Dispose()
         picInstructions.Image = bm
     End Sub
 
