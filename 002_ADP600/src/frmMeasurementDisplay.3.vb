@@ -224,6 +224,7 @@ Partial Public Class frmMeasurementDisplay
 
         drawMeasDispCommonItems(g, True)
         Me.picMeasurePanel.Image = Me.bmMeasurement
+        g.Dispose()
 
     End Sub
 
@@ -384,6 +385,7 @@ Partial Public Class frmMeasurementDisplay
         drawMeasDispCommonItems(g, True)
 
         Me.picMeasurePanel.Image = Me.bmMeasurement
+        g.Dispose()
     End Sub
 
     Private Sub timerUpdateMeasureDisplay_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateMeasureDisplay.Tick
@@ -453,6 +455,7 @@ Partial Public Class frmMeasurementDisplay
             drawMeasDispCommonItems(g, False)
             Me.picMeasurePanel.Image = Me.bmMeasurement
             UpdateSource()
+            g.Dispose()
             Exit Sub
         End If
 
@@ -527,6 +530,7 @@ Partial Public Class frmMeasurementDisplay
             Me.picMeasurePanel.Image = Me.bmMeasurement
             UpdateSource()
         End If
+        g.Dispose()
     End Sub
 
 #End Region
