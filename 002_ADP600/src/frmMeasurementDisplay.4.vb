@@ -19,6 +19,7 @@ Partial Public Class frmMeasurementDisplay
         If result.average.limlo + result.average.limhi > 0 Then
             Dim pen As New Pen(Color.White, 5)
             g.DrawLine(pen, 30, 7, 479 - 30, 106)
+            pen.Dispose()
         End If
 
         variabledisplay(result.stats(0).stddev, result.average.numformatextradp, reading)
@@ -58,6 +59,7 @@ Partial Public Class frmMeasurementDisplay
         If result.average.limlo + result.average.limhi > 0 Then
             Dim pen As New Pen(sbsevensegtext.Color, 3)
             g.DrawLine(pen, 25, 30, 264 - 19, 97)
+            pen.Dispose()
         End If
 
     End Sub
@@ -343,6 +345,7 @@ Partial Public Class frmMeasurementDisplay
         Dim sourcerect As New Rectangle(extrax * 12, 0, 12, 13)
         Dim destrect As New Rectangle(6, 57, 12, 13)
         gr.DrawImage(My.Resources.bm_standbyicon, destrect, sourcerect, GraphicsUnit.Pixel)
+        gr.Dispose()
 
         'update
         picButMenu.Image = bmMenu
@@ -356,6 +359,7 @@ Partial Public Class frmMeasurementDisplay
         Dim index As Integer
 
         g = Graphics.FromImage(bmMethod)
+        g.Dispose()
 
         ' With saved 0 or 3 the button shows the selected method. Otherwise it shows the method of
         ' the displayed result, found by name; if no method has that name the button gets no
@@ -386,6 +390,7 @@ Partial Public Class frmMeasurementDisplay
     Private Sub updateDataButton(ByVal buttonstate As Integer)
         Dim g As Graphics
         g = Graphics.FromImage(bmData)
+        g.Dispose()
         drawiconbutton(bmData, buttonstate, lang.names(278), 34, True, 7) 'data
 
         'update
@@ -570,6 +575,7 @@ Partial Public Class frmMeasurementDisplay
         exportcalspe = False
 
         g = Me.CreateGraphics()
+        g.Dispose()
 
         '------------------------------------------------------------------------------------------------------
         'serial interface
