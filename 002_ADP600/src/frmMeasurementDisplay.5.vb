@@ -288,7 +288,7 @@ skip:
             End If
             ' Returns held so the selection list is shown again, unless a quit back to this screen
             ' was requested.
-            If Not menus.quittomeasurementdisplay Then alist.action = actionresult.held
+            If menus.quittomeasurementdisplay = 0 Then alist.action = actionresult.held
             changed = False
         End If
 
@@ -348,7 +348,10 @@ skip:
             End If
             gr.Clear(settingsareabackcolour)
             drawsourcedata(gr, currentdisplay, 0)
+            gr.Dispose()
+            Dim oldimage As Image = picSource.Image
             picSource.Image = bmp
+            If oldimage IsNot Nothing Then oldimage.Dispose()
         End If
     End Sub
 
@@ -427,6 +430,7 @@ skip:
         End If
         ' remove discreet indication on last save button touched
         picPopup.Visible = False
+        gr.Dispose()
     End Sub
 
 #Region "Timers"
@@ -620,6 +624,7 @@ skip:
             udp.Connect(broadcastaddress, 11000)
             Dim sendbytes() As Byte = System.Text.Encoding.ASCII.GetBytes(output)
             udp.Send(sendbytes, sendbytes.Length)
+            udp.Close()
         ElseIf config.record.limsdest >= 2 Then
             Dim path As String = ""
             If config.record.limsdest = 2 Then
