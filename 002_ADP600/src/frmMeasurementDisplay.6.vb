@@ -49,7 +49,7 @@ Partial Public Class frmMeasurementDisplay
         Dim s As String = ""
         Call serialinterface_inputstring(port, s)
         Try
-            ininteger = Convert.ToInt16(s)
+            ininteger = Convert.ToInt32(s)
         Catch ex As Exception
 
             ininteger = 0
@@ -410,7 +410,9 @@ Partial Public Class frmMeasurementDisplay
         ' draw settings area
         '
         If readingexpanded = False Then
-            g.FillRectangle(New SolidBrush(c), 0, 238, 480, 92)
+            Using b As New SolidBrush(c)
+                g.FillRectangle(b, 0, 238, 480, 92)
+            End Using
 
             If methods.usemethods = 0 Then
 
@@ -494,7 +496,9 @@ Partial Public Class frmMeasurementDisplay
             '
             ' draw settings background
             ' 
-            g.FillRectangle(New SolidBrush(c), 0, 238, 480, 272)
+            Using b As New SolidBrush(c)
+                g.FillRectangle(b, 0, 238, 480, 272)
+            End Using
         End If
 
     End Sub
