@@ -239,7 +239,9 @@ Partial Public Class frmMeasurementDisplay
         Const yRow1 As Integer = 160 + 18
         Const yRow2 As Integer = 160 + 49
 
-        gb.FillRectangle(New SolidBrush(BackColour), 0, 160, 480, 99)
+        Using backbrush As New SolidBrush(BackColour)
+            gb.FillRectangle(backbrush, 0, 160, 480, 99)
+        End Using
         gb.DrawString(lang.names(136), ftmenuvalue, black, xLabelLeftAlign, yRow1)
         gb.DrawString(lang.names(89), ftmenuvalue, black, xLabelLeftAlign, yRow2)
         gb.DrawString(lang.names(70), ftmenuvalue, black, xLabelBatchAlign, yRow1)
@@ -269,6 +271,7 @@ Partial Public Class frmMeasurementDisplay
             gb.DrawString("-", ftmenuwesternvalue, black, xLabelJobAlign, yRow1)
             gb.DrawString("-", ftmenuwesternvalue, black, xLabelJobAlign, yRow2)
         End If
+        black.Dispose()
 
     End Sub
 
@@ -304,7 +307,7 @@ Partial Public Class frmMeasurementDisplay
         Const iconpad = 34
         Dim bok As Boolean = True
         Dim allowed As Boolean = False
-        Dim adduser5 As Boolean = True
+        Dim adduser5 As Boolean = False
         timerButtonHeld.Enabled = False
         kickScreensaverTimer()
         globalheadercolour = COLOUR_HEADER_BROWN
@@ -367,7 +370,7 @@ Partial Public Class frmMeasurementDisplay
         End If
         ' Also logs out when the menus left with the idle-exit bit set in
         ' quittomeasurementdisplay.
-        If Not CBool(instrument.cfrenabled) Or (users.loggedin <> 0 And users.keeploggedin = 0) Or ((menus.quittomeasurementdisplay And classmenu.enumquittomeasdisplay.idleexit) <> 0) Then users.logoutuser()
+        If Not CBool(instrument.cfrenabled) Or (users.loggedin <> 0 And users.keeploggedin = 0) Or ((menus.quittomeasurementdisplay And classmenu.enumquittomeasdisplay.idleexit) <> 0) Or adduser5 Then users.logoutuser()
         globalheadercolour = COLOUR_HEADER_SUCCESS
         globalheadericon = 30
         updateHeader()
@@ -397,6 +400,8 @@ Partial Public Class frmMeasurementDisplay
     Private Sub scheduledexport(ByVal exportsyslog As Boolean, ByVal exportsavedresults As Boolean, ByVal exportbackup As Boolean)
         Dim proceed As Boolean = True
         Dim bintime As Boolean = True
+        Dim syslogok As Boolean = False
+        Dim savedresultsok As Boolean = False
         Dim savedresultslastscheduled As DateTime = config.savedresultsopts.lastscheduled
         Dim syslogtime As DateTime = config.syslogopts.lastscheduled
         Dim savedresultsopts As New classconfig.classlogoptions("savedresults")
@@ -425,8 +430,8 @@ Partial Public Class frmMeasurementDisplay
             Me.picExporting.Visible = True
             drawprogress(picExporting, PictureBoxWait, lang.names(120), lang.names(303), lang.names(130))
             If exportbackup Then perform_backupftp(config.maint.backuplastscheduled)      'schedule time is only updated if the backup succeeded
-            If exportsyslog Then perform_exportsyslog(syslogtime)    'schedule time is only updated if the export succeeded
-            If exportsavedresults Then perform_exportsavedresults(savedresultslastscheduled)  'schedule time is only updated if the export succeeded
+            If exportsyslog Then syslogok = perform_exportsyslog(syslogtime)    'schedule time is only updated if the export succeeded
+            If exportsavedresults Then savedresultsok = perform_exportsavedresults(savedresultslastscheduled)  'schedule time is only updated if the export succeeded
             Me.picExporting.Visible = False
         End If
 
@@ -434,7 +439,7 @@ Partial Public Class frmMeasurementDisplay
         syslogopts.copycontents(config.syslogopts)
         savedresultsopts.copycontents(config.savedresultsopts)
 
-        If Not exportsyslog Then
+        If Not syslogok Then
             'leave variable same as the config will have the last time in there
         Else
             ' The time is taken after the restore above, so the restore does not overwrite it
@@ -443,7 +448,7 @@ Partial Public Class frmMeasurementDisplay
             config.syslogopts.lastexported = Now
             config.syslogopts.save(True)
         End If
-        If Not exportsavedresults Then
+        If Not savedresultsok Then
             'leave variable same as the config will have the last time in there
         Else
             config.savedresultsopts.lastscheduled = Now

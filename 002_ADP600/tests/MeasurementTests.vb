@@ -136,6 +136,9 @@ Public Class MeasurementTests
                        Press(main, "picButExpand")
                        Assert.False(Ctl(main, "picSource").Visible)
 
+                       ' nobody logged in, the administrator's PIN the disabling one: Data logs the administrator in
+                       ' quietly, and out again after the menu even while users stay logged in (CFR on)
+                       users.keeploggedin = 600
                        Press(main, "picButData")
                        Key(WaitForForm(Of frmMenuData)(), Keys.D1)
                        Dim saved As frmMenuDataSaved = WaitForForm(Of frmMenuDataSaved)()
@@ -150,6 +153,7 @@ Public Class MeasurementTests
                        Assert.Contains(rows, Function(r) r.Contains("-45.678"))
                        Key(saved, Keys.Escape)
                        Key(WaitForForm(Of frmMenuData)(), Keys.Escape)
+                       WaitUntil(Function() users.loggedin = 0, 10, "the quiet administrator's logout")
                        PowerOff(WaitForForm(Of frmMeasurementDisplay)())
                    End Sub)
     End Sub
