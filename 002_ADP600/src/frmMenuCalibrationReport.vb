@@ -77,6 +77,7 @@ Public Class frmMenuCalibrationReport
   Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picQuit.Width, picQuit.Height)
     Dim g As Graphics = Graphics.FromImage(buttonBitmap)
+    g.Dispose()
     drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
     picQuit.Image = buttonBitmap
   End Sub
@@ -84,6 +85,7 @@ Public Class frmMenuCalibrationReport
   Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picHome.Width, picHome.Height)
     Dim g As Graphics = Graphics.FromImage(buttonBitmap)
+    g.Dispose()
     drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
     picHome.Image = buttonBitmap
   End Sub
@@ -138,8 +140,9 @@ Public Class frmMenuCalibrationReport
     Dim ptr, wavelen As Integer
     Dim res As Boolean = True
     Me.timerIdleExit.Enabled = False
-    If config.record.mode = 0 Or config.record.mode = 2 Then
+    If config.record.mode = 0 Or config.record.mode = 2 Or config.record.printer = 0 Then
       drawiconbutton(Me.picPrint, 1, lang.keyrefs(5), 10, True, buttoncolouropt)
+      menus.kickIdleExit(Me.timerIdleExit)
       Exit Sub
     Else
       ' Printer 3 writes a PDF. The name holds time only to the second, so two reports in the same
