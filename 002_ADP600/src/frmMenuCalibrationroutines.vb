@@ -61,6 +61,11 @@ Partial Public Class frmMenuCalibration
     Dim backupconfigcalib As New classconfig.classcalibconfig
 
     ''' <summary>
+    ''' Set when a reminder frequency has been entered in this menu.
+    ''' </summary>
+    Dim warningfreqentered As Boolean
+
+    ''' <summary>
     ''' Use to prevent multiple keydown events when pressing too long
     ''' </summary>
     Dim lastkeydownobject As Object = Nothing
@@ -81,6 +86,7 @@ Partial Public Class frmMenuCalibration
 
         ' This snapshot is compared at exit to decide whether the calibration settings are saved.
         config.calib.copycontents(backupconfigcalib)
+        warningfreqentered = False
         lastkeydownobject = Nothing
         Me.SetupMenuItems(True)
         Me.SetupForm()
@@ -183,8 +189,11 @@ Partial Public Class frmMenuCalibration
         'Back button creation
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
         g = Graphics.FromImage(bitmap)
+        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -193,8 +202,11 @@ Partial Public Class frmMenuCalibration
         'Home button creation
         bitmap = New Bitmap(picHome.Width, picHome.Height)
         g = Graphics.FromImage(bitmap)
+        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
 #End Region
@@ -337,6 +349,7 @@ Partial Public Class frmMenuCalibration
                     ' The frequency is limited to 0 to 255. It is written to storage only on
                     ' leaving the menu.
                     numin.showdialoglimitedrange(lang.names(187), lang.names(101), config.calib.warningfreq, 128, "", False, False, False, 0, 255, False)
+                    If numin.action = classnumin.actionresults.entered Then warningfreqentered = True
             End Select
             menus.action = classmenu.menuaction.none
         ElseIf (menus.action = classmenu.menuaction.left) Or (menus.action = classmenu.menuaction.right) Then
@@ -350,10 +363,10 @@ Partial Public Class frmMenuCalibration
 
         ''Exit menu back to  a reading screen
         If (menus.action = classmenu.menuaction.quit) Or (menus.quittomeasurementdisplay <> 0) Then
-            ' numin is shared, so numin.action still holds the result of the last numeric dialog,
-            ' whether the span entry or the reminder frequency. The different() test against the
+            ' warningfreqentered records whether a reminder frequency was entered in this menu,
+            ' whatever numeric dialog came last. The different() test against the
             ' backup taken at load decides whether anything is saved.
-            If numin.action = classnumin.actionresults.entered Then
+            If warningfreqentered Then
                 If config.calib.different(backupconfigcalib) Then
                     config.calib.save(True)
                     syslog.add(classsyslog.types.normal, "Calibration warning frequency changed to " + config.calib.warningfreq.ToString + ".")

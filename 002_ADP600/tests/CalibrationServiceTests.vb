@@ -66,9 +66,12 @@ Public Class CalibrationServiceTests
                        Answer(String.Format(lang.dialogsnext(277, 2), "589"), "picOption0")
                        WaitUntil(Function() Sqlite(Storage & "/Databases/sensor.sdf", "SELECT printf('%.3f', current_span_const) FROM calib WHERE wavelength=589") = "1.000", 10, "the previous span constant")
 
-                       ' warning frequency 1 day, kept on leaving the menu; a span 2 days old then warns on Read
+                       ' warning frequency 1 day, kept on leaving the menu (even after a span entry cancelled
+                       ' since); a span 2 days old then warns on Read
                        Press(menu, "picMenu4")
                        Enter("1")
+                       Press(menu, "picMenu1")
+                       Press(Screen(Of frm_UINumericEntry)(), "picQuit")
                        Press(menu, "picQuit")
                        Press(Screen(Of frmMenu)(), "picQuit")
                        WaitUntil(Function() StoredConfig("calib_warningfreq") = "1", 10, "the warning frequency stored on leaving the menu")
