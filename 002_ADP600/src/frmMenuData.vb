@@ -145,7 +145,7 @@ Public Class frmMenuData
                                 ' A failed saved-results export skips the clearing and the log
                                 ' export below.
                                 doit = result.exporttocsv(picExporting, PictureBoxWait, filename, usbdiskname, filter)
-                                If Md5HashCalcAndWriteFile(usbdiskname & filename, Md5Hash) Then
+                                If doit AndAlso Md5HashCalcAndWriteFile(usbdiskname & filename, Md5Hash) Then
                                     syslog.add(classsyslog.types.info, "Saved results exported (File " & filename & ", MD5 " & Md5HashFormat(Md5Hash) & ")")
                                 End If
                             Else
@@ -379,9 +379,12 @@ Public Class frmMenuData
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(bitmap)
+        g.Dispose()
         ' Button state 2 is drawn on MouseDown and 1 on MouseUp.
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -390,8 +393,11 @@ Public Class frmMenuData
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(bitmap)
+        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, _
