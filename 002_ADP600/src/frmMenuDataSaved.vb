@@ -53,7 +53,7 @@ Public Class frmMenuDataSaved
         Dim colindex As Long = 0
 
 
-        config.syslogopts.filter.copycontents(backupfilteropts)
+        config.savedresultsopts.filter.copycontents(backupfilteropts)
 
         ' Users without the DATA right see only their own unsigned results. Their saved filter is
         ' kept in backupfilter and put back on closing, so this forced filter is never left in
@@ -240,7 +240,10 @@ Public Class frmMenuDataSaved
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(btnbmp)
 
         drawiconbutton(btnbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = btnbmp
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
@@ -250,7 +253,10 @@ Public Class frmMenuDataSaved
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(btnbmp)
 
         drawiconbutton(btnbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = btnbmp
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
@@ -313,7 +319,7 @@ Public Class frmMenuDataSaved
                             Get_Text_Generic("min(i)", "results", wheretext, selectvaluestr)
                         End If
 
-                        icurrent = Convert.ToInt16(selectvaluestr)
+                        icurrent = Convert.ToInt64(selectvaluestr)
                         loadeditem.loadfromdatabase(icurrent, False, True)
 
                         AddResultToListView(listviewItems, loadeditem, icurrent, False)
@@ -405,7 +411,7 @@ Public Class frmMenuDataSaved
                             wheretext += "i <= " & icurrent.ToString
                             Get_Text_Generic("max(i)", "results", wheretext, selectvaluestr)
                         End If
-                        icurrent = Convert.ToInt16(selectvaluestr)
+                        icurrent = Convert.ToInt64(selectvaluestr)
 
                         loadeditem.loadfromdatabase(icurrent, False, True)
 
@@ -486,7 +492,7 @@ Public Class frmMenuDataSaved
             ' min(i) or max(i) over the filter finds the next existing row id, so gaps left by
             ' deleted or filtered-out rows are skipped. For example, with ids 3, 7 and 9, oldest
             ' first: -1 gives 3, then 4 gives 7, then 8 gives 9.
-            tmpindex = Convert.ToInt16(selectvaluestr)
+            tmpindex = Convert.ToInt64(selectvaluestr)
             loadeditem.loadfromdatabase(tmpindex, False, True)
 
             AddResultToListView(listviewItems, loadeditem, tmpindex, True)

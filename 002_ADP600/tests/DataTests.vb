@@ -62,10 +62,12 @@ Public Class DataTests
         Prepare()
         Directory.CreateDirectory(Usb)
         config.savedresultsopts.filter.user = "Operator" ' as the filter screen leaves it
+        Sql(ResultsDb, "UPDATE results SET i=i+40000") ' ids past 32767, as after long use
         RunOnUi(AddressOf DataMenu,
                 Sub()
                     Press(Screen(Of frmMenuData)(), "picMenu0")
                     Dim s As frmMenuDataSaved = Screen(Of frmMenuDataSaved)()
+                    WaitUntil(Function() Batches(s).SequenceEqual({"b1", "b3"}), 10, "the operator's results")
                     ExportSettings(s, "picMenu0", lang.values(118)) ' format PDF
                     ExportNow(s)
                     WaitUntil(Function() Files(Exported(Usb & "/PY00001"), "*.pdf").Count = 1, 30, "the PDF")
