@@ -116,14 +116,20 @@ Public Class frmMenuDataSavedOptions
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        bmpg.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        bmpg.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 #End Region
 #Region "Menu Actions"
