@@ -19,6 +19,9 @@ Public Class frmMenuDataSavedOptionsExport
 
     Dim headerbitmap As New Bitmap(480, 78)
 
+    Dim quitbitmap As Bitmap = Nothing
+    Dim homebitmap As Bitmap = Nothing
+
     Private Sub MenuActions()
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
@@ -228,8 +231,11 @@ Public Class frmMenuDataSavedOptionsExport
 
         ' Button state 2 is drawn on press and 1 on release, as the mouse handlers pass them.
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        gr.Dispose()
 
         picQuit.Image = bm
+        If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
+        quitbitmap = bm
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -240,8 +246,11 @@ Public Class frmMenuDataSavedOptionsExport
         gr = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        gr.Dispose()
 
         picHome.Image = bm
+        If homebitmap IsNot Nothing Then homebitmap.Dispose()
+        homebitmap = bm
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown
