@@ -390,12 +390,14 @@ Public Class frmMenuDataSavedOptionsFilter
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim tempg As Graphics = Graphics.FromImage(tempbitmap)
+        tempg.Dispose()
         drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = tempbitmap
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim tempg As Graphics = Graphics.FromImage(tempbitmap)
+        tempg.Dispose()
         drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = tempbitmap
     End Sub
@@ -460,8 +462,7 @@ Public Class frmMenuDataSavedOptionsFilter
         picHeader.Image = headerbitmap
     End Sub
     Private Sub timerRFID_Tick() Handles timerRFID.Tick
-        ' Reading is one-shot per tick; polling restarts at the end only under that line's
-        ' condition.
+        ' Reading is one-shot per tick; polling restarts at the end.
         timerRFID.Enabled = False
         Dim tagid As String = ""
         If ftdi.ReadRFID(ftdi_rfid_handle, tagid) Then
@@ -473,17 +474,17 @@ Public Class frmMenuDataSavedOptionsFilter
                 If i > 1 Then
                     ' Scanning the tag of the user already filtered on switches the filter back to
                     ' "all".
-                    If globals.config.savedresultsopts.filter.user = globals.users.member(i).name Then
+                    If globals.config.savedresultsopts.filter.user = globals.users.member(i).actualname Then
                         globals.config.savedresultsopts.filter.user = "" 'toggle back to all
                     Else
-                        globals.config.savedresultsopts.filter.user = globals.users.member(i).name
+                        globals.config.savedresultsopts.filter.user = globals.users.member(i).actualname
                     End If
                     UpdateMenuValues() 'UPDATES INBUILT VARIABLES AND MENU ITEM VALUES!!!!!!
                     globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                 End If
             End If
         End If
-        If globals.alist.action <> classalist.actionresult.selected Then timerRFID.Enabled = True
+        timerRFID.Enabled = True
     End Sub
     Private Sub menu_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         'flashes on parent nad child down press
@@ -526,12 +527,13 @@ Public Class frmMenuDataSavedOptionsFilter
                 globals.menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
             Case 27 'escape key
                 If e.Shift = True Then
-                    drawmenuiconquitbutton(picQuit, 2, buttoncolouropt, 1, globals.menus.title, ftmenubutton, 20)
-                    ' Both Escape branches only set quit; unlike the Home button, neither sets
-                    ' homepress.
-                    globals.menus.action = classmenu.menuaction.quit
-                Else
                     drawmenuiconquitbutton(picHome, 14, buttoncolouropt, 1, globals.menus.title, ftmenubutton, 20)
+                    ' Shift+Escape also sets homepress, like the Home button; plain Escape only
+                    ' sets quit.
+                    globals.menus.action = classmenu.menuaction.quit
+                    globals.menus.quittomeasurementdisplay = globals.menus.quittomeasurementdisplay Or classmenu.enumquittomeasdisplay.homepress
+                Else
+                    drawmenuiconquitbutton(picQuit, 2, buttoncolouropt, 1, globals.menus.title, ftmenubutton, 20)
                     globals.menus.action = classmenu.menuaction.quit
                 End If
                 MenuActions()
