@@ -135,7 +135,7 @@ Public Class frmMenuDataSavedResult
                 'multiplier
                 If (res.method.multi > 1.01) Or (res.method.multi < 0.99) Then
                     e.Graphics.DrawString(lang.names(175) & ":", ftnormaltext, stdbrushblack, labelmarginleft, rowstart)
-                    e.Graphics.DrawString(res.method.multi.ToString("0.0"), ftnormalwestern, stdbrushblack, valuemarginleft, rowstart)
+                    e.Graphics.DrawString(res.method.multi.ToString("0.0#"), ftnormalwestern, stdbrushblack, valuemarginleft, rowstart)
                     ' If the multiplier takes the left column, the range moves to the right one.
                     ' Its value then lands at 248 + (115 - 24) = 339, which equals
                     ' valuemarginleft2.
@@ -353,6 +353,9 @@ remappresult:
         End If
 
         res = Nothing
+        ftnormaltext.Dispose()
+        ftboldtext.Dispose()
+        ftnormalwestern.Dispose()
     End Sub
 
     ''' <summary>
@@ -429,8 +432,11 @@ remappresult:
 
         b = New Bitmap(picQuit.Width, picQuit.Height)
         g = Graphics.FromImage(b)
+        g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = b
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -439,8 +445,11 @@ remappresult:
 
         b = New Bitmap(picHome.Width, picHome.Height)
         g = Graphics.FromImage(b)
+        g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = b
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown
