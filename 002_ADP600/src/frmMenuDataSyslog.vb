@@ -171,10 +171,10 @@ Public Class frmMenuDataSyslog
 
                 ' Presenting the card of the user already filtered on clears the user filter; any
                 ' other known card switches the filter to that user.
-                If globals.config.syslogopts.filter.user = globals.users.member(i).actualname Then
+                If globals.config.syslogopts.filter.user = globals.users.member(i).name Then
                     globals.config.syslogopts.filter.user = ""
                 Else
-                    globals.config.syslogopts.filter.user = globals.users.member(i).actualname
+                    globals.config.syslogopts.filter.user = globals.users.member(i).name
                 End If
 
                 'update the list
@@ -203,7 +203,10 @@ Public Class frmMenuDataSyslog
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
         graphic = Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        graphic.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -212,7 +215,10 @@ Public Class frmMenuDataSyslog
         bitmap = New Bitmap(picHome.Width, picHome.Height)
         graphic = Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        graphic.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub uppressed()
@@ -659,8 +665,10 @@ Public Class frmMenuDataSyslog
             populatelist()
 
             'add a record that items have been exported
-            globals.config.syslogopts.lastexported = Now
-            globals.config.syslogopts.save(True)
+            If success Then
+                globals.config.syslogopts.lastexported = Now
+                globals.config.syslogopts.save(True)
+            End If
         ElseIf frmMenuDataSyslogOptions.cleardata Then
             'remove the exported ones from list so up/down scrolling works and the 'current selected member' does not increment erratically
             'store filter opts
