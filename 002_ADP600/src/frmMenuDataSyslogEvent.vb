@@ -151,7 +151,7 @@ Public Class frmMenuDataSyslogEvent
         showcursor = True
         menus.kickIdleExit(timerIdleExit)
 
-        ' KeyDown only draws the pressed state for Escape, and KeyUp performs the action, like
+        ' KeyDown only draws the pressed state, and KeyUp performs the action, like
         ' mouse down and up on the buttons.
         Select Case e.KeyCode
             Case Keys.Escape
@@ -162,7 +162,7 @@ Public Class frmMenuDataSyslogEvent
                     picQuit_MouseDown(Nothing, Nothing)
                 End If
             Case Keys.Enter
-                picComment_MouseUp(Nothing, Nothing)
+                picComment_MouseDown(Nothing, Nothing)
         End Select
 
     End Sub
@@ -202,14 +202,20 @@ Public Class frmMenuDataSyslogEvent
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        graphics.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        graphics.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateComment(ByVal buttonstate As Integer)
@@ -223,7 +229,10 @@ Public Class frmMenuDataSyslogEvent
             drawiconbutton(bitmap, 0, lang.names(379), 36, True, buttoncolouropt)
         End If
 
+        graphics.Dispose()
+        Dim oldimage As Image = picComment.Image
         picComment.Image = bitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
