@@ -343,8 +343,11 @@ Public Class frmMenuDataSyslogOptions
         Dim quitbitmapgraphics As System.Drawing.Graphics = Graphics.FromImage(quitBitmap)
 
         drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        quitbitmapgraphics.Dispose()
         'Convert it to an icon
+        Dim oldQuitImage As Image = picQuit.Image
         picQuit.Image = quitBitmap
+        If oldQuitImage IsNot Nothing AndAlso oldQuitImage IsNot menus.bmquit Then oldQuitImage.Dispose()
 
     End Sub
 
@@ -354,9 +357,12 @@ Public Class frmMenuDataSyslogOptions
         Dim homebitmapgraphics As System.Drawing.Graphics = Graphics.FromImage(homeBitmap)
 
         drawiconbutton(homeBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        homebitmapgraphics.Dispose()
 
         'Convert it to an icon
+        Dim oldHomeImage As Image = picHome.Image
         picHome.Image = homeBitmap
+        If oldHomeImage IsNot Nothing AndAlso oldHomeImage IsNot menus.bmhome Then oldHomeImage.Dispose()
 
     End Sub
 
