@@ -374,14 +374,20 @@ Public Class frmMenuDataSyslogOptionsFilter
         Dim offbmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        offg.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = offbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim offbmp As New Bitmap(picHome.Width, picHome.Height)
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        offg.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = offbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
     End Sub
 
 
@@ -512,12 +518,8 @@ Public Class frmMenuDataSyslogOptionsFilter
             End If
         End If
 
-        ' If the alist isn't active then re-enabled, otherwise shutdown
-        If globals.alist.action <> classalist.actionresult.selected Then
-
-            ' Re-enable the timer
-            timerRFID.Enabled = True
-        End If
+        ' Re-enable the timer
+        timerRFID.Enabled = True
     End Sub
 #End Region
 
@@ -572,10 +574,11 @@ Public Class frmMenuDataSyslogOptionsFilter
         Select Case e.KeyCode
             Case Keys.Escape
                 If e.Shift Then
-                    drawmenuiconquitbutton(picQuit, 2, globals.buttoncolouropt, 1, globals.menus.title, globals.ftmenubutton, 20)
-                    globals.menus.action = classmenu.menuaction.quit
-                Else
                     drawmenuiconquitbutton(picHome, 14, globals.buttoncolouropt, 1, globals.menus.title, globals.ftmenubutton, 20)
+                    globals.menus.action = classmenu.menuaction.quit
+                    globals.menus.quittomeasurementdisplay = globals.menus.quittomeasurementdisplay Or classmenu.enumquittomeasdisplay.homepress
+                Else
+                    drawmenuiconquitbutton(picQuit, 2, globals.buttoncolouropt, 1, globals.menus.title, globals.ftmenubutton, 20)
                     globals.menus.action = classmenu.menuaction.quit
                 End If
                 MenuActions()
