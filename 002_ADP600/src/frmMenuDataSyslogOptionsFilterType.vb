@@ -256,7 +256,9 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = tempbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
 
     End Sub
 
@@ -266,7 +268,9 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = tempbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
 
     End Sub
 
