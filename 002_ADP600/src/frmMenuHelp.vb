@@ -258,7 +258,10 @@ Public Class frmMenuHelp
 
         ' State 2 is passed on press and 1 on release.
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        buttongraphics.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = buttonbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -266,7 +269,10 @@ Public Class frmMenuHelp
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        buttongraphics.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = buttonbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     'Interface controls!!
@@ -665,16 +671,21 @@ Public Class frmMenuHelp
         ' units=metric asks for metric values, and mode=xml asks for the XML reply parsed below.
         Try
             'for international and pressure development in the future I'll need a way to turn locations into postcodes.
-            Dim httpReq As Net.HttpWebRequest = CType(Net.WebRequest.Create("http://api.openweathermap.org/data/2.5/weather?q=" & location & _
+            Dim httpReq As Net.HttpWebRequest = CType(Net.WebRequest.Create("http://api.openweathermap.org/data/2.5/weather?q=" & Uri.EscapeDataString(location) & _
             "&units=metric&mode=xml&APPID=YOUR_OPENWEATHERMAP_APP_ID"), Net.HttpWebRequest)
             httpReq.Accept = "text/xml, image/gif, image/x-xbitmap, image/jpeg, image/pjpeg, */*"
             ' The timeout is in milliseconds: one second for the request, after which it throws
             ' and the function returns False.
             httpReq.Timeout = 1000
             Dim httpResp As Net.HttpWebResponse = CType(httpReq.GetResponse(), Net.HttpWebResponse)
-            Dim data As New IO.StreamReader(httpResp.GetResponseStream)
-            responseString = data.ReadToEnd()
-            httpResp.Close()
+            Dim data As IO.StreamReader = Nothing
+            Try
+                data = New IO.StreamReader(httpResp.GetResponseStream)
+                responseString = data.ReadToEnd()
+            Finally
+                If data IsNot Nothing Then data.Close()
+                httpResp.Close()
+            End Try
 
 
 
@@ -792,13 +803,14 @@ Public Class frmMenuHelp
                     Dim linearray As String()
                     Do
                         linestr = sr.ReadLine
+                        If linestr Is Nothing Then Exit Do
                         linearray = linestr.Split(CChar(vbTab))
                         ' A line with more than one tab stops parsing. Fields already read stay,
                         ' and the rest keep "-".
                         If linearray.Length > 2 Then
                             'error, exit loop
                             Exit Do
-                        Else
+                        ElseIf linearray.Length = 2 Then
                             'decode the line
                             Select Case linearray(0).ToLower
                                 Case "title"
