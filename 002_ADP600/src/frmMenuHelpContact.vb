@@ -17,6 +17,11 @@ Public Class frmMenuHelpContact
     Private Sub frmMenuHelp_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
+        custombitmap = False
+        If bmcustom IsNot Nothing Then
+            bmcustom.Dispose()
+            bmcustom = Nothing
+        End If
     End Sub
 
     ''' <summary>
@@ -99,16 +104,22 @@ Public Class frmMenuHelpContact
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics
         g = Graphics.FromImage(bm)
+        g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldQuit As Image = picQuit.Image
         picQuit.Image = bm
+        If oldQuit IsNot Nothing Then oldQuit.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics
         g = Graphics.FromImage(bm)
+        g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldHome As Image = picHome.Image
         picHome.Image = bm
+        If oldHome IsNot Nothing Then oldHome.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
