@@ -66,6 +66,7 @@ Public Class frmMenuHelpData
         ' The EnableDHCP value is used directly as an index into enable, so 0 shows "no" and 1
         ' shows "yes".
         dhcpenabled = enable(regkey.GetValue("EnableDHCP", ""))
+        regkey.Close()
         collectipaddress()
 
 
@@ -113,16 +114,22 @@ Public Class frmMenuHelpData
         Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
 
+        Dim oldimg As Image = picQuit.Image
         picQuit.Image = img
+        If oldimg IsNot Nothing Then oldimg.Dispose()
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picvar As PictureBox)
         Dim img As New Bitmap(picvar.Width(), picvar.Height())
         Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
 
+        Dim oldimg As Image = picvar.Image
         picvar.Image = img
+        If oldimg IsNot Nothing Then oldimg.Dispose()
     End Sub
 
     Private Sub updateAddInfo(ByVal buttonstate As Integer)
@@ -130,8 +137,11 @@ Public Class frmMenuHelpData
         Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
+        g.Dispose()
 
+        Dim oldimg As Image = picAddInfo.Image
         picAddInfo.Image = img
+        If oldimg IsNot Nothing Then oldimg.Dispose()
     End Sub
 
     Private Sub updatePrint(ByVal buttonstate As Integer)
@@ -185,6 +195,7 @@ Public Class frmMenuHelpData
         gfrm = Me.CreateGraphics
 
         drawinfo(gfrm)
+        gfrm.Dispose()
 
         updateAddInfo(1)
 
@@ -209,6 +220,7 @@ Public Class frmMenuHelpData
                              screenheight - 78 - 4)
 
         Dim mygraphics As Graphics = Graphics.FromImage(bm)
+        Dim blackpen As New Pen(Color.Black)
 
         Dim outputstring As String = ""
         Dim Size As System.Drawing.SizeF
@@ -223,7 +235,7 @@ Public Class frmMenuHelpData
             size = mygraphics.MeasureString("Hardware", ftmenubutton)
             ' The rule starts 8 px after the heading text, ends at x = 448, and sits at half the
             ' heading height.
-            mygraphics.DrawLine(New Pen(Color.Black), _
+            mygraphics.DrawLine(blackpen, _
                         CInt(24 + size.Width + 8), _
                         CInt(x + (size.Height / 2)), _
                         448, _
@@ -247,7 +259,7 @@ Public Class frmMenuHelpData
             mygraphics.DrawString("Software", ftmenubutton, sbtextonform, 24, x)
 
             size = mygraphics.MeasureString("Software", ftmenubutton)
-            mygraphics.DrawLine(New Pen(Color.Black), _
+            mygraphics.DrawLine(blackpen, _
                         CInt(24 + size.Width + 8), _
                         CInt(x + (size.Height / 2)), _
                         448, _
@@ -282,7 +294,7 @@ Public Class frmMenuHelpData
             mygraphics.DrawString("Network", ftmenubutton, sbtextonform, 24, x)
 
             size = mygraphics.MeasureString("Network", ftmenubutton)
-            mygraphics.DrawLine(New Pen(Color.Black), _
+            mygraphics.DrawLine(blackpen, _
                         CInt(24 + size.Width + 8), _
                         CInt(x + (size.Height / 2)), _
                         448, _
@@ -297,7 +309,7 @@ Public Class frmMenuHelpData
             mygraphics.DrawString("Hardware", ftmenubutton, sbtextonform, 24, x)
 
             size = mygraphics.MeasureString("Hardware", ftmenubutton)
-            mygraphics.DrawLine(New Pen(Color.Black), _
+            mygraphics.DrawLine(blackpen, _
                         CInt(24 + size.Width + 8), _
                         CInt(x + (size.Height / 2)), _
                         448, _
@@ -317,6 +329,8 @@ Public Class frmMenuHelpData
 
 
         e.DrawImage(bm, 0, 94)
+        blackpen.Dispose()
+        mygraphics.Dispose()
         bm.Dispose()
     End Sub
 
@@ -341,6 +355,7 @@ Public Class frmMenuHelpData
         ' This must match the condition in updatePrint, so that a button drawn as disabled also
         ' does nothing when pressed.
         If config.record.mode = outputrecordmode.maunal Or config.record.mode = outputrecordmode.batchmode Or config.record.printer = outputprinter.noprinter Then
+            menus.kickIdleExit(timerIdleExit)
             Exit Sub
         Else
             If config.record.printer = outputprinter.pdf Then
