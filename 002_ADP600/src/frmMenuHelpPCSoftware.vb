@@ -19,6 +19,7 @@ Public Class frmMenuHelpPCSoftware
     End Sub
     Private Sub frmMenuToolsSyslogOptionsEvent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim g As Graphics = Me.CreateGraphics
+        g.Dispose()
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
         updateQuit(1)
@@ -121,7 +122,10 @@ Public Class frmMenuHelpPCSoftware
         Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldImage As Image = Me.picQuit.Image
         Me.picQuit.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
 
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
@@ -130,7 +134,10 @@ Public Class frmMenuHelpPCSoftware
         Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldImage As Image = Me.picHome.Image
         Me.picHome.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
 
     End Sub
     Private Sub updateCopytoUSB(ByVal buttonstate As Integer)
@@ -139,7 +146,10 @@ Public Class frmMenuHelpPCSoftware
         Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.names(311), 21, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldImage As Image = Me.picCopytoUSB.Image
         Me.picCopytoUSB.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
 
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
