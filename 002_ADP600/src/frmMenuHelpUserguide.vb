@@ -26,10 +26,11 @@ Public Class frmMenuHelpUserguide
 
 
     ''' <summary>
-    ''' Stops the header and idle timers so they don't fire on a closing form.
+    ''' Stops the header, page-number and idle timers so they don't fire on a closing form.
     ''' </summary>
     Private Sub frmMenuHelpUserguide_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
+        timerHidePageNo.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
@@ -138,7 +139,9 @@ Public Class frmMenuHelpUserguide
             If showinstructionsstartup = 0 Then
                 showinstructions = False
                 Me.timerUpdateHeader_Tick(Nothing, Nothing)
-                Me.drawPage(Me.CreateGraphics, showinstructions)
+                Dim fg As Graphics = Me.CreateGraphics
+                Me.drawPage(fg, showinstructions)
+                fg.Dispose()
             End If
         End If
     End Sub
@@ -168,18 +171,22 @@ Public Class frmMenuHelpUserguide
                 ' A white 4-pixel line under a red 2-pixel line keeps the zone borders visible on
                 ' both light and dark pages. Subtracting 78 converts form coordinates to page
                 ' bitmap coordinates.
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.White, 4), 0, homepos - 78, screenwidth, homepos - 78)
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.White, 4), 0, endpos - 78, screenwidth, endpos - 78)
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.White, 4), CInt(screenwidth / 3), homepos - 78, CInt(screenwidth / 3), endpos - 78)
+                Dim penwhite As New System.Drawing.Pen(System.Drawing.Color.White, 4)
+                Dim penred As New System.Drawing.Pen(System.Drawing.Color.Red, 2)
+                bgraphicbitmap.DrawLine(penwhite, 0, homepos - 78, screenwidth, homepos - 78)
+                bgraphicbitmap.DrawLine(penwhite, 0, endpos - 78, screenwidth, endpos - 78)
+                bgraphicbitmap.DrawLine(penwhite, CInt(screenwidth / 3), homepos - 78, CInt(screenwidth / 3), endpos - 78)
 
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.White, 4), CInt(screenwidth / 3 * 2), homepos - 78, CInt(screenwidth / 3 * 2), endpos - 78)
+                bgraphicbitmap.DrawLine(penwhite, CInt(screenwidth / 3 * 2), homepos - 78, CInt(screenwidth / 3 * 2), endpos - 78)
 
 
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Red, 2), 0, homepos - 78, screenwidth, homepos - 78)
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Red, 2), 0, endpos - 78, screenwidth, endpos - 78)
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Red, 2), CInt(screenwidth / 3), homepos - 78, CInt(screenwidth / 3), endpos - 78)
+                bgraphicbitmap.DrawLine(penred, 0, homepos - 78, screenwidth, homepos - 78)
+                bgraphicbitmap.DrawLine(penred, 0, endpos - 78, screenwidth, endpos - 78)
+                bgraphicbitmap.DrawLine(penred, CInt(screenwidth / 3), homepos - 78, CInt(screenwidth / 3), endpos - 78)
 
-                bgraphicbitmap.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Red, 2), CInt(screenwidth / 3 * 2), homepos - 78, CInt(screenwidth / 3 * 2), endpos - 78)
+                bgraphicbitmap.DrawLine(penred, CInt(screenwidth / 3 * 2), homepos - 78, CInt(screenwidth / 3 * 2), endpos - 78)
+                penwhite.Dispose()
+                penred.Dispose()
 
 
                 Dim stringsize As SizeF = bgraphicbitmap.MeasureString(globals.lang.keyrefs(35), ftmenubutton)
@@ -205,6 +212,9 @@ Public Class frmMenuHelpUserguide
 
         ' The page is drawn just below the header.
         g.DrawImage(pagebitmap, 0, 78)
+        sbred.Dispose()
+        bgraphicbitmap.Dispose()
+        pagebitmap.Dispose()
     End Sub
 
     Private Sub drawPageIndicator(ByRef bm As Bitmap)
@@ -216,9 +226,12 @@ Public Class frmMenuHelpUserguide
         sb.AppendFormat(lang.dialogs(423), (pageno + 1).ToString, noofpages.ToString)
         Dim s As String = sb.ToString
         g.Clear(mainbackcolour)
-        g.DrawRectangle(New System.Drawing.Pen(System.Drawing.Color.Black), 0, 0, bm.Width - 1, bm.Height - 1)
+        Dim penblack As New System.Drawing.Pen(System.Drawing.Color.Black)
+        g.DrawRectangle(penblack, 0, 0, bm.Width - 1, bm.Height - 1)
+        penblack.Dispose()
         Dim stringsize As SizeF = g.MeasureString(s, ftmenuvalue)
         g.DrawString(s, ftmenuvalue, sbtextonform, CSng(bm.Width / 2 - stringsize.Width / 2), CSng(bm.Height / 2 - stringsize.Height / 2))
+        g.Dispose()
     End Sub
 
 
@@ -251,7 +264,9 @@ Public Class frmMenuHelpUserguide
             Me.timerUpdateHeader_Tick(Nothing, Nothing)
         End If
 
-        Me.drawPage(Me.CreateGraphics, showinstructions)
+        Dim fg As Graphics = Me.CreateGraphics
+        Me.drawPage(fg, showinstructions)
+        fg.Dispose()
 
         ' do a page show with possibly no instructions.
         timerHidePageNo.Enabled = False
@@ -283,7 +298,9 @@ Public Class frmMenuHelpUserguide
             showinstructions = True
         End If
         Me.timerUpdateHeader_Tick(Nothing, Nothing)
-        Me.drawPage(Me.CreateGraphics, showinstructions)
+        Dim fg As Graphics = Me.CreateGraphics
+        Me.drawPage(fg, showinstructions)
+        fg.Dispose()
     End Sub
 
 End Class
