@@ -245,8 +245,11 @@ Public Class frmMenuMaintenance
         Dim graphics As Graphics = graphics.FromImage(bitmapButton)
 
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        graphics.Dispose()
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmapButton
+        If Not oldimage Is Nothing AndAlso Not oldimage Is menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -256,8 +259,11 @@ Public Class frmMenuMaintenance
         Dim graphics As Graphics = graphics.FromImage(bitmapButton)
 
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        graphics.Dispose()
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmapButton
+        If Not oldimage Is Nothing AndAlso Not oldimage Is menus.bmhome Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, _
@@ -586,6 +592,7 @@ Public Class frmMenuMaintenance
         If usbdisk.singleusbdiskname(usbdiskpath) Then
             Dim myfile As New System.IO.StreamReader(usbdiskpath & "\Update\_description.dat")
             fileaddress = myfile.ReadToEnd
+            myfile.Close()
             dialogstring = lang.dialogsnext(239, 1) & vbCr & vbCr & fileaddress.Split(vbCr)(0)
 
             If msgpopup.showdialog(lang.names(220), dialogstring, lang.keyrefsmuli(18, 19), 9, False, False, False, False, False, True) = 1 Then
@@ -603,8 +610,10 @@ Public Class frmMenuMaintenance
 
                 'quickly end the remote control
                 If Not process_remotedisp Is Nothing Then
-                    process_remotedisp.Kill()
-                    process_remotedisp.WaitForExit()
+                    If Not process_remotedisp.HasExited Then
+                        process_remotedisp.Kill()
+                        process_remotedisp.WaitForExit()
+                    End If
                     process_remotedisp = Nothing
                 End If
 
@@ -741,17 +750,21 @@ Public Class frmMenuMaintenance
 
                 ElseIf alist.action = classalist.actionresult.optB Then
                     'paste to current location
-                    If listitemtomove = 1 Then
-                        moveitem.CopyTo(CurDir.FullName & "\" & moveitem.Name)
-                    ElseIf listitemtomove = 2 Then
-                        moveitem.MoveTo(CurDir.FullName & "\" & moveitem.Name)
-                    End If
+                    Try
+                        If listitemtomove = 1 Then
+                            moveitem.CopyTo(CurDir.FullName & "\" & moveitem.Name)
+                        ElseIf listitemtomove = 2 Then
+                            moveitem.MoveTo(CurDir.FullName & "\" & moveitem.Name)
+                        End If
+                    Catch ex As Exception
+                        ErrorMessage = "An error occured whilst pasting the file."
+                    End Try
                     listitemtomove = 0
 
 
                 ElseIf alist.action = classalist.actionresult.held Then
                     'delete dir
-                    If alist.curpos - 1 < subdirs.Length Then
+                    If alist.curpos >= 1 And alist.curpos - 1 < subdirs.Length Then
                         If msgpopup.showdialogicons("File Explorer", "Are you sure you want to delete the folder " & subdirs(alist.curpos - 1).Name & "?", lang.keyrefsmuli(18, 19), classmsgpopup.buttontypes.YesNo, True, False, False, 25, 26, 0, 0) = 1 Then
                             subdirs(alist.curpos - 1).Delete(True)
                         End If
@@ -903,7 +916,7 @@ Public Class frmMenuMaintenance
                                 End Try
                             End If
                         ElseIf alist.action = classalist.actionresult.quit Then
-                            If (Not menus.quittomeasurementdisplay) <> 0 Then
+                            If menus.quittomeasurementdisplay = 0 Then
                                 alist.action = classalist.actionresult.none
                             End If
                         End If
