@@ -330,15 +330,21 @@ Public Class frmMenuMaintenanceBackup
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim canvas As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(canvas)
+        g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = canvas
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim canvas As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(canvas)
+        g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = canvas
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
 #End Region
