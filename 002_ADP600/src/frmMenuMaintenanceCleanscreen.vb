@@ -26,7 +26,10 @@ Public Class frmMenuMaintenanceCleanscreen
 			Dim headx As Integer = randgen.Next(0, CInt(480 - msize.Width))
 			Dim heady As Integer = randgen.Next(0, CInt(800 - msize.Height))
 			g.Clear(Color.Black)
-			g.DrawString(tm, headerfont, New SolidBrush(Color.White), headx, heady)
+			Dim textbrush As New SolidBrush(Color.White)
+			g.DrawString(tm, headerfont, textbrush, headx, heady)
+			textbrush.Dispose()
+			headerfont.Dispose()
 
 			secondsleft -= 1
 		Else
@@ -35,6 +38,7 @@ Public Class frmMenuMaintenanceCleanscreen
 			' with ShowDialog.
 			Me.DialogResult = Windows.Forms.DialogResult.OK
 		End If
+		g.Dispose()
 	End Sub
 
 	Private Sub frmMenuToolsCleanscreen_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
