@@ -238,13 +238,19 @@ Public Class frmMenuMaintenanceDiagnostics
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        G.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        G.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picHome.MouseDown
@@ -428,7 +434,10 @@ Public Class frmMenuMaintenanceDiagnostics
                 If msgpopup.showdialog("Transfer Log Files to USB", _
                                        "Files transferred to USB." & vbCrLf & vbCrLf & _
                                        "Clear the logs from the instrument?", "Yes,No", 4, False, False, False, False, False, True) = 1 Then
-                    Directory.Delete("\SDMemory\ADP600\User\Logs", True)
+                    Try
+                        Directory.Delete("\SDMemory\ADP600\User\Logs", True)
+                    Catch ex As Exception
+                    End Try
                 End If
             End If
 
@@ -471,6 +480,11 @@ Public Class frmMenuMaintenanceDiagnostics
         End If
         If ok Then
             Dim files() As IO.FileInfo = d.GetFiles
+            Try
+                If System.IO.Directory.Exists(usbpath) = False Then IO.Directory.CreateDirectory(usbpath)
+            Catch ex As Exception
+                ok = False
+            End Try
             Dim i As Integer
             For i = 0 To files.Count - 1
                 Try
