@@ -32,6 +32,7 @@ Public Class frmMenuMaintenanceService
 
         bitmapbutton = New Bitmap(picQuit.Width, picQuit.Height)
         gquit = Graphics.FromImage(bitmapbutton)
+        gquit.Dispose()
         drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bitmapbutton
     End Sub
@@ -42,6 +43,7 @@ Public Class frmMenuMaintenanceService
 
         bitmapbutton = New Bitmap(picHome.Width, picHome.Height)
         gquit = Graphics.FromImage(bitmapbutton)
+        gquit.Dispose()
         drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bitmapbutton
     End Sub
@@ -91,14 +93,15 @@ Public Class frmMenuMaintenanceService
         Dim OKFlag As Boolean = True
 
         nowtimedate = Now()
-        ' The idle exit is stopped so it cannot close the form mid-print. It is restarted at the
-        ' end of a completed attempt.
+        ' The idle exit is stopped so it cannot close the form mid-print. It is restarted whenever
+        ' the handler returns.
         timerIdleExit.Enabled = False
 
         ' Prints nothing and shows no message in standby or when recording or the printer is off;
         ' the button is just redrawn released.
         If (standbymode) Or (config.record.mode = classConfiguration.enummode.none) Or (config.record.printer = classConfiguration.enumprinter.none) Then
             updatePrint(1)
+            menus.kickIdleExit(timerIdleExit)
             Exit Sub
         End If
 
@@ -215,6 +218,7 @@ Public Class frmMenuMaintenanceService
         Dim graphics As Graphics
         Dim brushtouse As SolidBrush
         Dim sbwhite As SolidBrush
+        Dim penblack As New Pen(Color.Black)
         Dim backcolour As Color
 
         ypos = 94
@@ -254,7 +258,7 @@ Public Class frmMenuMaintenanceService
         graphics.DrawImage(My.Resources.bm_serviceauthsymbol, RectDest, _
                            RectSrc, _
                            GraphicsUnit.Pixel)
-        graphics.DrawLine(New Pen(Color.Black), CInt(startleft + textsize.Width + 8 + 8 + 30), _
+        graphics.DrawLine(penblack, CInt(startleft + textsize.Width + 8 + 8 + 30), _
                           CInt(ypos + textsize.Height / 2), 448, _
                           CInt(ypos + textsize.Height / 2))
 
@@ -278,11 +282,13 @@ Public Class frmMenuMaintenanceService
             brushtouse = sbwhite
             ' Text wider than the 24 px margins allow is taken to wrap, so the band grows to two
             ' lines (60 px). Otherwise it is 38 px.
+            Dim sbband As New SolidBrush(backcolour)
             If graphics.MeasureString(maintenance.serviceinspection.daysuntilnextdue(False), ftmenubutton).Width > screenwidth - 48 Then
-                graphics.FillRectangle(New SolidBrush(backcolour), 0, ypos, screenwidth, linespacing * 2)
+                graphics.FillRectangle(sbband, 0, ypos, screenwidth, linespacing * 2)
             Else
-                graphics.FillRectangle(New SolidBrush(backcolour), 0, ypos, screenwidth, linespacing + 8)
+                graphics.FillRectangle(sbband, 0, ypos, screenwidth, linespacing + 8)
             End If
+            sbband.Dispose()
         End If
 
         ' VB / is floating-point division, and the sum rounds back to Integer, to even on .5. At
@@ -299,12 +305,15 @@ Public Class frmMenuMaintenanceService
         ypos += linespacing
         graphics.DrawString(lang.dialogs(430), ftmenubutton, sbtextonform, startleft, ypos)
         textsize = graphics.MeasureString(lang.dialogs(430), ftmenubutton)
-        graphics.DrawLine(New Pen(Color.Black), CInt(startleft + textsize.Width + 8), _
+        graphics.DrawLine(penblack, CInt(startleft + textsize.Width + 8), _
                           CInt(ypos + textsize.Height / 2), 448, _
                           CInt(ypos + textsize.Height / 2))
         ypos += linespacing
         drawVersionData(graphics, ypos, "" & lang.names(136) & "", config.maint.backuplast.ToString(config.datetime.currentdateformat() & " HH:mm:ss"), "")
         ypos += linespacing
+        fontstar.Dispose()
+        sbwhite.Dispose()
+        penblack.Dispose()
     End Sub
 
     Private Sub frmMenuInfoMaintenance_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
