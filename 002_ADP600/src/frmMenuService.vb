@@ -238,6 +238,8 @@ Public Class frmMenuService
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
     End Sub
+    Dim lastquitbitmap As Bitmap = Nothing
+    Dim lasthomebitmap As Bitmap = Nothing
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         ' A new bitmap is created on every press or release.
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
@@ -245,7 +247,10 @@ Public Class frmMenuService
         buttongraphic = Graphics.FromImage(buttonbitmap)
         ' draw background
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        buttongraphic.Dispose()
         picQuit.Image = buttonbitmap
+        If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
+        lastquitbitmap = buttonbitmap
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
@@ -254,7 +259,10 @@ Public Class frmMenuService
 
         ' draw background
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        buttongraphic.Dispose()
         picHome.Image = buttonbitmap
+        If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
+        lasthomebitmap = buttonbitmap
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown
