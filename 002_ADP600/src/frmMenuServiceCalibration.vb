@@ -325,7 +325,10 @@ Public Class frmMenuServiceCalibration
         g = Graphics.FromImage(picbitmap)
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = picbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
 
     End Sub
 
@@ -336,7 +339,10 @@ Public Class frmMenuServiceCalibration
         g = Graphics.FromImage(picbitmap)
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = picbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
 
     End Sub
 
