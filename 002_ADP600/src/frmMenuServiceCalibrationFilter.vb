@@ -167,7 +167,7 @@ Public Class frmMenuServiceCalibrationFilter
                                 ' Deletes at once, without asking for the correction.
                                 linearistionwavelen.points.Remove(linearistionwavelen.points(alist.curpos))
 
-                            Else
+                            ElseIf .value >= -90 And .value <= 90 Then
                                 inputanglelinp = numin.value
 
                                 .showdialoglimitedrange("Edit Linearisation Point", "Correction:", inputcorrectionlinp, , , True, True, True, -90, 90)
@@ -341,6 +341,7 @@ Public Class frmMenuServiceCalibrationFilter
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
+        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) ' annuleren / cancel
         picQuit.Image = buttonbitmap
     End Sub
@@ -354,6 +355,7 @@ Public Class frmMenuServiceCalibrationFilter
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
+        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'niveau 1
         picHome.Image = buttonbitmap
     End Sub
