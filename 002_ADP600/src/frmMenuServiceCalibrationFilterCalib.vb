@@ -223,6 +223,7 @@ Public Class frmMenuServiceCalibrationFilterCalib
         Dim g As Graphics
         g = Graphics.FromImage(bmpbutton)
         globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        g.Dispose()
         picQuit.Image = bmpbutton
     End Sub
 
@@ -231,6 +232,7 @@ Public Class frmMenuServiceCalibrationFilterCalib
         Dim g As Graphics
         g = Graphics.FromImage(bmpbutton)
         globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        g.Dispose()
         picHome.Image = bmpbutton
     End Sub
 
