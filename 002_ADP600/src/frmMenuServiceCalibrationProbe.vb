@@ -42,6 +42,7 @@ Public Class frmMenuServiceCalibrationProbe
 
     Private Sub frmMenuHelp_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim gr As Graphics = Me.CreateGraphics
+        gr.Dispose()
         Me.BackColor = globals.mainbackcolour
         picSeparator.BackColor = globals.separatorcolor
         panelOptions.BackColor = globals.mainbackcolour
@@ -202,7 +203,9 @@ Public Class frmMenuServiceCalibrationProbe
         Dim bandtop As Single = digiTEC.setpoint + digiTEC.ticktol
         bandtop = picChartProbe.Height - ((bandtop - ymin) / (ymax - ymin)) * picChartProbe.Height
         Dim bandheight As Single = digiTEC.ticktol * 2 / (ymax - ymin) * picChartProbe.Height
-        gframe.FillRectangle(New SolidBrush(Color.LightGreen), 0, CInt(bandtop), chartimage.Width, CInt(bandheight))
+        Using bandbrush As New SolidBrush(Color.LightGreen)
+            gframe.FillRectangle(bandbrush, 0, CInt(bandtop), chartimage.Width, CInt(bandheight))
+        End Using
 
 
         Dim grid As String
@@ -228,6 +231,7 @@ Public Class frmMenuServiceCalibrationProbe
                 For j = sizer.Width + 6 To picChartProbe.Width Step 10
                     gframe.DrawLine(lppen, CInt(j), yn, CInt(j + 4), yn)
                 Next j
+                lppen.Dispose()
                 gframe.DrawString(grid, font, sbtextonform, 0.0!, yn - sizer.Height / 2)
             End If
 
@@ -265,7 +269,14 @@ Public Class frmMenuServiceCalibrationProbe
 
         Next
 
+        Dim oldimage As Image = picChartProbe.Image
         picChartProbe.Image = chartimage
+        If oldimage IsNot Nothing Then oldimage.Dispose()
+        gframe.Dispose()
+        p.Dispose()
+        pstop.Dispose()
+        pgo.Dispose()
+        font.Dispose()
 
     End Sub
 
