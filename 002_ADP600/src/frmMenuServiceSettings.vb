@@ -453,7 +453,7 @@ Partial Public Class frmMenuServiceSettings
             With picButDown
                 .Location = New Point(389, 598)
                 .Size = New Size(76, 76)
-                picButUp.Tag = -4
+                .Tag = -4
             End With
 
 
@@ -557,10 +557,13 @@ Partial Public Class frmMenuServiceSettings
         bm = New Bitmap(picQuit.Width, picQuit.Height)
 
         g = Graphics.FromImage(bm)
+        g.Dispose()
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bm
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
 
     End Sub
 
@@ -572,10 +575,13 @@ Partial Public Class frmMenuServiceSettings
         bm = New Bitmap(picHome.Width, picHome.Height)
 
         g = Graphics.FromImage(bm)
+        g.Dispose()
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bm
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
 
     End Sub
 
