@@ -210,7 +210,7 @@ Partial Public Class frmMenuServiceSettingsInstr
 
         picButDown.Location = New Point(389, 94 + 504)
         picButDown.Size = New Size(76, 76)
-        picButUp.Tag = -4
+        picButDown.Tag = -4
 
         'Adding controls causes form to resize itself randomly 8-(, so add them as menu items to stop annoying resizing
         Me.Controls.Add(Me.picHeader)
@@ -310,17 +310,26 @@ Partial Public Class frmMenuServiceSettingsInstr
 
     End Sub
 
+    Private quitbuttonbm As Bitmap
+    Private homebuttonbm As Bitmap
+
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
         picQuit.Image = bm
+        If quitbuttonbm IsNot Nothing Then quitbuttonbm.Dispose()
+        quitbuttonbm = bm
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
         picHome.Image = bm
+        If homebuttonbm IsNot Nothing Then homebuttonbm.Dispose()
+        homebuttonbm = bm
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown
