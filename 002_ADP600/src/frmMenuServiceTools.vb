@@ -56,7 +56,9 @@ Public Class frmMenuServiceTools
                     ' the UI thread, so the menu is frozen for that second.
                     Dim proc As Process = Process.Start("conmanclient2.exe", "")
                     Threading.Thread.Sleep(1000)
+                    If proc IsNot Nothing Then proc.Dispose()
                     proc = Process.Start("cmaccept.exe", "")
+                    If proc IsNot Nothing Then proc.Dispose()
 
                     msgpopup.showdialog("System Message", "Software development over ethernet enabled." & vbCrLf & "IP Address: " & GetIPv4Address(), "Quit", 1, False, False, False, False, False, True)
 
@@ -232,7 +234,7 @@ Public Class frmMenuServiceTools
 
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New System.Drawing.Size(76, 76)
-        picButUp.Tag = buttontype.downkey
+        picButDown.Tag = buttontype.downkey
 
         Me.Controls.Add(picHeader)
         Me.Controls.Add(picMenu0)
@@ -331,14 +333,20 @@ Public Class frmMenuServiceTools
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
+        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = buttonbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
+        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = buttonbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     ''' <summary>
