@@ -305,14 +305,20 @@ Public Class frmMenuServiceToolsDefault
         Dim bit = New Bitmap(picQuit.Width, picQuit.Height)
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        bitg.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bit
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bit = New Bitmap(picHome.Width, picHome.Height)
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        bitg.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bit
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
     End Sub
 
 
