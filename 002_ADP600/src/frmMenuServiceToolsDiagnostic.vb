@@ -7,6 +7,7 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     Private Sub frmMenuInfoData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim g As Graphics = Me.CreateGraphics
+        g.Dispose()
 
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -171,7 +172,10 @@ Public Class frmMenuServiceToolsDiagnostic
                 updateHome(1)
         End Select
 
+        g1.Dispose()
+        Dim oldImage As Image = picProgress.Image
         picProgress.Image = bitmap1
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     '------------------------------------------------
@@ -189,7 +193,10 @@ Public Class frmMenuServiceToolsDiagnostic
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g1.Dispose()
+        Dim oldImage As Image = picQuit.Image
         picQuit.Image = bitmap1
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     '------------------------------------------------
@@ -205,7 +212,10 @@ Public Class frmMenuServiceToolsDiagnostic
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g1.Dispose()
+        Dim oldImage As Image = picHome.Image
         picHome.Image = bitmap1
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     '------------------------------------------------
@@ -221,7 +231,10 @@ Public Class frmMenuServiceToolsDiagnostic
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, "PDF to USB", 10, True, buttoncolouropt)
+        g1.Dispose()
+        Dim oldImage As Image = picRecord.Image
         picRecord.Image = bitmap1
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
