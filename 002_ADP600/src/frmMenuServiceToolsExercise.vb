@@ -45,6 +45,7 @@ Public Class frmMenuServiceToolsExercise
         Dim g As Graphics
 
         g = CreateGraphics()
+        g.Dispose()
         BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
 
@@ -76,7 +77,9 @@ Public Class frmMenuServiceToolsExercise
         g = CreateGraphics()
 
         ' Drawn at y 94, just below the 78-pixel header, matching the Paint handler.
-        g.DrawImage(updatevalues(), 0, 94)
+        Dim bmpvalues As Bitmap = updatevalues()
+        g.DrawImage(bmpvalues, 0, 94)
+        bmpvalues.Dispose()
         g.Dispose()
 
         ' The form only closes here, after the exercise thread reports finished; Quit, Home and
@@ -97,7 +100,10 @@ Public Class frmMenuServiceToolsExercise
 
         drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
+        g.Dispose()
+        Dim oldquit As Image = picQuit.Image
         picQuit.Image = bmpquit
+        If oldquit IsNot Nothing Then oldquit.Dispose()
 
     End Sub
 
@@ -109,7 +115,10 @@ Public Class frmMenuServiceToolsExercise
 
         drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
+        g.Dispose()
+        Dim oldhome As Image = picHome.Image
         picHome.Image = bmphome
+        If oldhome IsNot Nothing Then oldhome.Dispose()
 
     End Sub
 
@@ -145,7 +154,9 @@ Public Class frmMenuServiceToolsExercise
     ''' Repaints the values between timer ticks so they survive the form being redrawn.
     ''' </summary>
     Private Sub frmMenuServiceToolsPolalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        e.Graphics.DrawImage(updatevalues(), 0, 94)
+        Dim bmpvalues As Bitmap = updatevalues()
+        e.Graphics.DrawImage(bmpvalues, 0, 94)
+        bmpvalues.Dispose()
     End Sub
 
     Private Function updatevalues() As Bitmap
@@ -189,6 +200,7 @@ Public Class frmMenuServiceToolsExercise
         rowinc += rowheight
 
         moto = Nothing
+        g.Dispose()
 
         Return bmp
 
