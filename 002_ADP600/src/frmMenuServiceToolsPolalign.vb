@@ -29,7 +29,7 @@ Public Class frmMenuServiceToolsPolalign
     End Sub
 
     Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim g As Graphics : g = Me.CreateGraphics
+        Dim g As Graphics : g = Me.CreateGraphics : g.Dispose()
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
         Call updateQuit(1, Me.picQuit)
@@ -49,7 +49,7 @@ Public Class frmMenuServiceToolsPolalign
     Private Sub timerUpdateData_Tick() Handles timerUpdateData.Tick
         ' Drawn at y 94, just below the 78-pixel header, at the same spot as the Paint handler
         ' uses, so a repaint and a tick give the same picture.
-        Dim g As Graphics = Me.CreateGraphics : g.DrawImage(updatevalues, 0, 94) : g.Dispose()
+        Dim g As Graphics = Me.CreateGraphics : Dim values As Bitmap = updatevalues : g.DrawImage(values, 0, 94) : values.Dispose() : g.Dispose()
         ' The screen closes only here, once the routine reports finished; Quit and Home just ask
         ' it to stop, so the form stays open until the routine reaches the finished status.
         If trdDigiPolAlign.status = classThreadPolAlign.statuses.finished Then timerUpdateData.Enabled = False : Me.DialogResult = DialogResult.OK
@@ -57,14 +57,14 @@ Public Class frmMenuServiceToolsPolalign
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        picQuit.Image = bmp
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) : g.Dispose()
+        Dim oldImage As Image = picQuit.Image : picQuit.Image = bmp : If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picHome.Width, picHome.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        picHome.Image = bmp
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) : g.Dispose()
+        Dim oldImage As Image = picHome.Image : picHome.Image = bmp : If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
@@ -88,7 +88,7 @@ Public Class frmMenuServiceToolsPolalign
     End Sub
 
     Private Sub frmMenuServiceToolsPolalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        e.Graphics.DrawImage(updatevalues, 0, 94)
+        Dim values As Bitmap = updatevalues : e.Graphics.DrawImage(values, 0, 94) : values.Dispose()
     End Sub
 
     ''' <summary>
@@ -118,6 +118,7 @@ Public Class frmMenuServiceToolsPolalign
                 g.DrawString("Signal:", ftmenuvalue, stdbrushblack, hstart, v) : g.DrawString(.signal.ToString, ftmenuvalue, stdbrushblack, centrestart, v)
             End If
         End With
+        g.Dispose()
         Return (bmp)
     End Function
 
