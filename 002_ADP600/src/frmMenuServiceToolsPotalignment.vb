@@ -42,6 +42,7 @@ Public Class frmMenuServiceToolsPotalignment
     Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim tempgraphics As Graphics = Me.CreateGraphics
+        tempgraphics.Dispose()
 
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
@@ -76,7 +77,9 @@ Public Class frmMenuServiceToolsPotalignment
         ' means the next change triggers the next redraw.
         If trdDigiPotAlign.updated Then
 
-            tempgraphics.DrawImage(updatevalues, 0, 94)
+            Using valuesbitmap As Bitmap = updatevalues()
+                tempgraphics.DrawImage(valuesbitmap, 0, 94)
+            End Using
 
             trdDigiPotAlign.updated = False
 
@@ -99,8 +102,11 @@ Public Class frmMenuServiceToolsPotalignment
         Dim tempgraphics As Graphics = Graphics.FromImage(tempbitmap)
 
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        tempgraphics.Dispose()
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = tempbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
@@ -111,8 +117,11 @@ Public Class frmMenuServiceToolsPotalignment
 
 
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        tempgraphics.Dispose()
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = tempbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
@@ -139,7 +148,9 @@ Public Class frmMenuServiceToolsPotalignment
     Private Sub frmMenuServiceToolsPolalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' A repaint always redraws the whole values block, whatever the updated flag says.
-        e.Graphics.DrawImage(updatevalues(), 0, 94)
+        Using valuesbitmap As Bitmap = updatevalues()
+            e.Graphics.DrawImage(valuesbitmap, 0, 94)
+        End Using
     End Sub
 
     Private Function updatevalues() As Bitmap
@@ -178,6 +189,8 @@ Public Class frmMenuServiceToolsPotalignment
         currentpos += rowadvance
 
         temppotalign = Nothing
+
+        tempgraphics.Dispose()
 
         Return tempbitmap
 
