@@ -15,6 +15,8 @@ Public Class frmMenuServiceToolsScreenalign
     End Sub
 
     Private Sub frmMenuServiceToolsScreenalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        e.Graphics.DrawImage(My.Resources.bm_screenalignment, 0, 0)
+        Using bm As System.Drawing.Image = My.Resources.bm_screenalignment
+            e.Graphics.DrawImage(bm, 0, 0)
+        End Using
     End Sub
 End Class
