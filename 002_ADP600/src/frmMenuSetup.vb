@@ -416,7 +416,7 @@ Public Class frmMenuSetup
                         ' The new user is taken to be the last member. From this point
                         ' returnedvariable holds a member index, not a width.
                         returnedvariable = globals.users.member.Count - 1
-                        If continueselection And Not menus.quittomeasurementdisplay Then
+                        If continueselection And menus.quittomeasurementdisplay = 0 Then
                             frmMenuSetupUsersUser.userindex = returnedvariable
                             frmMenuSetupUsersUser.ShowDialog()
                         End If
@@ -457,6 +457,7 @@ Public Class frmMenuSetup
                 users.savesettingtodatabase()
             End If
         Loop Until alist.action = actionresult.quit Or (config.service.setupwizard = 0 And users.loggedin = 0)
+        g.Dispose()
 
     End Sub
 
@@ -611,16 +612,22 @@ Public Class frmMenuSetup
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picQuit.Width, picQuit.Height)
         Dim iconG1 As Graphics = Graphics.FromImage(img1)
+        iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) 'Quit
+        Dim oldimg As Image = picQuit.Image
         picQuit.Image = img1
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmquit Then oldimg.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picHome.Width, picHome.Height)
         Dim iconG1 As Graphics = Graphics.FromImage(img1)
+        iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'Home
+        Dim oldimg As Image = picHome.Image
         picHome.Image = img1
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmhome Then oldimg.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown
