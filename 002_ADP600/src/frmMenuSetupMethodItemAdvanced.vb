@@ -66,7 +66,7 @@ Public Class frmMenuSetupMethodItemAdvanced
                         ' multi sits on a half step. The +0.25 lets a stored value slightly off
                         ' the grid still count, so 2.4999 gives Int(25.249)=25 and passes. 2.3
                         ' gives Int(23.25)=23, and 23 Mod 5 = 3, so it is off the grid.
-                        If (Int(methodtoedit.multi * 10 + 0.25) Mod 5) > 0 Then
+                        If (Int(methodtoedit.multi * 10 + 0.25) Mod 5) <> 0 Then
                             ' The action is tested as a bit mask, and only left or right reach
                             ' this branch. Anything that is not left takes the right path.
                             If (menus.action And classmenu.menuaction.left) Then
@@ -213,10 +213,10 @@ Public Class frmMenuSetupMethodItemAdvanced
                 menus.item(4).value = methodtoedit.eqconsts(4).ToString("0.0000")
                 menus.item(5).value = methodtoedit.eqconsts(5).ToString("0.0000")
             Case 100
-                menus.item(2).value = methodtoedit.multi.ToString("0.0")
+                menus.item(2).value = methodtoedit.multi.ToString("0.0#")
                 menus.item(3).value = lang.values(90 + methodtoedit.range)
             Case Else
-                menus.item(2).value = methodtoedit.multi.ToString("0.0")
+                menus.item(2).value = methodtoedit.multi.ToString("0.0#")
         End Select
     End Sub
 
@@ -306,7 +306,7 @@ Public Class frmMenuSetupMethodItemAdvanced
         'size and locate the down button
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New Size(76, 76)
-        picButUp.Tag = -4
+        picButDown.Tag = -4
 
         'add controls
         Me.Controls.Add(picHeader)
@@ -398,7 +398,10 @@ Public Class frmMenuSetupMethodItemAdvanced
         Dim graphicsobj As Graphics = Graphics.FromImage(butbmp)
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        graphicsobj.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = butbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
 
     End Sub
 
@@ -408,7 +411,10 @@ Public Class frmMenuSetupMethodItemAdvanced
         Dim graphicsobj As Graphics = Graphics.FromImage(butbmp)
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        graphicsobj.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = butbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
 
     End Sub
 
