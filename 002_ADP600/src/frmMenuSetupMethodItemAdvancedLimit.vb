@@ -16,6 +16,8 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
     ''' One bitmap is reused by every header redraw.
     ''' </summary>
     Dim headerbitmap As New Bitmap(480, 78)
+    Dim lastquitbitmap As Bitmap = Nothing
+    Dim lasthomebitmap As Bitmap = Nothing
 
     Private Sub MenuActions()
         Dim backupmenu As New classmenu
@@ -74,6 +76,8 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
                 If (menus.quittomeasurementdisplay) Or result = 32 Then
                         limittoeditdelete = True
                         Me.DialogResult = DialogResult.OK
+                Else
+                        menus.action = classmenu.menuaction.none
                 End If
 
             Else
@@ -225,14 +229,20 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
         Dim bmpquit As New Bitmap(picQuit.Width, picQuit.Height)
         Dim gfxhome As Graphics = Graphics.FromImage(bmpquit)
         drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        gfxhome.Dispose()
         picQuit.Image = bmpquit
+        If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
+        lastquitbitmap = bmpquit
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmphome As New Bitmap(picHome.Width, picHome.Height)
         Dim gfxhome As Graphics = Graphics.FromImage(bmphome)
         drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        gfxhome.Dispose()
         picHome.Image = bmphome
+        If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
+        lasthomebitmap = bmphome
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown
