@@ -199,14 +199,20 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
         Dim b As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = b
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(&H23), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = b
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
 #Region "Windows Messages"
