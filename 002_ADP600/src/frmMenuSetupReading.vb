@@ -318,7 +318,7 @@ Public Class frmMenuSetupReading
                                         If method.secmode <> classmethods.classmethod.secomodes.none Then
                                             inuse = True
                                         Else
-                                            method.secscale = scales.items(100).name
+                                            method.secscale = scales.items(0).name
                                             method.save(False)
                                         End If
                                     End If
@@ -887,9 +887,12 @@ Public Class frmMenuSetupReading
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim imggfx As Graphics = Graphics.FromImage(bmp)
+        Dim oldimg As Image = picQuit.Image
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        imggfx.Dispose()
         picQuit.Image = bmp
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmquit Then oldimg.Dispose()
 
     End Sub
 
@@ -897,9 +900,12 @@ Public Class frmMenuSetupReading
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
         Dim imggfx As Graphics = Graphics.FromImage(bmp)
+        Dim oldimg As Image = picHome.Image
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        imggfx.Dispose()
         picHome.Image = bmp
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmhome Then oldimg.Dispose()
 
     End Sub
 

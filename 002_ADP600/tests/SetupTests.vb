@@ -437,6 +437,23 @@ Public Class SetupTests
         Dim exportedtc As New classtcs.classtc
         Assert.True(exportedtc.loadfromfile("/USBDisk/TCs/warm.utc"))
         Assert.Equal("wc", exportedtc.id)
+        ' deleted while a method keeps it as its secondary scale (secondary mode off): the method falls back to the first scale
+        methods.items(0).secscale = "tenfold"
+        OnScreen(Function() New frmMenuSetupReading,
+                 Sub()
+                     Dim r As frmMenuSetupReading = Screen(Of frmMenuSetupReading)()
+                     Row(r, 0)
+                     Press(OptList(), "picList0")
+                     Pick(0) ' delete
+                     Answer()
+                     WaitUntil(Function() Not scales.items.Any(Function(x) x.name = "tenfold"), 30, "the scale deleted")
+                     Press(OptList(), "picQuit")
+                     Press(r, "picQuit")
+                 End Sub)
+        scales.loadfromdatabase()
+        Assert.DoesNotContain(scales.items, Function(x) x.name = "tenfold")
+        methods.loadfromdatabase()
+        Assert.Equal(scales.items(0).name, methods.items(0).secscale)
     End Sub
 
     <Fact>
