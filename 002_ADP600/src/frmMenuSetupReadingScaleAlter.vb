@@ -109,7 +109,7 @@ Public Class frmMenuSetupReadingScaleAlter
                         alphain.showdialog()
 
                         alphain.allowfilerestricted = True
-                        If alphain.action = classalphain.alphainaction.enter Then
+                        If alphain.action = classalphain.alphainaction.enter And alphain.text.Length > 0 Then
                             If alteredscale.id <> alphain.text Then
                                 For sc As Integer = 0 To scales.items.Count - 1
                                     If alphain.text = scales.items(sc).id Then
@@ -139,7 +139,7 @@ Public Class frmMenuSetupReadingScaleAlter
                     For f As Integer = 0 To 6
                         oldconstants(f) = alteredscale.consts(f)
                     Next
-                    oldconstants(6) = alteredscale.offset
+                    oldconstants(7) = alteredscale.offset
 
                     ' The sub-page is handed alteredscale, and the values copied above are
                     ' compared with it after it closes to detect a change.
@@ -156,7 +156,7 @@ Public Class frmMenuSetupReadingScaleAlter
                         For f As Integer = 0 To 6
                             If oldconstants(f) <> alteredscale.consts(f) Then constantschanged = True
                         Next
-                        If oldconstants(6) <> alteredscale.offset Then constantschanged = True
+                        If oldconstants(7) <> alteredscale.offset Then constantschanged = True
                         If constantschanged Then
                             constantschangedalready = True
                             syslog.add(classsyslog.types.scales, "Scale " & alteredscale.name & " constants changed.")
@@ -214,6 +214,8 @@ Public Class frmMenuSetupReadingScaleAlter
                 menus.action = classmenu.menuaction.quit
                 ' Setting DialogResult closes this modal page.
                 Me.DialogResult = Windows.Forms.DialogResult.OK
+            Else
+                menus.action = classmenu.menuaction.none
             End If
         End If
 
@@ -370,17 +372,23 @@ Public Class frmMenuSetupReadingScaleAlter
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim bitmapgraphics As Graphics = Graphics.FromImage(quitbitmap)
+        Dim oldimage As Image = picQuit.Image
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        bitmapgraphics.Dispose()
         picQuit.Image = quitbitmap 'End of the buttons section
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim bitmapgraphics As Graphics = Graphics.FromImage(homebitmap)
+        Dim oldimage As Image = picHome.Image
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        bitmapgraphics.Dispose()
         picHome.Image = homebitmap 'End of the buttons section
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown
@@ -568,7 +576,9 @@ Public Class frmMenuSetupReadingScaleAlter
         Dim ypos As Integer = 544
         stringsize = myGraphics.MeasureString(lang.names(103), ftmenubutton)
         myGraphics.DrawString(lang.names(103), ftmenubutton, sbtextonform, 16, ypos)
-        myGraphics.DrawLine(New Pen(Color.Black), CInt(16 + stringsize.Width + 8), ypos + 12, 464, ypos + 12)
+        Using linepen As New Pen(Color.Black)
+            myGraphics.DrawLine(linepen, CInt(16 + stringsize.Width + 8), ypos + 12, 464, ypos + 12)
+        End Using
 
         ' Constant rows are drawn 28 px apart below the heading at y = 544. A to C show consts 0
         ' to 2 in the left column, and D to F show consts 3 to 5 in the right column.
