@@ -374,17 +374,23 @@ Public Class frmMenuSetupReadingScaleAlterConstants
         Dim iconstring As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
         Dim iconGraphic As Graphics
         iconGraphic = Graphics.FromImage(iconstring)
+        iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = iconstring
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picHome.Width, picHome.Height)
         Dim iconGraphic As Graphics
         iconGraphic = Graphics.FromImage(iconstring)
+        iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldimage As Image = picHome.Image
         picHome.Image = iconstring
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picHome.MouseDown, picQuit.MouseDown
