@@ -361,7 +361,9 @@ Public Class frmMenuSetupRecording
 
         'Draw button border & fill
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        m_graphics.Dispose()
 
+        If picQuit.Image IsNot Nothing AndAlso picQuit.Image IsNot menus.bmquit Then picQuit.Image.Dispose()
         picQuit.Image = buttonimage
 
     End Sub
@@ -374,7 +376,9 @@ Public Class frmMenuSetupRecording
 
         'Draw button border & fill
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        m_graphics.Dispose()
 
+        If picHome.Image IsNot Nothing AndAlso picHome.Image IsNot menus.bmhome Then picHome.Image.Dispose()
         picHome.Image = buttonimage
 
     End Sub
