@@ -188,7 +188,10 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim tmpBitMap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldImage As Image = picQuit.Image
         picQuit.Image = tmpBitMap
+        If oldImage IsNot Nothing AndAlso oldImage IsNot menus.bmquit Then oldImage.Dispose()
 
     End Sub
 
@@ -197,7 +200,10 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim tmpBitMap As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldImage As Image = picHome.Image
         picHome.Image = tmpBitMap
+        If oldImage IsNot Nothing AndAlso oldImage IsNot menus.bmhome Then oldImage.Dispose()
 
     End Sub
 
