@@ -226,6 +226,7 @@ Public Class frmMenuSetupRecordingPortsNetwork
         ret = New Process
         ret = Process.Start("NDISConfig.exe", "adapter rebind FEC1")
         ret.WaitForExit()
+        ret.Dispose()
 
         ' Restart the tcp component if needed.
         If config.service.networkcomms Then
@@ -311,6 +312,7 @@ Public Class frmMenuSetupRecordingPortsNetwork
                 gateway = stringiptoipaddress(temp2(0))
             End If
         End If
+        reg.Close()
     End Sub
 
 #End Region
@@ -385,6 +387,7 @@ Public Class frmMenuSetupRecordingPortsNetwork
 
     'EVERYTHING AFTER HERE CAN BE UNIQUE TO THE FORM, EXCEPT FOR KEY EVENTS & TIMERS WHICH MUST APPEAR AS PER BELOW.
     Dim headerbitmap As New Bitmap(480, 78)
+    Dim lastquitbmp As Bitmap = Nothing, lasthomebmp As Bitmap = Nothing
 
     Private Sub frmMenuSetupSystemCommsNetwork_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stop any timers that could still be running.
@@ -531,9 +534,13 @@ Public Class frmMenuSetupRecordingPortsNetwork
 
         ' draw quit button
         drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        buttonbmpgraphics.Dispose()
 
         ' add to picture box
+        Dim oldbmp As Image = picQuit.Image
         picQuit.Image = buttonbmp
+        If oldbmp IsNot Nothing AndAlso oldbmp Is lastquitbmp Then oldbmp.Dispose()
+        lastquitbmp = buttonbmp
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -542,9 +549,13 @@ Public Class frmMenuSetupRecordingPortsNetwork
 
         ' draw home button
         drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        buttonbmpgraphics.Dispose()
 
         ' add to picture box
+        Dim oldbmp As Image = picHome.Image
         picHome.Image = buttonbmp
+        If oldbmp IsNot Nothing AndAlso oldbmp Is lasthomebmp Then oldbmp.Dispose()
+        lasthomebmp = buttonbmp
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picHome.MouseDown, picQuit.MouseDown
