@@ -245,7 +245,10 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        g.Dispose()
 
     End Sub
 
@@ -255,7 +258,10 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'home menu (35)
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        g.Dispose()
 
     End Sub
 
