@@ -16,6 +16,8 @@ Public Class frmMenuSetupRecordingTrace
 	Dim noclickevent As Boolean
 
 	Dim headerbitmap As New Bitmap(480, 78)
+	Dim quitbitmap As Bitmap = Nothing
+	Dim homebitmap As Bitmap = Nothing
 #End Region
 
 	''' <summary>
@@ -292,7 +294,10 @@ Public Class frmMenuSetupRecordingTrace
 		Gx = Graphics.FromImage(img)
 
 		drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+		Gx.Dispose()
 		picQuit.Image = img
+		If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
+		quitbitmap = img
 	End Sub
 	''' <summary>
 	''' update the home button state
@@ -306,7 +311,10 @@ Public Class frmMenuSetupRecordingTrace
 		Gx = Graphics.FromImage(img)
 
 		drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+		Gx.Dispose()
 		picHome.Image = img
+		If homebitmap IsNot Nothing Then homebitmap.Dispose()
+		homebitmap = img
 	End Sub
 
 	''' <summary>
