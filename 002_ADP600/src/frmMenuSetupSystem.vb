@@ -90,8 +90,10 @@ Public Class frmMenuSetupSystem
                         ' Kill, wait, then clear the reference so that turning the setting back on
                         ' launches a fresh process through the check below.
                         If process_remotedisp IsNot Nothing Then
-                            process_remotedisp.Kill()
-                            process_remotedisp.WaitForExit()
+                            If Not process_remotedisp.HasExited Then
+                                process_remotedisp.Kill()
+                                process_remotedisp.WaitForExit()
+                            End If
                             process_remotedisp = Nothing
                             syslog.add(classsyslog.types.ADP600_4_6, "Remote Display set OFF.")
                         End If
@@ -426,7 +428,10 @@ Public Class frmMenuSetupSystem
         Dim quitgfx As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldquitimage As Image = picQuit.Image
         picQuit.Image = quitbitmap
+        If oldquitimage IsNot Nothing AndAlso oldquitimage IsNot menus.bmquit Then oldquitimage.Dispose()
+        quitgfx.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Int32, ByVal picHome As PictureBox)
@@ -434,7 +439,10 @@ Public Class frmMenuSetupSystem
         Dim homegfx As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldhomeimage As Image = picHome.Image
         picHome.Image = homebitmap
+        If oldhomeimage IsNot Nothing AndAlso oldhomeimage IsNot menus.bmhome Then oldhomeimage.Dispose()
+        homegfx.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
