@@ -200,8 +200,11 @@ Public Class frmMenuSetupSystemTime
         icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        icongraphics.Dispose()
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = iconbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
 
     End Sub
 
@@ -213,8 +216,11 @@ Public Class frmMenuSetupSystemTime
         icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        icongraphics.Dispose()
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = iconbmp
+        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
 
     End Sub
 
