@@ -185,7 +185,7 @@ Public Class frmMenuSetupUsersRights
         bmscrollbar = New Bitmap(picScrollbar.Width, picScrollbar.Height)
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New Size(76, 76)
-        picButUp.Tag = CInt(-4)
+        picButDown.Tag = CInt(-4)
 
         'add to form
         Me.Controls.Add(Me.picHeader)
@@ -281,13 +281,19 @@ Public Class frmMenuSetupUsersRights
         Dim picQuit_ As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(picQuit_)
         drawiconbutton(picQuit_, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldQuit As Image = picQuit.Image
         picQuit.Image = picQuit_
+        If oldQuit IsNot Nothing AndAlso oldQuit IsNot menus.bmquit Then oldQuit.Dispose()
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picHome_ As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(picHome_)
         drawiconbutton(picHome_, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldHome As Image = picHome.Image
         picHome.Image = picHome_
+        If oldHome IsNot Nothing AndAlso oldHome IsNot menus.bmhome Then oldHome.Dispose()
     End Sub
 #End Region
 
