@@ -421,14 +421,20 @@ Public Class frmMenuSetupUsersSettings
         Dim imbbmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        img.Dispose()
+        Dim oldimg As Image = picQuit.Image
         picQuit.Image = imbbmp
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmquit Then oldimg.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim imbbmp As New Bitmap(picHome.Width, picHome.Height)
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        img.Dispose()
+        Dim oldimg As Image = picHome.Image
         picHome.Image = imbbmp
+        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmhome Then oldimg.Dispose()
     End Sub
 
 #End Region
