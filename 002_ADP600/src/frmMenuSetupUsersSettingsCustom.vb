@@ -146,6 +146,7 @@ Public Class frmMenuSetupUsersSettingsCustom
                     If globals.alphain.action = classalphain.alphainaction.enter Then
                         globals.users.netauthsharedpass = globals.alphain.text
                     End If
+                    globals.alphain.allowcase = False
             End Select
 
             ' Cleared so the quit check below does not see a select, left or right action.
@@ -558,7 +559,7 @@ Public Class frmMenuSetupUsersSettingsCustom
         bmscrollbar = New Bitmap(picScrollbar.Width, picScrollbar.Height)
         Me.picButDown.Location = New System.Drawing.Point(389, 598)
         Me.picButDown.Size = New System.Drawing.Size(76, 76)
-        Me.picButUp.Tag = -4
+        Me.picButDown.Tag = -4
 
 
         Controls.Add(picHeader)
@@ -653,19 +654,28 @@ Public Class frmMenuSetupUsersSettingsCustom
     End Sub
 
 
+    Private quitbuttonbitmap As Bitmap
+    Private homebuttonbitmap As Bitmap
+
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmtemp1 As New Bitmap(picQuit.Width, picQuit.Height)
 
         Dim g As Graphics = Graphics.FromImage(bmtemp1)
         globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        g.Dispose()
         picQuit.Image = bmtemp1
+        If quitbuttonbitmap IsNot Nothing Then quitbuttonbitmap.Dispose()
+        quitbuttonbitmap = bmtemp1
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmtemp1 As New Bitmap(picHome.Width, picHome.Height)
 
         Dim g As Graphics = Graphics.FromImage(bmtemp1)
         globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        g.Dispose()
         picHome.Image = bmtemp1
+        If homebuttonbitmap IsNot Nothing Then homebuttonbitmap.Dispose()
+        homebuttonbitmap = bmtemp1
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown
