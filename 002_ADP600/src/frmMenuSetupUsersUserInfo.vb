@@ -151,7 +151,10 @@ Public Class frmMenuSetupUsersUserInfo
         Dim graphicFromPDF As Graphics = Graphics.FromImage(outputBMP)
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        graphicFromPDF.Dispose()
+        Dim oldImage As Image = picQuit.Image
         picQuit.Image = outputBMP
+        If oldImage IsNot Nothing Then oldImage.Dispose()
 
     End Sub
 
@@ -161,7 +164,10 @@ Public Class frmMenuSetupUsersUserInfo
         Dim graphicFromPDF As Graphics = Graphics.FromImage(outputBMP)
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        graphicFromPDF.Dispose()
+        Dim oldImage As Image = picHome.Image
         picHome.Image = outputBMP
+        If oldImage IsNot Nothing Then oldImage.Dispose()
 
     End Sub
 
