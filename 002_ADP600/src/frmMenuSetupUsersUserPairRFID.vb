@@ -19,6 +19,7 @@ Public Class frmMenuSetupUsersUserPairRFID
 
     Private Sub frmMenuSetupUsersUserPairRFID_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerRFIDSymbolFlash.Enabled = False
+        timerCheckRFID.Enabled = False
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
@@ -89,6 +90,7 @@ Public Class frmMenuSetupUsersUserPairRFID
 
         drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bmQuit
+        gQuit.Dispose()
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmnext As New Bitmap(picHome.Width, picHome.Height)
@@ -96,6 +98,7 @@ Public Class frmMenuSetupUsersUserPairRFID
 
         drawiconbutton(bmnext, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bmnext
+        gnext.Dispose()
     End Sub
     Private Sub updateClear(ByVal buttonstate As Integer, ByVal picButton As PictureBox)
         Dim bm As New Bitmap(picButton.Width, picButton.Height)
@@ -103,6 +106,7 @@ Public Class frmMenuSetupUsersUserPairRFID
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(9), 22, True, buttoncolouropt)
         picButton.Image = bm
+        g.Dispose()
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
         Call updateQuit(2, picQuit)

@@ -287,7 +287,15 @@ Public Class UsersTests
                            Touch(WaitForForm(Of frmMenuSetup)(), "picMenu2")
                            PressAndClose(WaitForForm(Of frm_UIListOptDialog)(), "picList2")
                            Touch(WaitForForm(Of frmMenuSetupUsersUser)(), "picMenu3")
-                           Touch(WaitForForm(Of frmMenuSetupUsersUserAdvanced)(), "picMenu2")
+                           Dim advanced As frmMenuSetupUsersUserAdvanced = WaitForForm(Of frmMenuSetupUsersUserAdvanced)()
+                           ' Pair quit with no badge at the reader: a badge presented afterwards pairs nobody
+                           Touch(advanced, "picMenu2")
+                           PressAndClose(WaitForForm(Of frmMenuSetupUsersUserPairRFID)(), "picQuit")
+                           File.WriteAllText(tagfile, badge)
+                           Thread.Sleep(2000)
+                           Assert.Equal("", users.member(4).tagid)
+                           File.WriteAllText(tagfile, "")
+                           Touch(advanced, "picMenu2")
                            WaitForForm(Of frmMenuSetupUsersUserPairRFID)()
                            File.WriteAllText(tagfile, badge)
                            PressAndClose(WaitForForm(Of frm_UIPopupMessage)(), "picQuit") ' paired
