@@ -127,8 +127,11 @@ Public Class frmMenuSetupWizard
         Dim g As Graphics = Graphics.FromImage(b)
 
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
@@ -136,7 +139,10 @@ Public Class frmMenuSetupWizard
 
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
+        g.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
 
     Private Sub updateLang(ByVal buttonstate As Integer)
@@ -149,7 +155,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(284), 1, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picLang.Image
         picLang.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
 
     End Sub
 
@@ -163,7 +172,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogsnext(475, 1), 2, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picCopyToUSB.Image
         picCopyToUSB.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
     Private Sub updateClock(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picClock.Width, picClock.Height)
@@ -175,7 +187,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(285), 3, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picClock.Image
         picClock.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
 
     Private Sub updateNormal(ByVal buttonstate As Integer)
@@ -193,7 +208,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(286), 4, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picNormal.Image
         picNormal.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
 
     End Sub
 
@@ -207,7 +225,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(287), 5, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picRecord.Image
         picRecord.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
 
     Private Sub updateUser(ByVal buttonstate As Integer)
@@ -220,7 +241,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(465), 6, ftmenubutton, 20, Nothing)
 
+        g.Dispose()
+        Dim oldimage As Image = picUser.Image
         picUser.Image = b
+        If (oldimage IsNot Nothing) Then oldimage.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
@@ -520,7 +544,9 @@ Public Class frmMenuSetupWizard
 
         g.Clear(mainbackcolour)
 
-        g.DrawRectangle(New Pen(Color.Black), 0, 0, picProgress.Width - 1, picProgress.Height - 1)
+        Dim p As New Pen(Color.Black)
+        g.DrawRectangle(p, 0, 0, picProgress.Width - 1, picProgress.Height - 1)
+        p.Dispose()
 
         ' The format string takes the file number and the total as its two arguments.
         s.AppendFormat(lang.dialogs(477), fileno.ToString, nooffiles.ToString)
@@ -530,6 +556,7 @@ Public Class frmMenuSetupWizard
         ' inside the right border.
         trimstring(g, ftmenuvalue, filename, "...", picProgress.Width - (2 * 16) - 8)
         g.DrawString(filename, ftmenuvalue, sbtextonform, 32, 42)
+        g.Dispose()
     End Sub
 
     Private Sub updateProgressBackingup()
@@ -537,8 +564,11 @@ Public Class frmMenuSetupWizard
 
         g.Clear(mainbackcolour)
 
-        g.DrawRectangle(New Pen(Color.Black), 0, 0, picProgress.Width - 1, picProgress.Height - 1)
+        Dim p As New Pen(Color.Black)
+        g.DrawRectangle(p, 0, 0, picProgress.Width - 1, picProgress.Height - 1)
+        p.Dispose()
         g.DrawString(lang.dialogs(234), ftmenubutton, sbtextonform, 16, 10)
+        g.Dispose()
 
     End Sub
 End Class
