@@ -165,7 +165,11 @@ Public Class frmMenuSetupWizardLang
         End If
         ' This assumes each language name is at least one character long.
         drawmenuiconbutton(butbitmap, icon, buttoncolouropt, buttonstate, (text.Substring(0, 1).ToUpper() & text.Substring(1)), indexno, ft, 20, Nothing)
+        g.Dispose()
+        ft.Dispose()
+        Dim oldimage As Image = picbutton.Image
         picbutton.Image = butbitmap
+        If oldimage IsNot Nothing AndAlso oldimage IsNot butbitmap Then oldimage.Dispose()
     End Sub
     Private Sub picLang_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLang0.MouseDown, picLang1.MouseDown, picLang2.MouseDown, picLang3.MouseDown, picLang4.MouseDown, picLang5.MouseDown, picLang6.MouseDown, picLang7.MouseDown, picLang8.MouseDown, picLang9.MouseDown, picLang10.MouseDown, picLang11.MouseDown
         updateLangButton(2, availablelanguages(returnpicindex(sender)), returnpicindex(sender) + 1, 0, sender)
