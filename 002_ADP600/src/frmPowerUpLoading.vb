@@ -40,7 +40,9 @@ Public Class frmPowerUpLoading
 
         ' The spinner resource is a strip of 16x16 frames side by side. Frame n starts at x = n *
         ' 16.
-        gfrm.DrawImage(My.Resources.bm_smallspinnerblack, New Rectangle(56, 147, 16, 16), New Rectangle(CInt(injindex * 16), 0, 16, 16), GraphicsUnit.Pixel)
+        Using bmspinner As Bitmap = My.Resources.bm_smallspinnerblack
+            gfrm.DrawImage(bmspinner, New Rectangle(56, 147, 16, 16), New Rectangle(CInt(injindex * 16), 0, 16, 16), GraphicsUnit.Pixel)
+        End Using
 
         injindex = injindex + 1
         ' Eight frames, 0 to 7. At 250 ms per tick one full turn takes 2 s.
@@ -77,6 +79,8 @@ Public Class frmPowerUpLoading
             ' built-in image is shown.
             If (bmcustom.Width = My.Resources.bm_poweruplogo.Width) And (bmcustom.Height = My.Resources.bm_poweruplogo.Height) Then
                 custombitmap = True
+            Else
+                bmcustom.Dispose()
             End If
         End If
         If custombitmap = True Then
@@ -243,19 +247,19 @@ Public Class frmPowerUpLoading
         Dim reg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD", True)
 
         Dim ftpauthentication As String = reg.GetValue("UseAuthentication", "")
-        If CInt(ftpauthentication) <> 1 Then
+        If ftpauthentication <> "1" Then
             reg.SetValue("UseAuthentication", 1, Microsoft.Win32.RegistryValueKind.DWord)
             customereditions = True
         End If
 
         Dim ftpanonymous As String = reg.GetValue("AllowAnonymous", "")
-        If CInt(ftpanonymous) <> 0 Then
+        If ftpanonymous <> "0" Then
             reg.SetValue("AllowAnonymous", 0, Microsoft.Win32.RegistryValueKind.DWord)
             customereditions = True
         End If
 
         Dim ftpanonymousupload As String = reg.GetValue("AllowAnonymousUpload", "")
-        If CInt(ftpanonymousupload) <> 0 Then
+        If ftpanonymousupload <> "0" Then
             reg.SetValue("AllowAnonymousUpload", 0, Microsoft.Win32.RegistryValueKind.DWord)
             customereditions = True
         End If
@@ -466,6 +470,11 @@ Public Class frmPowerUpLoading
         Dim repeat As Boolean = False
         Dim incompatible As Boolean = False
 
+        Do
+
+        success = True
+        fromcancel = False
+        repeat = False
         incompatible = False
         backupfolder = ""
         ' Starts as an empty array and grows by one per backup folder.
@@ -531,6 +540,7 @@ Public Class frmPowerUpLoading
             End If
         End If
 
+        Loop While repeat = True
 
     End Sub
 
