@@ -65,6 +65,7 @@ Public Class frmScreensaver
     Private Sub loadnewbackgroundimage()
         'Check that the background image is the same aspect as the ADP500/600
         Try
+            If bmSource IsNot Nothing Then bmSource.Dispose()
             bmSource = New Bitmap(imagefilenames(imageselected))
 
             ' Only a picture smaller in both directions is padded, with a black margin on each
@@ -79,6 +80,7 @@ Public Class frmScreensaver
                 g.DrawImage(imageold, CInt((bm.Width / 2) - (imageold.Width / 2)), CInt((bm.Height / 2) - (imageold.Height / 2)))
                 g.Dispose()
                 imageold.Dispose()
+                bmSource.Dispose()
                 bmSource = bm
             End If
             ' Restarts the 300 second rotation clock.
@@ -93,6 +95,8 @@ Public Class frmScreensaver
             Dim sfbig As SizeF = g.MeasureString(message, ftmenubutton)
             g.DrawString(message, ftmenubutton, New SolidBrush(Color.Red), (bmSource.Width / 2) - (sfbig.Width / 2), (bmSource.Height / 3) - (sfbig.Height / 2))
             g.Dispose()
+            swImageShownFor.Reset()
+            swImageShownFor.Start()
         End Try
 
         ' Start with the centre of the picture on screen. For example, 624x1040 gives 72, 120.
@@ -252,10 +256,10 @@ Public Class frmScreensaver
         If offsetBackY = 0 Or offsetBackY = bmSource.Height - 800 Then
             staticoffsetbackydiff = staticoffsetbackydiff * -1
         End If
-        If offsetMessageX = 0 Or offsetMessageX = 480 - sfMessage.Width Then
+        If offsetMessageX = 0 Or offsetMessageX = Math.Floor(480 - sfMessage.Width) Then
             staticoffsetmessagexdiff = staticoffsetmessagexdiff * -1
         End If
-        If offsetMessageY = 0 Or offsetMessageY = 800 - sfMessage.Height Then
+        If offsetMessageY = 0 Or offsetMessageY = Math.Floor(800 - sfMessage.Height) Then
             staticoffsetmessageydiff = staticoffsetmessageydiff * -1
         End If
     End Sub
@@ -272,6 +276,8 @@ Public Class frmScreensaver
         gBuffer.DrawLine(pblack, x1, y1 + 1, x2, y2 + 1)
         Dim pwhite As New Pen(Color.White)
         gBuffer.DrawLine(pwhite, x1, y1, x2, y2)
+        pblack.Dispose()
+        pwhite.Dispose()
     End Sub
 
     Private Function angletorads(ByVal angle As Double) As Double
