@@ -133,10 +133,17 @@ Public Class frmUnlockScreen
             gr.DrawString(enteredcode.Substring(i, 1), ftmenuvalue, sbtextonform, bstride + (i * tstride), yts + bgap)
             ' The cursor box starts 5 pixels above and left of the character and is 25 by 35
             ' pixels.
-            If i = curpos Then gr.DrawRectangle(New Pen(Color.Black, 2), bstride + (i * tstride) - 5, yts + bgap - 5, tstride - 5, bsize + 5)
+            If i = curpos Then
+                Using pn As New Pen(Color.Black, 2)
+                    gr.DrawRectangle(pn, bstride + (i * tstride) - 5, yts + bgap - 5, tstride - 5, bsize + 5)
+                End Using
+            End If
         Next
         gr.DrawString("Serial No: " + instrument.serialno, ftmenuvalue, sbtextonform, 300, 135)
+        gr.Dispose()
+        Dim oldimg As Image = picData.Image
         picData.Image = bm
+        If oldimg IsNot Nothing Then oldimg.Dispose()
     End Sub
     Private Sub picLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLeft.MouseDown
         updateLeftButton(2)
