@@ -76,7 +76,15 @@ Public Class frm_UIAlphaEntry
 		timerRFID.Enabled = False
 		timerButtonPressed.Enabled = False
 		timerIdleExit.Enabled = False
+		timerRFIDSymbolFlash.Enabled = False
+		timerKeyHeld.Enabled = False
+		timerBackspaceHeld.Enabled = False
+		timerCaseHeld.Enabled = False
 
+	End Sub
+
+	Private Sub frm_UIAlphaEntry_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+		g.Dispose()
 	End Sub
 
 	Private Sub frm_UIAlphaEntryFull_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
@@ -469,7 +477,9 @@ Public Class frm_UIAlphaEntry
 					'Move Cursor along. 
 					txtValue.SelectionStart = x + 1
 
-					If alphain.allowfilerestricted = True Then
+					If charset <> CHARSET_LETTERS Then
+						keyheld = key
+					ElseIf alphain.allowfilerestricted = True Then
 						keyheld = keyhelds(index).Substring(colindex, 1)
 					Else
 						keyheld = keyheldsrestricted(index).Substring(colindex, 1)
@@ -478,6 +488,8 @@ Public Class frm_UIAlphaEntry
 					' A space in the alternate table means no alternate, so a long press
 					' re-inserts the key itself.
 					If keyheld = " " Then keyheld = key
+				Else
+					timerKeyHeld.Enabled = False
 				End If
 			End If
 		End If
@@ -546,7 +558,7 @@ Public Class frm_UIAlphaEntry
 			'Reconstruct Text box text
 			txtValue.Tag = current
 			'Display Password rendered
-			txtValue.Text = formatentry(current, txtValue.SelectionStart, True)
+			txtValue.Text = formatentry(current, Math.Max(cursorpos - 1, 0), True)
 			'Move cursor
 			txtValue.SelectionStart = cursorpos
 
@@ -629,7 +641,9 @@ Public Class frm_UIAlphaEntry
 		End If
 		alphain.note = holdnote
 
-		e.Graphics.DrawRectangle(New Pen(sbtextonform.Color, 1), picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+		Using borderpen As New Pen(sbtextonform.Color, 1)
+			e.Graphics.DrawRectangle(borderpen, picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+		End Using
 
 		If alphain.allowrfid Then
 			' The RFID symbol is drawn straight onto the form through g, so each paint must draw
@@ -985,6 +999,7 @@ Public Class frm_UIAlphaEntry
 		Dim g As Graphics = Graphics.FromImage(bmquit)
 
 		drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+		g.Dispose()
 
 		picQuit.Image = bmquit
 	End Sub
@@ -993,6 +1008,7 @@ Public Class frm_UIAlphaEntry
 		Dim g As Graphics = Graphics.FromImage(bmhome)
 
 		drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+		g.Dispose()
 
 		picHome.Image = bmhome
 	End Sub
@@ -1096,7 +1112,9 @@ Public Class frm_UIAlphaEntry
 		' the row at y 51.
 		sourceimgrect = New Rectangle(((1 + rfidflashingframe) * 25), 51, 25, 17)
 		destimgrect = New Rectangle(18, 98, 25, 17)
-		g.DrawImage(My.Resources.bm_RFIDsymbolsSmall, destimgrect, sourceimgrect, GraphicsUnit.Pixel)
+		Using symbols As Bitmap = My.Resources.bm_RFIDsymbolsSmall
+			g.DrawImage(symbols, destimgrect, sourceimgrect, GraphicsUnit.Pixel)
+		End Using
 
 	End Sub
 
