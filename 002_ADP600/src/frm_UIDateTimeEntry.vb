@@ -200,11 +200,16 @@ Partial Public Class frm_UIDateTimeEntry
             ' The box outlines the digit under the cursor in the value row only, not the pattern
             ' row above it.
             If x = curpos Then
-                tg.DrawRectangle(New Pen(Color.Black, 2), tx + (x * offset) - 5, ty + ts - 5, offset - 5, th + 5)
+                Using cursorpen As New Pen(Color.Black, 2)
+                    tg.DrawRectangle(cursorpen, tx + (x * offset) - 5, ty + ts - 5, offset - 5, th + 5)
+                End Using
             End If
         Next
 
+        tg.Dispose()
+        Dim olddata As Image = picData.Image
         picData.Image = tempbmp
+        If olddata IsNot Nothing Then olddata.Dispose()
     End Sub
 
     Private Sub picLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLeft.MouseDown
@@ -332,16 +337,22 @@ Partial Public Class frm_UIDateTimeEntry
         Dim tempbmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim tg As Graphics = Graphics.FromImage(tempbmp)
 
+        tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Dim oldquit As Image = picQuit.Image
         picQuit.Image = tempbmp
+        If oldquit IsNot Nothing Then oldquit.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim tempbmp As New Bitmap(picHome.Width, picHome.Height)
         Dim tg As Graphics = Graphics.FromImage(tempbmp)
 
+        tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Dim oldhome As Image = picHome.Image
         picHome.Image = tempbmp
+        If oldhome IsNot Nothing Then oldhome.Dispose()
     End Sub
 
     Private Sub updateSelect(ByVal buttonstate As Integer)
