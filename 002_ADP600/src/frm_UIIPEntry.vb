@@ -392,12 +392,14 @@ Partial Public Class frm_UIIPEntry
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmquit)
+        g.Dispose()
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bmquit
 
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmhome)
+        g.Dispose()
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bmhome
     End Sub
@@ -416,20 +418,20 @@ Partial Public Class frm_UIIPEntry
     End Sub
 
     Private Sub frm_UIIPEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        If numin.note <> "" Then
+        If ipaddressin.note <> "" Then
             e.Graphics.DrawString(ipaddressin.note, ftmenuvalue, sbtextonform, 192, 226)
         End If
         Select Case entryindex
             Case 0
                 ' The outline sits 3 pixels outside the panel: panel 0 at (171,150), 50x29, gets a
                 ' rectangle at (168,147), 55x34.
-                e.Graphics.DrawRectangle(New Pen(Color.Black), paneltxtAddress0.Left - 3, paneltxtAddress0.Top - 3, paneltxtAddress0.Width + 5, paneltxtAddress0.Height + 5)
+                e.Graphics.DrawRectangle(Pens.Black, paneltxtAddress0.Left - 3, paneltxtAddress0.Top - 3, paneltxtAddress0.Width + 5, paneltxtAddress0.Height + 5)
             Case 1
-                e.Graphics.DrawRectangle(New Pen(Color.Black), paneltxtAddress1.Left - 3, paneltxtAddress1.Top - 3, paneltxtAddress1.Width + 5, paneltxtAddress1.Height + 5)
+                e.Graphics.DrawRectangle(Pens.Black, paneltxtAddress1.Left - 3, paneltxtAddress1.Top - 3, paneltxtAddress1.Width + 5, paneltxtAddress1.Height + 5)
             Case 2
-                e.Graphics.DrawRectangle(New Pen(Color.Black), paneltxtAddress2.Left - 3, paneltxtAddress2.Top - 3, paneltxtAddress2.Width + 5, paneltxtAddress2.Height + 5)
+                e.Graphics.DrawRectangle(Pens.Black, paneltxtAddress2.Left - 3, paneltxtAddress2.Top - 3, paneltxtAddress2.Width + 5, paneltxtAddress2.Height + 5)
             Case 3
-                e.Graphics.DrawRectangle(New Pen(Color.Black), paneltxtAddress3.Left - 3, paneltxtAddress3.Top - 3, paneltxtAddress3.Width + 5, paneltxtAddress3.Height + 5)
+                e.Graphics.DrawRectangle(Pens.Black, paneltxtAddress3.Left - 3, paneltxtAddress3.Top - 3, paneltxtAddress3.Width + 5, paneltxtAddress3.Height + 5)
 
         End Select
 
