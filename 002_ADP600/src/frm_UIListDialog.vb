@@ -149,6 +149,8 @@ Public Class frm_UIListDialog
 
                 If Me.curpos < globals.alist.topitem Then
                     globals.alist.topitem = Me.curpos
+                ElseIf Me.curpos >= (globals.alist.topitem + 7) Then
+                    globals.alist.topitem = Me.curpos - 7 + 1
                 End If
 
                 Me.drawListItems()
@@ -162,10 +164,12 @@ Public Class frm_UIListDialog
                     globals.alist.topitem = 0
                 End If
 
-                ' The cursor moves by only one row, so scrolling by one is enough to keep it
-                ' visible.
-                If Me.curpos >= (globals.alist.topitem + 7) Then
-                    globals.alist.topitem += 1
+                ' The list may have been scrolled away from the cursor, so scroll just enough to
+                ' bring it back into view.
+                If Me.curpos < globals.alist.topitem Then
+                    globals.alist.topitem = Me.curpos
+                ElseIf Me.curpos >= (globals.alist.topitem + 7) Then
+                    globals.alist.topitem = Me.curpos - 7 + 1
                 End If
 
                 Me.drawListItems()
@@ -502,8 +506,11 @@ Public Class frm_UIListDialog
         Dim gr As Graphics = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        gr.Dispose()
 
+        Dim oldbm As Image = picQuit.Image
         picQuit.Image = bm
+        If oldbm IsNot Nothing Then oldbm.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -511,8 +518,11 @@ Public Class frm_UIListDialog
         Dim gr As Graphics = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        gr.Dispose()
 
+        Dim oldbm As Image = picHome.Image
         picHome.Image = bm
+        If oldbm IsNot Nothing Then oldbm.Dispose()
 
     End Sub
 
@@ -607,7 +617,10 @@ Public Class frm_UIListDialog
             ' picList0 has its width set earlier in this same pass, so each bitmap matches the row
             ' width: 366 px beside the scrollbar, 448 px without it. Only rows with items get a
             ' bitmap.
-            If counter < 7 Then Me.bmListItems(counter) = New Bitmap(Me.picList0.Width, Me.picList0.Height)
+            If counter < 7 Then
+                If Me.bmListItems(counter) IsNot Nothing Then Me.bmListItems(counter).Dispose()
+                Me.bmListItems(counter) = New Bitmap(Me.picList0.Width, Me.picList0.Height)
+            End If
         Next
 
         ' Hides the rows that have no item. The loop does nothing when there are 7 or more items.
