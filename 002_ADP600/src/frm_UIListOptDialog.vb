@@ -152,6 +152,8 @@ Public Class frm_UIListOptDialog
                 End If
                 If curpos < alist.topitem Then
                     alist.topitem = curpos
+                ElseIf curpos >= alist.topitem + 6 Then
+                    alist.topitem = curpos - 6 + 1
                 End If
                 Call drawListItems()
             Case Keys.Down
@@ -159,12 +161,14 @@ Public Class frm_UIListOptDialog
                     curpos = (curpos + 1)
                 Else
                     ' Down from the last entry wraps to the top. Otherwise the cursor moves by
-                    ' one, so stepping topitem by one keeps it in view.
+                    ' one, and topitem is moved as needed to keep it in view.
                     curpos = 0
                     alist.topitem = 0
                 End If
-                If curpos >= alist.topitem + 6 Then
-                    alist.topitem = (alist.topitem + 1)
+                If curpos < alist.topitem Then
+                    alist.topitem = curpos
+                ElseIf curpos >= alist.topitem + 6 Then
+                    alist.topitem = curpos - 6 + 1
                 End If
                 Call drawListItems()
             ' KeyDown has already moved and committed the cursor for this digit, so KeyUp only
@@ -521,7 +525,10 @@ Public Class frm_UIListOptDialog
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), &H17S, True, buttoncolouropt)
+        buttiongraphics.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
 
@@ -529,7 +536,10 @@ Public Class frm_UIListOptDialog
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), &HES, True, buttoncolouropt)
+        buttiongraphics.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
 
@@ -547,7 +557,10 @@ Public Class frm_UIListOptDialog
             drawmenuiconbutton(buttonbitmap, alist.optAicon, buttoncolouropt, 0, alist.optAtext, tempstring, ftmenuvalue, 20)
         End If
 
+        buttiongraphics.Dispose()
+        Dim oldimage As Image = pic.Image
         pic.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
 
@@ -567,7 +580,10 @@ Public Class frm_UIListOptDialog
             drawmenuiconbutton(buttonbitmap, alist.optBicon, buttoncolouropt, 0, alist.optBtext, tempstring, ftmenuvalue, 20)
         End If
 
+        buttiongraphics.Dispose()
+        Dim oldimage As Image = pic.Image
         pic.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
 
@@ -655,7 +671,10 @@ Public Class frm_UIListOptDialog
             Else
                 returnpicMenu(numitems).Width = 448
             End If
-            If numitems < 6 Then bmListItems(numitems) = New Bitmap(picList0.Width, picList0.Height)
+            If numitems < 6 Then
+                If bmListItems(numitems) IsNot Nothing Then bmListItems(numitems).Dispose()
+                bmListItems(numitems) = New Bitmap(picList0.Width, picList0.Height)
+            End If
         Next
 
         ' Hides the unused rows when the list has fewer than six entries.
