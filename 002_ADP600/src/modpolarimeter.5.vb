@@ -131,7 +131,7 @@ Partial Public Module modpolarimeter
                         writeline = writeline & "(i <= " & n.ToString & ")"
                         Get_Text_Generic("max(i)", "results", writeline, temp)
                     End If
-                    n = Convert.ToInt16(temp)
+                    n = Convert.ToInt64(temp)
                     If rlog.loadfromdatabase(n, True, True) = True Then
                         ' The first column is this row's position in the export, counting from 0.
                         ' It is not the database index, although the heading names it index.
@@ -211,7 +211,7 @@ Partial Public Module modpolarimeter
                         whence = whence & "(i <= " & n.ToString & ")"
                         Get_Text_Generic("max(i)", "results", whence, temp)
                     End If
-                    n = Convert.ToInt16(temp)
+                    n = Convert.ToInt64(temp)
                     ' Sets the flag on the single row with index n.
                     Set_Text_Generic("exported", "results", "i=" & n.ToString, 1)
                     j += 1
