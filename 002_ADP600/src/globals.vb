@@ -3112,9 +3112,9 @@ Partial Friend Module globals
             scale = result.method.returnscale.id
             If result.method.multi > 1.01 Or result.method.multi < 0.99 Then
                 If result.method.range <> 3 Then
-                    scale = "(" & scale & "+r)x" & result.method.multi.ToString("0.0")
+                    scale = "(" & scale & "+r)x" & result.method.multi.ToString("0.0#")
                 Else
-                    scale &= " x " & result.method.multi.ToString("0.0")
+                    scale &= " x " & result.method.multi.ToString("0.0#")
                 End If
             Else
                 If result.method.range <> 3 Then
