@@ -29,6 +29,16 @@ Public Class classmenu
         Return menus.item(menus.curpos)
     End Function
 
+    ''' <summary>
+    ''' Shows a button's newly drawn bitmap and releases the one it replaces, unless that is
+    ''' bmquit or bmhome, which drawbuttons shares between every menu.
+    ''' </summary>
+    Public Sub showbutton(ByVal pic As PictureBox, ByVal bm As Image)
+        Dim oldimage As Image = pic.Image
+        pic.Image = bm
+        If oldimage IsNot Nothing AndAlso oldimage IsNot bmquit AndAlso oldimage IsNot bmhome Then oldimage.Dispose()
+    End Sub
+
     Public Sub drawbuttons(ByRef picQuit As PictureBox, ByRef picHome As PictureBox, ByRef picMenuItems As List(Of PictureBox), Optional ByVal topitem As Integer = 0)
         Dim next_display_pos As Integer, i As Integer, finalpos As Integer, iconstate As Integer
 

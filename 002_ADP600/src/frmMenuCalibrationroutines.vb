@@ -191,9 +191,7 @@ Partial Public Class frmMenuCalibration
         g = Graphics.FromImage(bitmap)
         g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -204,9 +202,7 @@ Partial Public Class frmMenuCalibration
         g = Graphics.FromImage(bitmap)
         g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bitmap)
     End Sub
 
 #End Region

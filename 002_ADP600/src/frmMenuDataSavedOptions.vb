@@ -117,9 +117,7 @@ Public Class frmMenuDataSavedOptions
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bmpg.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -127,9 +125,7 @@ Public Class frmMenuDataSavedOptions
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bmpg.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bmp)
     End Sub
 #End Region
 #Region "Menu Actions"

@@ -345,9 +345,7 @@ Public Class frmMenuDataSyslogOptions
         drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         quitbitmapgraphics.Dispose()
         'Convert it to an icon
-        Dim oldQuitImage As Image = picQuit.Image
-        picQuit.Image = quitBitmap
-        If oldQuitImage IsNot Nothing AndAlso oldQuitImage IsNot menus.bmquit Then oldQuitImage.Dispose()
+        menus.showbutton(picQuit, quitBitmap)
 
     End Sub
 
@@ -360,9 +358,7 @@ Public Class frmMenuDataSyslogOptions
         homebitmapgraphics.Dispose()
 
         'Convert it to an icon
-        Dim oldHomeImage As Image = picHome.Image
-        picHome.Image = homeBitmap
-        If oldHomeImage IsNot Nothing AndAlso oldHomeImage IsNot menus.bmhome Then oldHomeImage.Dispose()
+        menus.showbutton(picHome, homeBitmap)
 
     End Sub
 

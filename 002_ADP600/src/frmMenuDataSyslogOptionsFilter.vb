@@ -375,9 +375,7 @@ Public Class frmMenuDataSyslogOptionsFilter
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         offg.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = offbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
+        globals.menus.showbutton(picQuit, offbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -385,9 +383,7 @@ Public Class frmMenuDataSyslogOptionsFilter
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         offg.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = offbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
+        globals.menus.showbutton(picHome, offbmp)
     End Sub
 
 

@@ -256,9 +256,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = tempbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, tempbmp)
 
     End Sub
 
@@ -268,9 +266,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = tempbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, tempbmp)
 
     End Sub
 

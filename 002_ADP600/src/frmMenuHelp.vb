@@ -259,9 +259,7 @@ Public Class frmMenuHelp
         ' State 2 is passed on press and 1 on release.
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         buttongraphics.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, buttonbitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -270,9 +268,7 @@ Public Class frmMenuHelp
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         buttongraphics.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, buttonbitmap)
     End Sub
 
     'Interface controls!!

@@ -247,9 +247,7 @@ Public Class frmMenuMaintenance
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphics.Dispose()
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmapButton
-        If Not oldimage Is Nothing AndAlso Not oldimage Is menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bitmapButton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -261,9 +259,7 @@ Public Class frmMenuMaintenance
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphics.Dispose()
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmapButton
-        If Not oldimage Is Nothing AndAlso Not oldimage Is menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bitmapButton)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, _

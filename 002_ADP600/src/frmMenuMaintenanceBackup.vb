@@ -332,9 +332,7 @@ Public Class frmMenuMaintenanceBackup
         Dim g As Graphics = Graphics.FromImage(canvas)
         g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = canvas
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, canvas)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -342,9 +340,7 @@ Public Class frmMenuMaintenanceBackup
         Dim g As Graphics = Graphics.FromImage(canvas)
         g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = canvas
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, canvas)
     End Sub
 
 #End Region

@@ -326,9 +326,7 @@ Public Class frmMenuServiceCalibration
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = picbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, picbitmap)
 
     End Sub
 
@@ -340,9 +338,7 @@ Public Class frmMenuServiceCalibration
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = picbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, picbitmap)
 
     End Sub
 

@@ -561,9 +561,7 @@ Partial Public Class frmMenuServiceSettings
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bm
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bm)
 
     End Sub
 
@@ -579,9 +577,7 @@ Partial Public Class frmMenuServiceSettings
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bm
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bm)
 
     End Sub
 

@@ -335,18 +335,14 @@ Public Class frmMenuServiceTools
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, buttonbitmap)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonbitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, buttonbitmap)
     End Sub
 
     ''' <summary>

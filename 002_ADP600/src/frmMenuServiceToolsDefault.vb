@@ -306,9 +306,7 @@ Public Class frmMenuServiceToolsDefault
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bitg.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bit
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
+        globals.menus.showbutton(picQuit, bit)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -316,9 +314,7 @@ Public Class frmMenuServiceToolsDefault
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bitg.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bit
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
+        globals.menus.showbutton(picHome, bit)
     End Sub
 
 

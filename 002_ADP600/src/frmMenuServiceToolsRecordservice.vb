@@ -392,9 +392,7 @@ Public Class frmMenuServiceToolsRecordservice
         graphics = System.Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         graphics.Dispose()
-        Dim oldimage As System.Drawing.Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
+        globals.menus.showbutton(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -403,9 +401,7 @@ Public Class frmMenuServiceToolsRecordservice
         graphics = System.Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         graphics.Dispose()
-        Dim oldimage As System.Drawing.Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
+        globals.menus.showbutton(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

@@ -155,18 +155,14 @@ Public Class frmMenuSetupDisplay
         Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         G.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = pic
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, pic)
     End Sub
     Private Sub updateHomeButton(buttonstate As Integer, picHome As PictureBox)
         Dim pic As New Bitmap(picHome.Width, picHome.Height)
         Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         G.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = pic
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, pic)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown,

@@ -399,9 +399,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphicsobj.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = butbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, butbmp)
 
     End Sub
 
@@ -412,9 +410,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphicsobj.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = butbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, butbmp)
 
     End Sub
 

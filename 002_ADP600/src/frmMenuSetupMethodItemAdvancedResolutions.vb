@@ -200,9 +200,7 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = b
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, b)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -210,9 +208,7 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(&H23), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = b
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, b)
     End Sub
 
 #Region "Windows Messages"

@@ -887,12 +887,10 @@ Public Class frmMenuSetupReading
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim imggfx As Graphics = Graphics.FromImage(bmp)
-        Dim oldimg As Image = picQuit.Image
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         imggfx.Dispose()
-        picQuit.Image = bmp
-        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmquit Then oldimg.Dispose()
+        menus.showbutton(picQuit, bmp)
 
     End Sub
 
@@ -900,12 +898,10 @@ Public Class frmMenuSetupReading
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
         Dim imggfx As Graphics = Graphics.FromImage(bmp)
-        Dim oldimg As Image = picHome.Image
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         imggfx.Dispose()
-        picHome.Image = bmp
-        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmhome Then oldimg.Dispose()
+        menus.showbutton(picHome, bmp)
 
     End Sub
 

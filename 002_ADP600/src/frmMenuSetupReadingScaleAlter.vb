@@ -372,23 +372,19 @@ Public Class frmMenuSetupReadingScaleAlter
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim bitmapgraphics As Graphics = Graphics.FromImage(quitbitmap)
-        Dim oldimage As Image = picQuit.Image
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bitmapgraphics.Dispose()
-        picQuit.Image = quitbitmap 'End of the buttons section
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, quitbitmap) 'End of the buttons section
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim bitmapgraphics As Graphics = Graphics.FromImage(homebitmap)
-        Dim oldimage As Image = picHome.Image
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bitmapgraphics.Dispose()
-        picHome.Image = homebitmap 'End of the buttons section
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, homebitmap) 'End of the buttons section
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown

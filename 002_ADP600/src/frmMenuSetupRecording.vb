@@ -363,8 +363,7 @@ Public Class frmMenuSetupRecording
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         m_graphics.Dispose()
 
-        If picQuit.Image IsNot Nothing AndAlso picQuit.Image IsNot menus.bmquit Then picQuit.Image.Dispose()
-        picQuit.Image = buttonimage
+        menus.showbutton(picQuit, buttonimage)
 
     End Sub
 
@@ -378,8 +377,7 @@ Public Class frmMenuSetupRecording
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         m_graphics.Dispose()
 
-        If picHome.Image IsNot Nothing AndAlso picHome.Image IsNot menus.bmhome Then picHome.Image.Dispose()
-        picHome.Image = buttonimage
+        menus.showbutton(picHome, buttonimage)
 
     End Sub
     ''' <summary>

@@ -312,9 +312,7 @@ Public Class frmMenuSetupRecordingCSV
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
         'draws an icon vector on bitmap.
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -323,9 +321,7 @@ Public Class frmMenuSetupRecordingCSV
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
         'draws an icon vector on bitmap.
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _

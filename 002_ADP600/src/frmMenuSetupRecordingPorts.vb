@@ -189,9 +189,7 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldImage As Image = picQuit.Image
-        picQuit.Image = tmpBitMap
-        If oldImage IsNot Nothing AndAlso oldImage IsNot menus.bmquit Then oldImage.Dispose()
+        menus.showbutton(picQuit, tmpBitMap)
 
     End Sub
 
@@ -201,9 +199,7 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldImage As Image = picHome.Image
-        picHome.Image = tmpBitMap
-        If oldImage IsNot Nothing AndAlso oldImage IsNot menus.bmhome Then oldImage.Dispose()
+        menus.showbutton(picHome, tmpBitMap)
 
     End Sub
 

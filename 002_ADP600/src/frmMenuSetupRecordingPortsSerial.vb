@@ -245,9 +245,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmquit Then oldimage.Dispose()
+        menus.showbutton(picQuit, bitmap)
         g.Dispose()
 
     End Sub
@@ -258,9 +256,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'home menu (35)
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing AndAlso oldimage IsNot menus.bmhome Then oldimage.Dispose()
+        menus.showbutton(picHome, bitmap)
         g.Dispose()
 
     End Sub

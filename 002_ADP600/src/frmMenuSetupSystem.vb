@@ -428,9 +428,7 @@ Public Class frmMenuSetupSystem
         Dim quitgfx As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldquitimage As Image = picQuit.Image
-        picQuit.Image = quitbitmap
-        If oldquitimage IsNot Nothing AndAlso oldquitimage IsNot menus.bmquit Then oldquitimage.Dispose()
+        menus.showbutton(picQuit, quitbitmap)
         quitgfx.Dispose()
     End Sub
 
@@ -439,9 +437,7 @@ Public Class frmMenuSetupSystem
         Dim homegfx As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldhomeimage As Image = picHome.Image
-        picHome.Image = homebitmap
-        If oldhomeimage IsNot Nothing AndAlso oldhomeimage IsNot menus.bmhome Then oldhomeimage.Dispose()
+        menus.showbutton(picHome, homebitmap)
         homegfx.Dispose()
     End Sub
 

@@ -202,9 +202,7 @@ Public Class frmMenuSetupSystemTime
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = iconbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmquit Then oldimage.Dispose()
+        globals.menus.showbutton(picQuit, iconbmp)
 
     End Sub
 
@@ -218,9 +216,7 @@ Public Class frmMenuSetupSystemTime
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = iconbmp
-        If oldimage IsNot Nothing AndAlso oldimage IsNot globals.menus.bmhome Then oldimage.Dispose()
+        globals.menus.showbutton(picHome, iconbmp)
 
     End Sub
 

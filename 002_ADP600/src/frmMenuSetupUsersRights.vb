@@ -282,18 +282,14 @@ Public Class frmMenuSetupUsersRights
         Dim g As Graphics = Graphics.FromImage(picQuit_)
         drawiconbutton(picQuit_, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldQuit As Image = picQuit.Image
-        picQuit.Image = picQuit_
-        If oldQuit IsNot Nothing AndAlso oldQuit IsNot menus.bmquit Then oldQuit.Dispose()
+        menus.showbutton(picQuit, picQuit_)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picHome_ As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(picHome_)
         drawiconbutton(picHome_, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldHome As Image = picHome.Image
-        picHome.Image = picHome_
-        If oldHome IsNot Nothing AndAlso oldHome IsNot menus.bmhome Then oldHome.Dispose()
+        menus.showbutton(picHome, picHome_)
     End Sub
 #End Region
 

@@ -422,9 +422,7 @@ Public Class frmMenuSetupUsersSettings
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         img.Dispose()
-        Dim oldimg As Image = picQuit.Image
-        picQuit.Image = imbbmp
-        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmquit Then oldimg.Dispose()
+        menus.showbutton(picQuit, imbbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
@@ -432,9 +430,7 @@ Public Class frmMenuSetupUsersSettings
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         img.Dispose()
-        Dim oldimg As Image = picHome.Image
-        picHome.Image = imbbmp
-        If oldimg IsNot Nothing AndAlso oldimg IsNot menus.bmhome Then oldimg.Dispose()
+        menus.showbutton(picHome, imbbmp)
     End Sub
 
 #End Region
