@@ -183,14 +183,16 @@ Public Class frm_UIMenuTemplate
         Dim drawbutton As New Bitmap(picQuit.Width, picQuit.Height)
         Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        picQuit.Image = drawbutton
+        dg.Dispose()
+        menus.showbutton(picQuit, drawbutton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim drawbutton As New Bitmap(picHome.Width, picHome.Height)
         Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        picHome.Image = drawbutton
+        dg.Dispose()
+        menus.showbutton(picHome, drawbutton)
     End Sub
 
     ''' <summary>
@@ -312,10 +314,11 @@ Public Class frm_UIMenuTemplate
             ' pressed button.
             Case Keys.Escape
                 If e.Shift Then
-                    globals.drawmenuiconquitbutton(Me.picQuit, 2, buttoncolouropt, 1, menus.title, globals.ftmenubutton, 20)
-                    globals.menus.action = classmenu.menuaction.quit
-                Else
                     globals.drawmenuiconquitbutton(Me.picHome, 14, buttoncolouropt, 1, menus.title, globals.ftmenubutton, 20)
+                    globals.menus.action = classmenu.menuaction.quit
+                    globals.menus.quittomeasurementdisplay = globals.menus.quittomeasurementdisplay Or classmenu.enumquittomeasdisplay.homepress
+                Else
+                    globals.drawmenuiconquitbutton(Me.picQuit, 2, buttoncolouropt, 1, menus.title, globals.ftmenubutton, 20)
                     globals.menus.action = classmenu.menuaction.quit
                 End If
                 MenuActions()
