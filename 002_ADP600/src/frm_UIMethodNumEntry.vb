@@ -205,7 +205,11 @@ Public Class frm_UIMethodNumEntry
         g.DrawString(lang.dialogs(81), ftmenuvalue, globals.sbtextonform, 218 - fontSize.Width, 188 - 2)
 
         ' Border sits 3 pixels outside picValueBack: (234,128), 228 by 39.
-        e.Graphics.DrawRectangle(New Pen(sbtextonform.Color, 1), picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        Using borderpen As New Pen(sbtextonform.Color, 1)
+            e.Graphics.DrawRectangle(borderpen, picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        End Using
+
+        g.Dispose()
     End Sub
 
     Private Sub picBackspace_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseDown
@@ -291,10 +295,17 @@ Public Class frm_UIMethodNumEntry
                         tempg.Clear(mainbackcolour)
                         ' The frame is drawn on the edge of the 56 by 56 picture, and the icon is
                         ' inset 3 pixels inside it.
-                        tempg.DrawRectangle(New Pen(Color.Black), 0, 0, 55, 55)
+                        Using framepen As New Pen(Color.Black)
+                            tempg.DrawRectangle(framepen, 0, 0, 55, 55)
+                        End Using
                         tempg.DrawImage(methods.items(tempmethod).idbitmap, 3, 3)
+                        tempg.Dispose()
 
+                        Dim oldimage As Image = picMethodPicture.Image
                         picMethodPicture.Image = tempbitmap
+                        If oldimage IsNot Nothing Then
+                            oldimage.Dispose()
+                        End If
                     Else
                         picMethodPicture.Visible = False
                     End If
@@ -313,14 +324,21 @@ Public Class frm_UIMethodNumEntry
     Private Sub timerKeyHeld_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerKeyHeld.Tick
         timerKeyHeld.Enabled = False
 
-        alist.action = classalist.actionresult.held
-        ' Uses the same 1-based to 0-based conversion as a plain select.
-        alist.curpos = Convert.ToByte(txtValue.Text) - 1
-        Me.DialogResult = Windows.Forms.DialogResult.OK
+        If allowselect = True Then
+            Try
+                ' Uses the same 1-based to 0-based conversion as a plain select.
+                alist.curpos = Convert.ToByte(txtValue.Text) - 1
+                alist.action = classalist.actionresult.held
+                Me.DialogResult = Windows.Forms.DialogResult.OK
+            Catch ex As Exception
+                'do nothing, leave value as previous
+            End Try
+        End If
     End Sub
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmquit)
+        g.Dispose()
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         picQuit.Image() = bmquit
@@ -328,6 +346,7 @@ Public Class frm_UIMethodNumEntry
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmhome)
+        g.Dispose()
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
         picHome.Image() = bmhome

@@ -294,7 +294,8 @@ Public Class MeasurementTests
     ''' <summary>
     ''' The header's clock: the date and time go on being drawn while the screen stays open (its clock
     ''' part, blanked here, shows again the time as drawHeaderTime draws it now);
-    ''' M05 the method chosen from the list;
+    ''' M05 the method chosen from the list, and by number: a held select on 0, no method's number, leaves the
+    ''' entry open;
     ''' M11 the backup reminder before a read (ignored: the read goes on, reminded again in 3 h);
     ''' S07 the screensaver logs out, shows its picture (the shipped blank one) and a touch ends it.
     ''' </summary>
@@ -309,6 +310,15 @@ Public Class MeasurementTests
                 Press(main, "picButMethod")
                 Choose("sucrose test")
                 WaitUntil(Function() methods.items(methods.selected).name = "sucrose test", 10, "the method")
+                methods.selectmeth = 1
+                Press(main, "picButMethod")
+                Dim bynumber As frm_UIMethodNumEntry = WaitForForm(Of frm_UIMethodNumEntry)()
+                Press(bynumber, "picBackspace")
+                Hold(bynumber, "picSelect", 2500)
+                Assert.True(bynumber.Visible)
+                Press(bynumber, "picQuit")
+                WaitUntil(Function() Not bynumber.Visible, 10, "the entry to close")
+                methods.selectmeth = 0
                 Press(main, "picButRead")
                 Press(WaitForForm(Of frm_UIPopupMessage)(), "picOption1")
                 WaitUntil(Function() digipolfullread.busy, 30, "the read")
