@@ -132,12 +132,14 @@ Public Class frm_UINumericEntry
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmquit)
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
         picQuit.Image = bmquit
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmhome)
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
         picHome.Image = bmhome
     End Sub
 
@@ -170,12 +172,13 @@ Public Class frm_UINumericEntry
 
         Try
             If IsNumeric(txtValue.Text) Then
-                numin.value = CDbl(Val(txtValue.Text))
+                Dim entered As Double = CDbl(Val(txtValue.Text))
                 ' Text can pass IsNumeric and still overflow a Double, for example "1e+999". An
                 ' infinite result is rejected rather than returned as OK.
-                If Double.IsInfinity(numin.value) Then
+                If Double.IsInfinity(entered) Then
                     valid = False
                 Else
+                    numin.value = entered
                     numin.action = classnumin.actionresults.entered
                     Me.DialogResult = Windows.Forms.DialogResult.OK
                 End If
@@ -188,8 +191,8 @@ Public Class frm_UINumericEntry
         End Try
 
         If Not valid Then
-            ' For non-numeric text numin.value is untouched, so the previous value comes back in
-            ' the dialog's display format.
+            ' For text that is not a number, or overflows a Double, numin.value is untouched, so the
+            ' previous value comes back in the dialog's display format.
             txtValue.Text = numin.value.ToString(formatstring)
             txtValue.BackColor = Color.Black
             txtValue.ForeColor = Color.White
@@ -289,7 +292,9 @@ Public Class frm_UINumericEntry
             End If
         End If
         ' The frame is drawn 3 px outside picValueBack on each side.
-        e.Graphics.DrawRectangle(New Pen(sbtextonform.Color, 1), picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        Using framepen As New Pen(sbtextonform.Color, 1)
+            e.Graphics.DrawRectangle(framepen, picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        End Using
     End Sub
 
     Private Sub timerBackspaceHeld_Tick() Handles timerBackspaceHeld.Tick
