@@ -72,11 +72,11 @@ Partial Public Class frm_UIPasswordEntry
 
 
     ''' <summary>
-    ''' These two timers are stopped here so they cannot tick after the form closes.
+    ''' Every timer is stopped here, however the form closes, so none ticks after it; Load starts
+    ''' them again.
     ''' </summary>
     Private Sub frm_UIPasswordEntry_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        timerUpdateHeader.Enabled = False
-        timerIdleExit.Enabled = False
+        stopalltimers()
     End Sub
 
 
@@ -135,6 +135,7 @@ Partial Public Class frm_UIPasswordEntry
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmquit)
+        g.Dispose()
 
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
@@ -142,6 +143,7 @@ Partial Public Class frm_UIPasswordEntry
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         Dim g As Graphics = Graphics.FromImage(bmhome)
+        g.Dispose()
 
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
@@ -253,6 +255,7 @@ Partial Public Class frm_UIPasswordEntry
         For i = 0 To enteredpin.Length - 1 - [override]
             g.DrawString("*", f, sbtextonform, i * 59 + pinstart, 6)
         Next
+        f.Dispose()
 
         If allowrfid Then Me.drawRFIDSymbol(g)
 
@@ -373,6 +376,7 @@ Partial Public Class frm_UIPasswordEntry
 
         Dim g = picEnteredPIN.CreateGraphics
         Me.drawRFIDSymbol(g)
+        g.Dispose()
 
     End Sub
     Private Sub drawRFIDSymbol(ByRef g As Graphics)
