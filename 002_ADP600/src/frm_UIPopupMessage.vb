@@ -66,8 +66,10 @@ Public Class frm_UIPopupMessage
                 Case 13 'enter
                     ' Converts the cursor position to the same bit an option tap returns, e.g.
                     ' curpos 2 gives 4.
-                    msgpopup.result = CInt(2 ^ curpos)
-                    DialogResult = Windows.Forms.DialogResult.OK
+                    If curpos < noofoptions Then
+                        msgpopup.result = CInt(2 ^ curpos)
+                        DialogResult = Windows.Forms.DialogResult.OK
+                    End If
                 Case 37 'left
                     curpos = curpos - 1
                     If curpos < 0 Then
@@ -250,14 +252,20 @@ Public Class frm_UIPopupMessage
         bm = New Bitmap(picQuit.Width, picQuit.Height)
         gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        gx.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bm
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As Bitmap, gx As Graphics
         bm = New Bitmap(picHome.Width, picHome.Height)
         gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        gx.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bm
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
         keydownvalue = 27
