@@ -97,6 +97,10 @@ Public Class frmMenuDataSavedResultSignatures
 
         End With
 
+        ftsmallcaptions.Dispose()
+        ftsmalltitles.Dispose()
+        ftsmallvalues.Dispose()
+
     End Sub
 
 
@@ -188,7 +192,10 @@ Public Class frmMenuDataSavedResultSignatures
         bmg = Graphics.FromImage(bufbm)
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        bmg.Dispose()
+        Dim oldbm As Image = picQuit.Image
         picQuit.Image = bufbm
+        If oldbm IsNot Nothing Then oldbm.Dispose()
 
     End Sub
 
@@ -202,7 +209,10 @@ Public Class frmMenuDataSavedResultSignatures
         bmg = Graphics.FromImage(bufbm)
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        bmg.Dispose()
+        Dim oldbm As Image = picHome.Image
         picHome.Image = bufbm
+        If oldbm IsNot Nothing Then oldbm.Dispose()
 
     End Sub
 
@@ -242,7 +252,10 @@ Public Class frmMenuDataSavedResultSignatures
         ' The button image is rebuilt on every state change so its enabled state tracks the
         ' current user and signatures.
         drawiconbutton(bufbm, buttonstate, lang.names(386), 37, True, buttoncolouropt)
+        bmg.Dispose()
+        Dim oldbm As Image = picSign.Image
         picSign.Image = bufbm
+        If oldbm IsNot Nothing Then oldbm.Dispose()
 
     End Sub
 
