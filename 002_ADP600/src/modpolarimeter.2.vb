@@ -60,6 +60,7 @@ Partial Public Module modpolarimeter
         Public Sub start()
             Dim t7 As New Thread(AddressOf ThreadTaskMeasure)
             t7.IsBackground = True
+            status = STATUSES.idle
             t7.Start()
         End Sub
 
@@ -154,6 +155,8 @@ Partial Public Module modpolarimeter
                 'flush the bluetooth buffer
                 If Not digipol.GetVersion(polversion) Then
                     msgpopup.showdialogicons("System Message", "Instrument was unable to establish communication with the sensor.", "OK", 9, False, False, False, 25, 0, 0, 0)
+                    errors = "Error - Sensor failed to respond."
+                    status = STATUSES.failed
                     Exit Sub
                 End If
                 Thread.Sleep(250)
@@ -277,11 +280,9 @@ Partial Public Module modpolarimeter
                                         If config.service.recordrawdata Then
                                             recordrawdata(scani)
                                         End If
-                                        ' The point count passed in is digipolmeasure.steps, not
-                                        ' datapointcount, so the calculation always reads that
-                                        ' many slots of this scan, including slots left from an
-                                        ' earlier scan if fewer points arrived.
-                                        If calcdega(datapoints, scani, digipolmeasure.steps, reading.workings.phase) Then
+                                        ' The point count passed in is the number of points
+                                        ' received in this scan, capped at digipolmeasure.steps.
+                                        If calcdega(datapoints, scani, CInt(Min(datapointcount, digipolmeasure.steps)), reading.workings.phase) Then
                                             reading.workings.calcdegree(newrip.method)
                                             reading.calcreading(newrip.method, readtype)
                                             statsreadings.recordreading(reading.workings.phase)
