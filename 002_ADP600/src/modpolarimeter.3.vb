@@ -210,7 +210,7 @@ Partial Public Module modpolarimeter
                         ' Each trimmed line must start with the 25-character label at the same
                         ' index, so the order of replies matters. Bit i of result belongs to
                         ' components(i). Lines whose label does not match set no bit.
-                        If (replystrArray(i).Substring(0, 25)) = components(i) Then
+                        If replystrArray(i).Length >= 25 AndAlso (replystrArray(i).Substring(0, 25)) = components(i) Then
                             'eg: [CPU 1.2V reference    1.2204553 ]
                             errors = replystrArray(i).Substring(26)
                             If errors.Substring(errors.Length - 1, 1) = "]" Then
@@ -506,7 +506,8 @@ Partial Public Module modpolarimeter
                 Do
                     ' Reads chunks ending in ']' or '>' and keeps looping until one contains
                     ' "Error" or "<h1". A read that fails ends the loop.
-                    If commread(strread, buffin, timedout, 240000) = FT_STATUS.FT_OK Then
+                    ftStatus = commread(strread, buffin, timedout, 240000)
+                    If ftStatus = FT_STATUS.FT_OK Then
                         If strread.Contains("Error") Then
                             transmissiondone = True
                             reply = strread
@@ -671,7 +672,7 @@ Partial Public Module modpolarimeter
             Do
 
                 ' Reads CR-terminated lines. Each "<m" line advances digipolstartup.status, and
-                ' the loop ends only when a line contains "<t".
+                ' the loop ends when a line contains "<t" or a read fails or times out.
                 ftstatus = commread(reply, AscW(vbCr), timedout, 240000)
 
                 charcount = charcount + 1
@@ -684,7 +685,7 @@ Partial Public Module modpolarimeter
 
                 End If
 
-            Loop Until transmissiondone = True
+            Loop Until transmissiondone = True Or ftstatus <> FT_STATUS.FT_OK Or timedout = True
 
             ' Reflects only the last read.
             Return (ftstatus = FT_STATUS.FT_OK And timedout = False)
