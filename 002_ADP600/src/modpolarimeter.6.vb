@@ -84,8 +84,7 @@ Partial Module modpolarimeter
                 'now limits
                 method.limits.items.Clear()
                 ' There are three limit slots of three fields each, starting at 44 (44-46, 47-49,
-                ' 50-52). Unset slots are skipped, so the list keeps only set limits, and their
-                ' order fixes the bit positions used in limlo and limhi.
+                ' 50-52). Unset slots are skipped, so the list keeps only set limits.
                 For i As Integer = 0 To 2
                     Dim Fred As New classmethods.classmethod.classlimits.classlimititem
                     Fred.parameter = Convert.ToByte(stringarray(44 + (i * 3)))
@@ -182,8 +181,8 @@ Partial Module modpolarimeter
         End Sub
 
         ''' <summary>
-        ''' Bit n-1 of limlo/limhi belongs to the n-th item in the selected method's limit list. For
-        ''' example, a match on the second item tests mask 2. This checks the module-level result's
+        ''' The parameter's own bit of limlo/limhi (reading 1, temperature 2, quality 4) is tested when
+        ''' the selected method has a limit on that parameter. This checks the module-level result's
         ''' average and the globally selected method, not this instance. With an empty list the loop
         ''' does not run and the function returns False.
         ''' </summary>
@@ -191,7 +190,7 @@ Partial Module modpolarimeter
             limitfailed = False
             For i As Byte = 1 To methods.items(methods.selected).limits.items.Count
                 If methods.items(methods.selected).limits.items(i - 1).parameter = parameter Then
-                    If ((modpolarimeter.result.average.limlo And (1 << (i - 1))) <> 0) Or ((modpolarimeter.result.average.limhi And (1 << (i - 1))) <> 0) Then
+                    If ((modpolarimeter.result.average.limlo And (1 << parameter)) <> 0) Or ((modpolarimeter.result.average.limhi And (1 << parameter)) <> 0) Then
                         limitfailed = True
                     End If
                 End If
@@ -429,18 +428,18 @@ Partial Module modpolarimeter
 
             updatedatabaseifrequired = SQL.DB_Open(True, "\SDMemory\ADP600\Databases\results.sdf", "DATABASE_PASSWORD")
 
-            ' Each assignment replaces the previous one, so the function returns only the result
-            ' of the last width check.
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "location", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "usertype", 24)
+            ' Each assignment keeps any earlier failure, so the function returns True only when
+            ' the open and every width check succeed.
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "location", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "usertype", 24)
 
             'v2.1.16 change signature columns from 20 to 24 to handle longer names
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "submitter", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "submittertype", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "reviewer", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "reviewertype", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "approver", 24)
-            updatedatabaseifrequired = SQL.Ensure_ColumnWidth("results", "approvertype", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "submitter", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "submittertype", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "reviewer", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "reviewertype", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "approver", 24)
+            updatedatabaseifrequired = updatedatabaseifrequired And SQL.Ensure_ColumnWidth("results", "approvertype", 24)
 
             ' Closes the database opened above, whatever the checks returned.
             SQL.DB_Open(False, "", "")
@@ -601,10 +600,10 @@ Partial Module modpolarimeter
 
             'New We pass result constants through into new tyoe object
             Public Sub New(ByVal _eqconsts() As Double)
-                ' Copies up to UBound-1, so the last input element is skipped. For example, a
-                ' 6-element array (0 to 5) fills eqconsts(0) to (4). Input longer than 8 elements
-                ' throws.
-                For i As Integer = 0 To UBound(_eqconsts) - 1
+                ' Copies every input element up to the upper bound of eqconsts. For example, a
+                ' 6-element array (0 to 5) fills eqconsts(0) to (5). Extra input elements are not
+                ' copied.
+                For i As Integer = 0 To Math.Min(UBound(_eqconsts), UBound(eqconsts))
                     eqconsts(i) = _eqconsts(i)
                 Next
             End Sub
@@ -629,8 +628,9 @@ Partial Module modpolarimeter
             'returns if limits have been failed or not!!!
             Public Function limitfailed(ByVal parameter As classmethods.classmethod.classlimits.parameters) As Boolean
                 limitfailed = False
-                ' The mask is the parameter value plus one, so parameter 0 tests bit value 1.
-                If ((limlo And (CInt(parameter) + 1)) <> 0) Or ((limhi And (CInt(parameter) + 1)) <> 0) Then
+                ' The mask is the parameter's own bit, as optics.checklimits and calclimits set it:
+                ' reading 1, temperature 2, quality 4.
+                If ((limlo And (1 << parameter)) <> 0) Or ((limhi And (1 << parameter)) <> 0) Then
                     limitfailed = True
                 End If
             End Function

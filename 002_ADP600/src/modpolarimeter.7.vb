@@ -37,11 +37,11 @@ Partial Public Module modpolarimeter
                             value = CSng(Math.Round(value, decimals))
                         End If
                         If value < testmethod.limits.items(i).lower Then
-                            ' Bit i of limlo or limhi marks limit i as under or over. A Byte holds
-                            ' flags only for limits 0 to 7.
-                            limlo = Convert.ToByte(limlo Or 1 << i)
+                            ' The limit's parameter bit of limlo or limhi marks it as under or over,
+                            ' as optics.checklimits sets it when the reading is taken.
+                            limlo = Convert.ToByte(limlo Or 1 << testmethod.limits.items(i).parameter)
                         ElseIf value > testmethod.limits.items(i).upper Then
-                            limhi = Convert.ToByte(limhi Or 1 << i)
+                            limhi = Convert.ToByte(limhi Or 1 << testmethod.limits.items(i).parameter)
                         End If
                     Next
                 Else

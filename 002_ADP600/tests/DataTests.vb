@@ -156,6 +156,8 @@ Public Class DataTests
     <Fact>
     Public Sub ViewPrintsTheResultToPdfAndSigningFillsEverySlotUpToTheUsersLevel()
         Prepare()
+        ' b1's method, stored with it, has one limit, on the temperature, which b1 is below
+        Sql(ResultsDb, "UPDATE results SET method_limits_0_parameter = 1, method_limits_0_lower = 100, method_limits_0_upper = 200 WHERE batch = 'b1'")
         RunOnUi(AddressOf DataMenu,
                 Sub()
                     Press(Screen(Of frmMenuData)(), "picMenu0")
@@ -186,6 +188,10 @@ Public Class DataTests
         Dim pdf As String = Files(Storage & "/User/PDFs/" & Now.ToString("yyyy") & "/" & Now.ToString("MM"), "*.pdf").Single()
         Assert.Contains("Result PDF created (File " & Path.GetFileName(pdf) & ", MD5 " & CheckedMd5(pdf) & ")", EventTexts())
         Assert.Equal(3, config.record.logprinter)
+        ' the alarm stands on the temperature's line, not the reading's
+        Dim lines As String() = PdfText(pdf).Split(ChrW(10))
+        Assert.Contains(lines, Function(l) l.Contains("Temperature:") AndAlso l.Contains("***"))
+        Assert.DoesNotContain(lines, Function(l) l.Contains(lang.names(17) & ":") AndAlso l.Contains("***"))
         ' the administrator (approver) signs as submitter, reviewer and approver; the other results stay unsigned
         Dim signed As String() = Sql(ResultsDb, "SELECT batch, submitterresult, reviewerresult, approverresult, approver, approvercomment FROM results ORDER BY i")
         Assert.Equal("b1|2|2|2|Administrator|", signed(0).Substring(0, signed(0).LastIndexOf("|"c) + 1))
