@@ -15,7 +15,7 @@ Partial Public Module modpolarimeter
             Dim threadnew As New System.Threading.Thread(AddressOf ThreadTaskSetup)
             ' Limits are set before the thread starts, so the sweep always reads them; the mini
             ' range is twice the full-size range.
-            If digipol.degreesperstep().ToString("0.000") = "0.005" Then
+            If digipol.degreesperstep().ToString("0.000", System.Globalization.CultureInfo.InvariantCulture) = "0.005" Then
                 ' Mini polarimeter
                 STEPMIN = -16000
                 STEPMAX = 16000
