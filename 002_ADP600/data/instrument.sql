@@ -4,7 +4,7 @@
 
 CREATE TABLE information (lookup nvarchar(100) COLLATE NOCASE PRIMARY KEY, value nvarchar(255) COLLATE NOCASE);
 -- ftdi*serialno: the FTDI serials as modpolarimeter.initialiseports compares them
--- (the EEPROM string less its last character).
+-- (the EEPROM string up to its first zero byte).
 INSERT INTO information (lookup, value) VALUES
  ('serialno', 'PY00001'),
  ('model', 'ADP660'),

@@ -145,16 +145,18 @@ Partial Public Module modpolarimeter
                     lastLampOnSecs = warmupsecs - elapsedsecs
                 End If
             Else
-                ' If the lamp fails to switch on, the read is cancelled, and the later steps are
+                ' If the lamp fails to switch on, the read fails, and the later steps are
                 ' skipped.
                 If Not digipol.LampOffOn(1) Then
+                    Me.stage = stages.failed
+                    Me.errors = "Lamp failed to switch on"
                     Me.cancel = True
                 End If
                 lastLampOnSecs = warmupsecs
             End If
 
 
-            If lastLampOnSecs > 0 Then
+            If lastLampOnSecs > 0 And Not Me.cancel Then
                 Me.stage = stages.lightsourcewarming
                 Do While lastLampOnSecs > 0 And Not Me.cancel
                     Dim ts As New TimeSpan(lastLampOnSecs * TimeSpan.TicksPerSecond)
@@ -552,7 +554,7 @@ Partial Public Module modpolarimeter
         Dim index As Integer
         Dim eeprom As Byte()
         eeprom = New Byte(64) {}
-        Dim success As Boolean = False
+        Dim success As Boolean = True
         'close handles if open
         If ftdi_pol_handle <> 0 Then
             FT_Close(ftdi_pol_handle)
@@ -574,17 +576,22 @@ Partial Public Module modpolarimeter
             Dim eepromString As String
             eepromString = Encoding.ASCII.GetString(eeprom, 0, eeprom.Count - 1)
             Dim utfBytesArr As Byte() = System.Text.Encoding.ASCII.GetBytes(eepromString)
-            eepromString = System.Text.Encoding.ASCII.GetString(utfBytesArr, 0, Array.IndexOf(utfBytesArr, CByte(0)) - 1)
+            Dim nulindex As Integer = Array.IndexOf(utfBytesArr, CByte(0))
+            If nulindex < 0 Then nulindex = utfBytesArr.Length
+            eepromString = System.Text.Encoding.ASCII.GetString(utfBytesArr, 0, nulindex)
 
             ' A device is opened into whichever handle its serial number matches.
             If eepromString = instrument.ftdipolserialno Then
                 ftstatus = FT_Open(devices(index), ftdi_pol_handle)
+                If ftstatus <> FT_STATUS.FT_OK Then success = False
             End If
             If eepromString = instrument.ftditecserialno Then
                 ftstatus = FT_Open(devices(index), ftdi_tec_handle)
+                If ftstatus <> FT_STATUS.FT_OK Then success = False
             End If
             If eepromString = instrument.ftdirfidserialno Then
                 ftstatus = FT_Open(devices(index), ftdi_rfid_handle)
+                If ftstatus <> FT_STATUS.FT_OK Then success = False
             End If
 
         Next

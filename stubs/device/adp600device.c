@@ -88,11 +88,11 @@ struct link {
     int cmdlen, incmd;
 };
 
-/* Each serial is one character longer than the instrument database holds (modpolarimeter.vb). */
+/* Each serial is the one the instrument database holds (modpolarimeter.vb). */
 static struct link links[3] = {
-    { .desc = "FT232R USB UART", .serial = "POL0001A", .timeout = 3000 },
-    { .desc = "FT232R USB UART", .serial = "TEC0001A", .timeout = 3000 },
-    { .desc = "FT232R USB UART", .serial = "RFD0001A", .timeout = 3000 },
+    { .desc = "FT232R USB UART", .serial = "POL0001", .timeout = 3000 },
+    { .desc = "FT232R USB UART", .serial = "TEC0001", .timeout = 3000 },
+    { .desc = "FT232R USB UART", .serial = "RFD0001", .timeout = 3000 },
 };
 enum { POL, TEC, RFID };
 
