@@ -254,6 +254,7 @@ Public Module sqlcommon
             ' After the For loop col is one past the last index, so 3 fields give cols = 3. With
             ' no rows read it stays 0.
             cols = col
+            sql_reader.Close()
         End If
 
         Return ans
