@@ -247,7 +247,9 @@ Module stats
             If System.IO.File.Exists(stats_db) = False Then
                 Dim dbase As New SqlCeEngine(sqlConnectionString)
                 dbase.CreateDatabase()
-                createstatstables(stats_db)
+                createkeyactivitytable()
+                createreadingtable()
+                createusagetable()
             End If
 
             ' The connection is opened lazily by recordreading and closed after every reading.
