@@ -312,7 +312,7 @@ Public Structure structlang
             SQL.DB_Open(True, "\SDMemory\ADP600\Databases\" & "language.SDF", "DB_PASSWORD_PLACEHOLDER")
             ' i stays 0 when no row matches, so row 0 is used.
             For counter As Integer = 0 To UBound(availlang, 1)
-                If availlang(0, counter).ToUpper = selectedlanguage.ToUpper Then
+                If availlang(0, counter) IsNot Nothing AndAlso availlang(0, counter).ToUpper = selectedlanguage.ToUpper Then
                     i = counter
                     Exit For
                 End If
