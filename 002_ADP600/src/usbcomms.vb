@@ -64,6 +64,10 @@ Module usbcomms
             Return False
         End If
         status = WUSB_Init(deviceData)
+        If status = False Then
+            WUSB_ClosePort(deviceData)
+            Return False
+        End If
 
         ' set the timeouts
 
@@ -187,7 +191,10 @@ Module usbcomms
         data = System.Text.ASCIIEncoding.ASCII.GetBytes(outstring)
         sw.Start()
 
-        ' An empty string has no data(0), so this line throws.
+        ' An empty string has no data(0), so there is nothing to send.
+        If data.Length = 0 Then
+            Return True
+        End If
         WUSB_WriteData(deviceData, data(0), data.Length, lengthwrote)
 
         sw.Stop()
