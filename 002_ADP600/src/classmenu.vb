@@ -30,10 +30,10 @@ Public Class classmenu
     End Function
 
     ''' <summary>
-    ''' Shows a button's newly drawn bitmap and releases the one it replaces, unless that is
-    ''' bmquit or bmhome, which drawbuttons shares between every menu.
+    ''' Shows a newly drawn image (a button's, a chart's) in a picture box and releases the one it
+    ''' replaces, unless that is bmquit or bmhome, which drawbuttons shares between every menu.
     ''' </summary>
-    Public Sub showbutton(ByVal pic As PictureBox, ByVal bm As Image)
+    Public Sub showimage(ByVal pic As PictureBox, ByVal bm As Image)
         Dim oldimage As Image = pic.Image
         pic.Image = bm
         If oldimage IsNot Nothing AndAlso oldimage IsNot bmquit AndAlso oldimage IsNot bmhome Then oldimage.Dispose()

@@ -116,11 +116,7 @@ Public Class frmCollectRFMData
             g2.Dispose()
         End If
 
-        Dim oldprogressbm As Image = picProgress.Image
-        picProgress.Image = bm
-        If oldprogressbm IsNot Nothing Then
-            oldprogressbm.Dispose()
-        End If
+        menus.showimage(picProgress, bm)
 
         ' Finished closes the form on the UI thread because the worker thread must not touch the
         ' form.
@@ -147,11 +143,7 @@ Public Class frmCollectRFMData
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldbm As Image = picQuit.Image
-        picQuit.Image = bm
-        If oldbm IsNot Nothing Then
-            oldbm.Dispose()
-        End If
+        menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
@@ -160,11 +152,7 @@ Public Class frmCollectRFMData
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldbm As Image = picHome.Image
-        picHome.Image = bm
-        If oldbm IsNot Nothing Then
-            oldbm.Dispose()
-        End If
+        menus.showimage(picHome, bm)
     End Sub
 
     Private Sub updateOk(ByVal buttonstate As Integer)
@@ -173,11 +161,7 @@ Public Class frmCollectRFMData
         g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(16), 25, True, buttoncolouropt)
         g.Dispose()
-        Dim oldbm As Image = picOk.Image
-        picOk.Image = bm
-        If oldbm IsNot Nothing Then
-            oldbm.Dispose()
-        End If
+        menus.showimage(picOk, bm)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

@@ -349,9 +349,7 @@ skip:
             gr.Clear(settingsareabackcolour)
             drawsourcedata(gr, currentdisplay, 0)
             gr.Dispose()
-            Dim oldimage As Image = picSource.Image
-            picSource.Image = bmp
-            If oldimage IsNot Nothing Then oldimage.Dispose()
+            menus.showimage(picSource, bmp)
         End If
     End Sub
 

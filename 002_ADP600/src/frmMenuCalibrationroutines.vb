@@ -191,7 +191,7 @@ Partial Public Class frmMenuCalibration
         g = Graphics.FromImage(bitmap)
         g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, bitmap)
+        menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -202,7 +202,7 @@ Partial Public Class frmMenuCalibration
         g = Graphics.FromImage(bitmap)
         g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, bitmap)
+        menus.showimage(picHome, bitmap)
     End Sub
 
 #End Region

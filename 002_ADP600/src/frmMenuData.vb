@@ -382,7 +382,7 @@ Public Class frmMenuData
         g.Dispose()
         ' Button state 2 is drawn on MouseDown and 1 on MouseUp.
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, bitmap)
+        menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -393,7 +393,7 @@ Public Class frmMenuData
         Dim g As Graphics = Graphics.FromImage(bitmap)
         g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, bitmap)
+        menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, _

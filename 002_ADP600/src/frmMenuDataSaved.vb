@@ -241,9 +241,7 @@ Public Class frmMenuDataSaved
 
         drawiconbutton(btnbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = btnbmp
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, btnbmp)
 
     End Sub
 
@@ -254,9 +252,7 @@ Public Class frmMenuDataSaved
 
         drawiconbutton(btnbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = btnbmp
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, btnbmp)
 
     End Sub
 

@@ -117,7 +117,7 @@ Public Class frmMenuDataSavedOptions
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bmpg.Dispose()
-        menus.showbutton(picQuit, bmp)
+        menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -125,7 +125,7 @@ Public Class frmMenuDataSavedOptions
         Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bmpg.Dispose()
-        menus.showbutton(picHome, bmp)
+        menus.showimage(picHome, bmp)
     End Sub
 #End Region
 #Region "Menu Actions"

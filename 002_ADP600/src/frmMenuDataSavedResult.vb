@@ -434,9 +434,7 @@ remappresult:
         g = Graphics.FromImage(b)
         g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = b
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, b)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -447,9 +445,7 @@ remappresult:
         g = Graphics.FromImage(b)
         g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = b
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, b)
     End Sub
 
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown

@@ -204,9 +204,7 @@ Public Class frmMenuDataSyslog
         graphic = Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         graphic.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -216,9 +214,7 @@ Public Class frmMenuDataSyslog
         graphic = Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         graphic.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub uppressed()

@@ -203,9 +203,7 @@ Public Class frmMenuDataSyslogEvent
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphics.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
@@ -213,9 +211,7 @@ Public Class frmMenuDataSyslogEvent
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphics.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub updateComment(ByVal buttonstate As Integer)
@@ -230,9 +226,7 @@ Public Class frmMenuDataSyslogEvent
         End If
 
         graphics.Dispose()
-        Dim oldimage As Image = picComment.Image
-        picComment.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picComment, bitmap)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

@@ -345,7 +345,7 @@ Public Class frmMenuDataSyslogOptions
         drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         quitbitmapgraphics.Dispose()
         'Convert it to an icon
-        menus.showbutton(picQuit, quitBitmap)
+        menus.showimage(picQuit, quitBitmap)
 
     End Sub
 
@@ -358,7 +358,7 @@ Public Class frmMenuDataSyslogOptions
         homebitmapgraphics.Dispose()
 
         'Convert it to an icon
-        menus.showbutton(picHome, homeBitmap)
+        menus.showimage(picHome, homeBitmap)
 
     End Sub
 

@@ -375,7 +375,7 @@ Public Class frmMenuDataSyslogOptionsFilter
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         offg.Dispose()
-        globals.menus.showbutton(picQuit, offbmp)
+        globals.menus.showimage(picQuit, offbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -383,7 +383,7 @@ Public Class frmMenuDataSyslogOptionsFilter
         Dim offg As Graphics = Graphics.FromImage(offbmp)
         globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         offg.Dispose()
-        globals.menus.showbutton(picHome, offbmp)
+        globals.menus.showimage(picHome, offbmp)
     End Sub
 
 

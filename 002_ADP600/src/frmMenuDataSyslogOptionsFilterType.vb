@@ -256,7 +256,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        menus.showbutton(picQuit, tempbmp)
+        menus.showimage(picQuit, tempbmp)
 
     End Sub
 
@@ -266,7 +266,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        menus.showbutton(picHome, tempbmp)
+        menus.showimage(picHome, tempbmp)
 
     End Sub
 

@@ -259,7 +259,7 @@ Public Class frmMenuHelp
         ' State 2 is passed on press and 1 on release.
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         buttongraphics.Dispose()
-        menus.showbutton(picQuit, buttonbitmap)
+        menus.showimage(picQuit, buttonbitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -268,7 +268,7 @@ Public Class frmMenuHelp
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         buttongraphics.Dispose()
-        menus.showbutton(picHome, buttonbitmap)
+        menus.showimage(picHome, buttonbitmap)
     End Sub
 
     'Interface controls!!

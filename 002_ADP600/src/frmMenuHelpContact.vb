@@ -106,9 +106,7 @@ Public Class frmMenuHelpContact
         g = Graphics.FromImage(bm)
         g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldQuit As Image = picQuit.Image
-        picQuit.Image = bm
-        If oldQuit IsNot Nothing Then oldQuit.Dispose()
+        menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -117,9 +115,7 @@ Public Class frmMenuHelpContact
         g = Graphics.FromImage(bm)
         g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldHome As Image = picHome.Image
-        picHome.Image = bm
-        If oldHome IsNot Nothing Then oldHome.Dispose()
+        menus.showimage(picHome, bm)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

@@ -116,9 +116,7 @@ Public Class frmMenuHelpData
         drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
 
-        Dim oldimg As Image = picQuit.Image
-        picQuit.Image = img
-        If oldimg IsNot Nothing Then oldimg.Dispose()
+        menus.showimage(picQuit, img)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picvar As PictureBox)
         Dim img As New Bitmap(picvar.Width(), picvar.Height())
@@ -127,9 +125,7 @@ Public Class frmMenuHelpData
         drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
 
-        Dim oldimg As Image = picvar.Image
-        picvar.Image = img
-        If oldimg IsNot Nothing Then oldimg.Dispose()
+        menus.showimage(picvar, img)
     End Sub
 
     Private Sub updateAddInfo(ByVal buttonstate As Integer)
@@ -139,9 +135,7 @@ Public Class frmMenuHelpData
         drawiconbutton(img, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
         g.Dispose()
 
-        Dim oldimg As Image = picAddInfo.Image
-        picAddInfo.Image = img
-        If oldimg IsNot Nothing Then oldimg.Dispose()
+        menus.showimage(picAddInfo, img)
     End Sub
 
     Private Sub updatePrint(ByVal buttonstate As Integer)

@@ -123,9 +123,7 @@ Public Class frmMenuHelpPCSoftware
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        Dim oldImage As Image = Me.picQuit.Image
-        Me.picQuit.Image = bmp
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(Me.picQuit, bmp)
 
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
@@ -135,9 +133,7 @@ Public Class frmMenuHelpPCSoftware
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        Dim oldImage As Image = Me.picHome.Image
-        Me.picHome.Image = bmp
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(Me.picHome, bmp)
 
     End Sub
     Private Sub updateCopytoUSB(ByVal buttonstate As Integer)
@@ -147,9 +143,7 @@ Public Class frmMenuHelpPCSoftware
 
         drawiconbutton(bmp, buttonstate, lang.names(311), 21, True, buttoncolouropt)
         g.Dispose()
-        Dim oldImage As Image = Me.picCopytoUSB.Image
-        Me.picCopytoUSB.Image = bmp
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(Me.picCopytoUSB, bmp)
 
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

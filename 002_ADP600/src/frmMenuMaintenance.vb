@@ -247,7 +247,7 @@ Public Class frmMenuMaintenance
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphics.Dispose()
 
-        menus.showbutton(picQuit, bitmapButton)
+        menus.showimage(picQuit, bitmapButton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -259,7 +259,7 @@ Public Class frmMenuMaintenance
         drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphics.Dispose()
 
-        menus.showbutton(picHome, bitmapButton)
+        menus.showimage(picHome, bitmapButton)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, _

@@ -332,7 +332,7 @@ Public Class frmMenuMaintenanceBackup
         Dim g As Graphics = Graphics.FromImage(canvas)
         g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, canvas)
+        menus.showimage(picQuit, canvas)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -340,7 +340,7 @@ Public Class frmMenuMaintenanceBackup
         Dim g As Graphics = Graphics.FromImage(canvas)
         g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, canvas)
+        menus.showimage(picHome, canvas)
     End Sub
 
 #End Region

@@ -239,14 +239,14 @@ Public Class frmMenuMaintenanceDiagnostics
         Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         G.Dispose()
-        menus.showbutton(picQuit, bitmap)
+        menus.showimage(picQuit, bitmap)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         G.Dispose()
-        menus.showbutton(picHome, bitmap)
+        menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picHome.MouseDown

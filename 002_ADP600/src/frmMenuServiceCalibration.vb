@@ -326,7 +326,7 @@ Public Class frmMenuServiceCalibration
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picQuit, picbitmap)
+        menus.showimage(picQuit, picbitmap)
 
     End Sub
 
@@ -338,7 +338,7 @@ Public Class frmMenuServiceCalibration
 
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picHome, picbitmap)
+        menus.showimage(picHome, picbitmap)
 
     End Sub
 

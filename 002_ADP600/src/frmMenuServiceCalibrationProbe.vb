@@ -269,9 +269,7 @@ Public Class frmMenuServiceCalibrationProbe
 
         Next
 
-        Dim oldimage As Image = picChartProbe.Image
-        picChartProbe.Image = chartimage
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picChartProbe, chartimage)
         gframe.Dispose()
         p.Dispose()
         pstop.Dispose()

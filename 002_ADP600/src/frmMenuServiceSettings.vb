@@ -561,7 +561,7 @@ Partial Public Class frmMenuServiceSettings
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        menus.showbutton(picQuit, bm)
+        menus.showimage(picQuit, bm)
 
     End Sub
 
@@ -577,7 +577,7 @@ Partial Public Class frmMenuServiceSettings
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        menus.showbutton(picHome, bm)
+        menus.showimage(picHome, bm)
 
     End Sub
 

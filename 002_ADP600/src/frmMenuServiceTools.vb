@@ -335,14 +335,14 @@ Public Class frmMenuServiceTools
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, buttonbitmap)
+        menus.showimage(picQuit, buttonbitmap)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, buttonbitmap)
+        menus.showimage(picHome, buttonbitmap)
     End Sub
 
     ''' <summary>

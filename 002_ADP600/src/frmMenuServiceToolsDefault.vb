@@ -306,7 +306,7 @@ Public Class frmMenuServiceToolsDefault
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bitg.Dispose()
-        globals.menus.showbutton(picQuit, bit)
+        globals.menus.showimage(picQuit, bit)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -314,7 +314,7 @@ Public Class frmMenuServiceToolsDefault
         Dim bitg = Graphics.FromImage(bit)
         globals.drawiconbutton(bit, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bitg.Dispose()
-        globals.menus.showbutton(picHome, bit)
+        globals.menus.showimage(picHome, bit)
     End Sub
 
 

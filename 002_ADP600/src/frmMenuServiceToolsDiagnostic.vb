@@ -173,9 +173,7 @@ Public Class frmMenuServiceToolsDiagnostic
         End Select
 
         g1.Dispose()
-        Dim oldImage As Image = picProgress.Image
-        picProgress.Image = bitmap1
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picProgress, bitmap1)
     End Sub
 
     '------------------------------------------------
@@ -194,9 +192,7 @@ Public Class frmMenuServiceToolsDiagnostic
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g1.Dispose()
-        Dim oldImage As Image = picQuit.Image
-        picQuit.Image = bitmap1
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picQuit, bitmap1)
     End Sub
 
     '------------------------------------------------
@@ -213,9 +209,7 @@ Public Class frmMenuServiceToolsDiagnostic
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g1.Dispose()
-        Dim oldImage As Image = picHome.Image
-        picHome.Image = bitmap1
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picHome, bitmap1)
     End Sub
 
     '------------------------------------------------
@@ -232,9 +226,7 @@ Public Class frmMenuServiceToolsDiagnostic
         End If
         drawiconbutton(bitmap1, buttonstate, "PDF to USB", 10, True, buttoncolouropt)
         g1.Dispose()
-        Dim oldImage As Image = picRecord.Image
-        picRecord.Image = bitmap1
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picRecord, bitmap1)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

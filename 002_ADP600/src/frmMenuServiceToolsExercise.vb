@@ -101,9 +101,7 @@ Public Class frmMenuServiceToolsExercise
         drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         g.Dispose()
-        Dim oldquit As Image = picQuit.Image
-        picQuit.Image = bmpquit
-        If oldquit IsNot Nothing Then oldquit.Dispose()
+        menus.showimage(picQuit, bmpquit)
 
     End Sub
 
@@ -116,9 +114,7 @@ Public Class frmMenuServiceToolsExercise
         drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
         g.Dispose()
-        Dim oldhome As Image = picHome.Image
-        picHome.Image = bmphome
-        If oldhome IsNot Nothing Then oldhome.Dispose()
+        menus.showimage(picHome, bmphome)
 
     End Sub
 

@@ -58,13 +58,13 @@ Public Class frmMenuServiceToolsPolalign
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
         Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) : g.Dispose()
-        Dim oldImage As Image = picQuit.Image : picQuit.Image = bmp : If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picHome.Width, picHome.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
         Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) : g.Dispose()
-        Dim oldImage As Image = picHome.Image : picHome.Image = bmp : If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picHome, bmp)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

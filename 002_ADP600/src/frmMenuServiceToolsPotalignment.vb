@@ -104,9 +104,7 @@ Public Class frmMenuServiceToolsPotalignment
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         tempgraphics.Dispose()
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = tempbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, tempbitmap)
 
     End Sub
 
@@ -119,9 +117,7 @@ Public Class frmMenuServiceToolsPotalignment
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         tempgraphics.Dispose()
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = tempbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, tempbitmap)
 
     End Sub
 

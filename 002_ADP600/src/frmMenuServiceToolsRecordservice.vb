@@ -392,7 +392,7 @@ Public Class frmMenuServiceToolsRecordservice
         graphics = System.Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         graphics.Dispose()
-        globals.menus.showbutton(picQuit, bitmap)
+        globals.menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -401,7 +401,7 @@ Public Class frmMenuServiceToolsRecordservice
         graphics = System.Drawing.Graphics.FromImage(bitmap)
         globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         graphics.Dispose()
-        globals.menus.showbutton(picHome, bitmap)
+        globals.menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

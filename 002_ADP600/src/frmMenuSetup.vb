@@ -614,7 +614,7 @@ Public Class frmMenuSetup
         Dim iconG1 As Graphics = Graphics.FromImage(img1)
         iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) 'Quit
-        menus.showbutton(picQuit, img1)
+        menus.showimage(picQuit, img1)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -623,7 +623,7 @@ Public Class frmMenuSetup
         Dim iconG1 As Graphics = Graphics.FromImage(img1)
         iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'Home
-        menus.showbutton(picHome, img1)
+        menus.showimage(picHome, img1)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

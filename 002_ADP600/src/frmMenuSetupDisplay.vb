@@ -155,14 +155,14 @@ Public Class frmMenuSetupDisplay
         Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         G.Dispose()
-        menus.showbutton(picQuit, pic)
+        menus.showimage(picQuit, pic)
     End Sub
     Private Sub updateHomeButton(buttonstate As Integer, picHome As PictureBox)
         Dim pic As New Bitmap(picHome.Width, picHome.Height)
         Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         G.Dispose()
-        menus.showbutton(picHome, pic)
+        menus.showimage(picHome, pic)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown,

@@ -411,7 +411,7 @@ Public Class frmMenuSetupMethodItem
 		Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
 		drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 		g.Dispose()
-		menus.showbutton(picQuit, bm)
+		menus.showimage(picQuit, bm)
 	End Sub
 
 	Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -419,7 +419,7 @@ Public Class frmMenuSetupMethodItem
 		Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
 		drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 		g.Dispose()
-		menus.showbutton(picHome, bm)
+		menus.showimage(picHome, bm)
 	End Sub
 
 	Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

@@ -399,7 +399,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphicsobj.Dispose()
-        menus.showbutton(picQuit, butbmp)
+        menus.showimage(picQuit, butbmp)
 
     End Sub
 
@@ -410,7 +410,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphicsobj.Dispose()
-        menus.showbutton(picHome, butbmp)
+        menus.showimage(picHome, butbmp)
 
     End Sub
 

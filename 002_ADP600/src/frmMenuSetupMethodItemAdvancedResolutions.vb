@@ -200,7 +200,7 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picQuit, b)
+        menus.showimage(picQuit, b)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -208,7 +208,7 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
         Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(&H23), 14, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picHome, b)
+        menus.showimage(picHome, b)
     End Sub
 
 #Region "Windows Messages"

@@ -890,7 +890,7 @@ Public Class frmMenuSetupReading
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         imggfx.Dispose()
-        menus.showbutton(picQuit, bmp)
+        menus.showimage(picQuit, bmp)
 
     End Sub
 
@@ -901,7 +901,7 @@ Public Class frmMenuSetupReading
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         imggfx.Dispose()
-        menus.showbutton(picHome, bmp)
+        menus.showimage(picHome, bmp)
 
     End Sub
 

@@ -375,7 +375,7 @@ Public Class frmMenuSetupReadingScaleAlter
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bitmapgraphics.Dispose()
-        menus.showbutton(picQuit, quitbitmap) 'End of the buttons section
+        menus.showimage(picQuit, quitbitmap) 'End of the buttons section
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -384,7 +384,7 @@ Public Class frmMenuSetupReadingScaleAlter
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bitmapgraphics.Dispose()
-        menus.showbutton(picHome, homebitmap) 'End of the buttons section
+        menus.showimage(picHome, homebitmap) 'End of the buttons section
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown

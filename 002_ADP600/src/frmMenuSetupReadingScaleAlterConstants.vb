@@ -377,7 +377,7 @@ Public Class frmMenuSetupReadingScaleAlterConstants
         iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, iconstring)
+        menus.showimage(picQuit, iconstring)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picHome.Width, picHome.Height)
@@ -386,7 +386,7 @@ Public Class frmMenuSetupReadingScaleAlterConstants
         iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, iconstring)
+        menus.showimage(picHome, iconstring)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picHome.MouseDown, picQuit.MouseDown

@@ -363,7 +363,7 @@ Public Class frmMenuSetupRecording
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         m_graphics.Dispose()
 
-        menus.showbutton(picQuit, buttonimage)
+        menus.showimage(picQuit, buttonimage)
 
     End Sub
 
@@ -377,7 +377,7 @@ Public Class frmMenuSetupRecording
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         m_graphics.Dispose()
 
-        menus.showbutton(picHome, buttonimage)
+        menus.showimage(picHome, buttonimage)
 
     End Sub
     ''' <summary>

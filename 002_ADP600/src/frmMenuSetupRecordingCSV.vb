@@ -312,7 +312,7 @@ Public Class frmMenuSetupRecordingCSV
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
         'draws an icon vector on bitmap.
-        menus.showbutton(picQuit, bitmap)
+        menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -321,7 +321,7 @@ Public Class frmMenuSetupRecordingCSV
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
         'draws an icon vector on bitmap.
-        menus.showbutton(picHome, bitmap)
+        menus.showimage(picHome, bitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _

@@ -189,7 +189,7 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picQuit, tmpBitMap)
+        menus.showimage(picQuit, tmpBitMap)
 
     End Sub
 
@@ -199,7 +199,7 @@ Partial Public Class frmMenuSetupRecordingPorts
         Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picHome, tmpBitMap)
+        menus.showimage(picHome, tmpBitMap)
 
     End Sub
 

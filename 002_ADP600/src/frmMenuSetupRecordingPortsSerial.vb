@@ -245,7 +245,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        menus.showbutton(picQuit, bitmap)
+        menus.showimage(picQuit, bitmap)
         g.Dispose()
 
     End Sub
@@ -256,7 +256,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'home menu (35)
 
-        menus.showbutton(picHome, bitmap)
+        menus.showimage(picHome, bitmap)
         g.Dispose()
 
     End Sub

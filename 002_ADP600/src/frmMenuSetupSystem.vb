@@ -428,7 +428,7 @@ Public Class frmMenuSetupSystem
         Dim quitgfx As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        menus.showbutton(picQuit, quitbitmap)
+        menus.showimage(picQuit, quitbitmap)
         quitgfx.Dispose()
     End Sub
 
@@ -437,7 +437,7 @@ Public Class frmMenuSetupSystem
         Dim homegfx As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        menus.showbutton(picHome, homebitmap)
+        menus.showimage(picHome, homebitmap)
         homegfx.Dispose()
     End Sub
 

@@ -202,7 +202,7 @@ Public Class frmMenuSetupSystemTime
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
-        globals.menus.showbutton(picQuit, iconbmp)
+        globals.menus.showimage(picQuit, iconbmp)
 
     End Sub
 
@@ -216,7 +216,7 @@ Public Class frmMenuSetupSystemTime
         globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
-        globals.menus.showbutton(picHome, iconbmp)
+        globals.menus.showimage(picHome, iconbmp)
 
     End Sub
 

@@ -282,14 +282,14 @@ Public Class frmMenuSetupUsersRights
         Dim g As Graphics = Graphics.FromImage(picQuit_)
         drawiconbutton(picQuit_, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picQuit, picQuit_)
+        menus.showimage(picQuit, picQuit_)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picHome_ As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(picHome_)
         drawiconbutton(picHome_, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         g.Dispose()
-        menus.showbutton(picHome, picHome_)
+        menus.showimage(picHome, picHome_)
     End Sub
 #End Region
 

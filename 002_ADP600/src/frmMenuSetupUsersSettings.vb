@@ -422,7 +422,7 @@ Public Class frmMenuSetupUsersSettings
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         img.Dispose()
-        menus.showbutton(picQuit, imbbmp)
+        menus.showimage(picQuit, imbbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
@@ -430,7 +430,7 @@ Public Class frmMenuSetupUsersSettings
         Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         img.Dispose()
-        menus.showbutton(picHome, imbbmp)
+        menus.showimage(picHome, imbbmp)
     End Sub
 
 #End Region

@@ -350,7 +350,7 @@ Public Class frmMenuSetupUsersUser
         imagegraphic = Graphics.FromImage(newimage)
         drawiconbutton(newimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         imagegraphic.Dispose()
-        menus.showbutton(picQuit, newimage)
+        menus.showimage(picQuit, newimage)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -359,7 +359,7 @@ Public Class frmMenuSetupUsersUser
         imagegraphic = Graphics.FromImage(newimage)
         drawiconbutton(newimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         imagegraphic.Dispose()
-        menus.showbutton(picHome, newimage)
+        menus.showimage(picHome, newimage)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

@@ -152,9 +152,7 @@ Public Class frmMenuSetupUsersUserInfo
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         graphicFromPDF.Dispose()
-        Dim oldImage As Image = picQuit.Image
-        picQuit.Image = outputBMP
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picQuit, outputBMP)
 
     End Sub
 
@@ -165,9 +163,7 @@ Public Class frmMenuSetupUsersUserInfo
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         graphicFromPDF.Dispose()
-        Dim oldImage As Image = picHome.Image
-        picHome.Image = outputBMP
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        menus.showimage(picHome, outputBMP)
 
     End Sub
 

@@ -129,9 +129,7 @@ Public Class frmMenuSetupWizard
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         g.Dispose()
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picQuit, b)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
@@ -140,9 +138,7 @@ Public Class frmMenuSetupWizard
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picHome, b)
     End Sub
 
     Private Sub updateLang(ByVal buttonstate As Integer)
@@ -156,9 +152,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(284), 1, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picLang.Image
-        picLang.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picLang, b)
 
     End Sub
 
@@ -173,9 +167,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogsnext(475, 1), 2, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picCopyToUSB.Image
-        picCopyToUSB.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picCopyToUSB, b)
     End Sub
     Private Sub updateClock(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picClock.Width, picClock.Height)
@@ -188,9 +180,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(285), 3, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picClock.Image
-        picClock.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picClock, b)
     End Sub
 
     Private Sub updateNormal(ByVal buttonstate As Integer)
@@ -209,9 +199,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(286), 4, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picNormal.Image
-        picNormal.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picNormal, b)
 
     End Sub
 
@@ -226,9 +214,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(287), 5, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picRecord.Image
-        picRecord.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picRecord, b)
     End Sub
 
     Private Sub updateUser(ByVal buttonstate As Integer)
@@ -242,9 +228,7 @@ Public Class frmMenuSetupWizard
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(465), 6, ftmenubutton, 20, Nothing)
 
         g.Dispose()
-        Dim oldimage As Image = picUser.Image
-        picUser.Image = b
-        If (oldimage IsNot Nothing) Then oldimage.Dispose()
+        menus.showimage(picUser, b)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

@@ -141,9 +141,7 @@ Public Class frmUnlockScreen
         Next
         gr.DrawString("Serial No: " + instrument.serialno, ftmenuvalue, sbtextonform, 300, 135)
         gr.Dispose()
-        Dim oldimg As Image = picData.Image
-        picData.Image = bm
-        If oldimg IsNot Nothing Then oldimg.Dispose()
+        menus.showimage(picData, bm)
     End Sub
     Private Sub picLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLeft.MouseDown
         updateLeftButton(2)

@@ -207,9 +207,7 @@ Partial Public Class frm_UIDateTimeEntry
         Next
 
         tg.Dispose()
-        Dim olddata As Image = picData.Image
-        picData.Image = tempbmp
-        If olddata IsNot Nothing Then olddata.Dispose()
+        menus.showimage(picData, tempbmp)
     End Sub
 
     Private Sub picLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLeft.MouseDown
@@ -339,9 +337,7 @@ Partial Public Class frm_UIDateTimeEntry
 
         tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        Dim oldquit As Image = picQuit.Image
-        picQuit.Image = tempbmp
-        If oldquit IsNot Nothing Then oldquit.Dispose()
+        menus.showimage(picQuit, tempbmp)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
@@ -350,9 +346,7 @@ Partial Public Class frm_UIDateTimeEntry
 
         tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        Dim oldhome As Image = picHome.Image
-        picHome.Image = tempbmp
-        If oldhome IsNot Nothing Then oldhome.Dispose()
+        menus.showimage(picHome, tempbmp)
     End Sub
 
     Private Sub updateSelect(ByVal buttonstate As Integer)

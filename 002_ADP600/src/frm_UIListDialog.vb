@@ -508,9 +508,7 @@ Public Class frm_UIListDialog
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         gr.Dispose()
 
-        Dim oldbm As Image = picQuit.Image
-        picQuit.Image = bm
-        If oldbm IsNot Nothing Then oldbm.Dispose()
+        menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -520,9 +518,7 @@ Public Class frm_UIListDialog
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         gr.Dispose()
 
-        Dim oldbm As Image = picHome.Image
-        picHome.Image = bm
-        If oldbm IsNot Nothing Then oldbm.Dispose()
+        menus.showimage(picHome, bm)
 
     End Sub
 

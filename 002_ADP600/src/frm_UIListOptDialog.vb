@@ -526,9 +526,7 @@ Public Class frm_UIListOptDialog
         Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), &H17S, True, buttoncolouropt)
         buttiongraphics.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, buttonbitmap)
     End Sub
 
 
@@ -537,9 +535,7 @@ Public Class frm_UIListOptDialog
         Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), &HES, True, buttoncolouropt)
         buttiongraphics.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, buttonbitmap)
     End Sub
 
 
@@ -558,9 +554,7 @@ Public Class frm_UIListOptDialog
         End If
 
         buttiongraphics.Dispose()
-        Dim oldimage As Image = pic.Image
-        pic.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(pic, buttonbitmap)
     End Sub
 
 
@@ -581,9 +575,7 @@ Public Class frm_UIListOptDialog
         End If
 
         buttiongraphics.Dispose()
-        Dim oldimage As Image = pic.Image
-        pic.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(pic, buttonbitmap)
     End Sub
 
 

@@ -184,7 +184,7 @@ Public Class frm_UIMenuTemplate
         Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         dg.Dispose()
-        menus.showbutton(picQuit, drawbutton)
+        menus.showimage(picQuit, drawbutton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -192,7 +192,7 @@ Public Class frm_UIMenuTemplate
         Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         dg.Dispose()
-        menus.showbutton(picHome, drawbutton)
+        menus.showimage(picHome, drawbutton)
     End Sub
 
     ''' <summary>

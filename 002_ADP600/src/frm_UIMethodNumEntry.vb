@@ -301,11 +301,7 @@ Public Class frm_UIMethodNumEntry
                         tempg.DrawImage(methods.items(tempmethod).idbitmap, 3, 3)
                         tempg.Dispose()
 
-                        Dim oldimage As Image = picMethodPicture.Image
-                        picMethodPicture.Image = tempbitmap
-                        If oldimage IsNot Nothing Then
-                            oldimage.Dispose()
-                        End If
+                        menus.showimage(picMethodPicture, tempbitmap)
                     Else
                         picMethodPicture.Visible = False
                     End If

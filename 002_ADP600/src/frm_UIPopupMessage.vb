@@ -253,9 +253,7 @@ Public Class frm_UIPopupMessage
         gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         gx.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bm
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picQuit, bm)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As Bitmap, gx As Graphics
@@ -263,9 +261,7 @@ Public Class frm_UIPopupMessage
         gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         gx.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bm
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        menus.showimage(picHome, bm)
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
         keydownvalue = 27

@@ -193,9 +193,7 @@ Public Class frmMenuDataSavedResultSignatures
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         bmg.Dispose()
-        Dim oldbm As Image = picQuit.Image
-        picQuit.Image = bufbm
-        If oldbm IsNot Nothing Then oldbm.Dispose()
+        menus.showimage(picQuit, bufbm)
 
     End Sub
 
@@ -210,9 +208,7 @@ Public Class frmMenuDataSavedResultSignatures
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         bmg.Dispose()
-        Dim oldbm As Image = picHome.Image
-        picHome.Image = bufbm
-        If oldbm IsNot Nothing Then oldbm.Dispose()
+        menus.showimage(picHome, bufbm)
 
     End Sub
 
@@ -253,9 +249,7 @@ Public Class frmMenuDataSavedResultSignatures
         ' current user and signatures.
         drawiconbutton(bufbm, buttonstate, lang.names(386), 37, True, buttoncolouropt)
         bmg.Dispose()
-        Dim oldbm As Image = picSign.Image
-        picSign.Image = bufbm
-        If oldbm IsNot Nothing Then oldbm.Dispose()
+        menus.showimage(picSign, bufbm)
 
     End Sub
 

@@ -2168,7 +2168,7 @@ Partial Friend Module globals
     Public Sub drawmenuiconquitbutton(ByRef picTarget As PictureBox, ByVal buttonicon As Integer, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal text As String, ByRef ft As Font, ByVal padding As Integer)
         Dim bm As New Bitmap(picTarget.Width, picTarget.Height)
         drawmenuiconbutton(bm, buttonicon, colour, buttonstate, text, "", ft, padding)
-        menus.showbutton(picTarget, bm)
+        menus.showimage(picTarget, bm)
     End Sub
 
     ''' <summary>
