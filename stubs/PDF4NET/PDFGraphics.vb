@@ -62,7 +62,7 @@ Namespace O2S.Components.PDF4NET.Graphics
         BaselineCenter
         BaselineRight
         BottomCenter
-        ' the report sections of classpdfoutput.3.vb put a heading at currY and its rule 1.5 mm below it,
+        ' the report sections of classpdfoutput.ReadInfo.vb put a heading at currY and its rule 1.5 mm below it,
         ' as the other reports do with MiddleLeft
         vbaLeft = MiddleLeft
     End Enum
