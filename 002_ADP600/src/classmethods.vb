@@ -973,23 +973,23 @@ Public Class classmethods
         'Removes a method from the list and also from the database if it exists
 
         Dim methodtodelete As Integer
-        Dim tmpcrap As Integer
+        Dim removedindex As Integer
 
 
         ' findindex returns -1 for an unknown name, and Item(-1) throws, so the name must exist.
         ' The row key i is read before the item leaves the list.
-        tmpcrap = methods.findindex(methodname)
-        methodtodelete = methods.items.Item(tmpcrap).i
-        methods.items.Remove(methods.items.Item(tmpcrap))
+        removedindex = methods.findindex(methodname)
+        methodtodelete = methods.items.Item(removedindex).i
+        methods.items.Remove(methods.items.Item(removedindex))
 
         DB_Open(True, "\SDMemory\ADP600\Databases\CONFIG.SDF", "<db-password>")
         Remove_From_Table("methods", "i", methodtodelete.ToString)
         DB_Open(False, "", "")
         ' Keeps selected pointing at the same method: removing index 3 while 5 is selected makes
         ' it 4. Removing the selected method itself picks a new selection.
-        If tmpcrap = methods.selected Then
+        If removedindex = methods.selected Then
             initselectedmethod()
-        ElseIf tmpcrap < methods.selected Then
+        ElseIf removedindex < methods.selected Then
             methods.selected = methods.selected - 1
         End If
 

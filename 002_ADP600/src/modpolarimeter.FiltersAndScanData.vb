@@ -179,15 +179,15 @@ Partial Public Module modpolarimeter
         ''' </summary>
         Public Sub initialise(Optional customconfig As String = "")
             'Here we decide which filters should be used.
-            Dim z325() As String = {"ADP660"}
-            Dim z365() As String = {"ADP622", "ADP650", "ADP660", "ADP663"}
-            Dim z405() As String = {"ADP640", "ADP650", "ADP660", "ADP663"}
-            Dim z436() As String = {"ADP640", "ADP650", "ADP660", "ADP663"}
-            Dim z546() As String = {"ADP620", "ADP640", "ADP650", "ADP660", "ADP663"}
-            Dim z589() As String = {"ADP610", "ADP620", "ADP622", "ADP640", "ADP650", "ADP660", "ADP663", "ADS610", "ADS620", "ADS622"}
-            Dim z633() As String = {"ADP663"}
-            Dim z880() As String = {"ADS620"}
-            Dim z882() As String = {"ADS622"}
+            Dim modelswith325() As String = {"ADP660"}
+            Dim modelswith365() As String = {"ADP622", "ADP650", "ADP660", "ADP663"}
+            Dim modelswith405() As String = {"ADP640", "ADP650", "ADP660", "ADP663"}
+            Dim modelswith436() As String = {"ADP640", "ADP650", "ADP660", "ADP663"}
+            Dim modelswith546() As String = {"ADP620", "ADP640", "ADP650", "ADP660", "ADP663"}
+            Dim modelswith589() As String = {"ADP610", "ADP620", "ADP622", "ADP640", "ADP650", "ADP660", "ADP663", "ADS610", "ADS620", "ADS622"}
+            Dim modelswith633() As String = {"ADP663"}
+            Dim modelswith880() As String = {"ADS620"}
+            Dim modelswith882() As String = {"ADS622"}
 
             'fine, add in existing filters
             items.Clear()
@@ -198,43 +198,43 @@ Partial Public Module modpolarimeter
             If customconfig <> "" Then
                 configarray = customconfig.Split(",")
                 If configarray.Contains("882") Then
-                    add690filter(z882)
+                    add690filter(modelswith882)
                 End If
                 If configarray.Contains("880") Then
-                    add690filter(z880)
+                    add690filter(modelswith880)
                 End If
                 If configarray.Contains("633") Then
-                    add690filter(z633)
+                    add690filter(modelswith633)
                 End If
                 If configarray.Contains("589") Then
-                    add690filter(z589)
+                    add690filter(modelswith589)
                 End If
                 If configarray.Contains("546") Then
-                    add690filter(z546)
+                    add690filter(modelswith546)
                 End If
                 If configarray.Contains("436") Then
-                    add690filter(z436)
+                    add690filter(modelswith436)
                 End If
                 If configarray.Contains("405") Then
-                    add690filter(z405)
+                    add690filter(modelswith405)
                 End If
                 If configarray.Contains("365") Then
-                    add690filter(z365)
+                    add690filter(modelswith365)
                 End If
                 If configarray.Contains("325") Then
-                    add690filter(z325)
+                    add690filter(modelswith325)
                 End If
             End If
             'add the default filters
-            If z589.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(589))
-            If z882.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(882))
-            If z880.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(880))
-            If z633.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(633))
-            If z546.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(546))
-            If z436.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(436))
-            If z405.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(405))
-            If z365.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(365))
-            If z325.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(325))
+            If modelswith589.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(589))
+            If modelswith882.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(882))
+            If modelswith880.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(880))
+            If modelswith633.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(633))
+            If modelswith546.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(546))
+            If modelswith436.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(436))
+            If modelswith405.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(405))
+            If modelswith365.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(365))
+            If modelswith325.Contains(globals.instrument.model) Then items.Add(New classDigiFilter(325))
 
             ' Saving here overwrites the stored filters table, including any position or steps
             ' values edited there, with the built-in defaults.
