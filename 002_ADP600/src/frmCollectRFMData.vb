@@ -28,7 +28,6 @@ Public Class frmCollectRFMData
     Private progress As enumProgress = enumProgress.idle
 
     Private Sub frmCollectRFMData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim g As Graphics = Me.CreateGraphics
         progress = enumProgress.idle
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -45,7 +44,6 @@ Public Class frmCollectRFMData
         timerUpdateHeader.Enabled = True
 
         timerUpdateProgress.Enabled = False
-        g.Dispose()
     End Sub
 
     Private Sub frmCollectRFMData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -138,29 +136,20 @@ Public Class frmCollectRFMData
     ''' Button states as used here: 0 while a reading runs, 1 idle, 2 pressed.
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer)
-        Dim g As Graphics
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
-        Dim g As Graphics
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picHome, bm)
     End Sub
 
     Private Sub updateOk(ByVal buttonstate As Integer)
-        Dim g As Graphics
         Dim bm As New Bitmap(picOk.Width, picOk.Height)
-        g = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(16), 25, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picOk, bm)
     End Sub
 

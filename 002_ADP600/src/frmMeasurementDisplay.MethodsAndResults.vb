@@ -359,13 +359,11 @@ skip:
     Private Sub saveorprintresult()
         Dim cancelled As Boolean
         Dim prnpos As Date
-        Dim gr As Graphics
         Dim result_count As Integer
         Dim expl As String
         Dim tempMD5Hash() As Byte
 
         prnpos = Now()
-        gr = Me.CreateGraphics
         cancelled = False
         If config.record.mode = 2 Then
             expl = lang.dialogs(24)
@@ -428,7 +426,6 @@ skip:
         End If
         ' remove discreet indication on last save button touched
         picPopup.Visible = False
-        gr.Dispose()
     End Sub
 
 #Region "Timers"

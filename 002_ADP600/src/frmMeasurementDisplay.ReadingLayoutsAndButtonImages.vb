@@ -353,13 +353,9 @@ Partial Public Class frmMeasurementDisplay
 
 
     Private Sub updateMethodButton(ByVal buttonstate As Integer)
-        Dim g As Graphics
         Dim line1, line2 As String
         Dim BM As Bitmap = Nothing
         Dim index As Integer
-
-        g = Graphics.FromImage(bmMethod)
-        g.Dispose()
 
         ' With saved 0 or 3 the button shows the selected method. Otherwise it shows the method of
         ' the displayed result, found by name; if no method has that name the button gets no
@@ -388,9 +384,6 @@ Partial Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub updateDataButton(ByVal buttonstate As Integer)
-        Dim g As Graphics
-        g = Graphics.FromImage(bmData)
-        g.Dispose()
         drawiconbutton(bmData, buttonstate, lang.names(278), 34, True, 7) 'data
 
         'update
@@ -567,15 +560,11 @@ Partial Public Class frmMeasurementDisplay
     Private Sub TimerHalfSecond_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerHalfSecond.Tick
         ' Polls all command sources each tick, so a command from each of serial, TCP and USB can
         ' be served in one tick.
-        Dim g As Graphics
         Dim exportschispe, exportsavedresultsspe, exportcalspe As Boolean
 
         exportschispe = False
         exportsavedresultsspe = False
         exportcalspe = False
-
-        g = Me.CreateGraphics()
-        g.Dispose()
 
         '------------------------------------------------------------------------------------------------------
         'serial interface

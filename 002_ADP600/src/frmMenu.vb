@@ -276,22 +276,18 @@ Public Class frmMenu
     End Sub
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
-        Dim gg As Graphics
 
         'Quit Button ----------------------------------
 
         Dim quitmenubutton As New Bitmap(picQuit.Width, picQuit.Height)
-        gg = Graphics.FromImage(quitmenubutton)
         globals.drawiconbutton(quitmenubutton, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         picQuit.Image = quitmenubutton
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
-        Dim gg As Graphics
 
         'HOME Button -----------------------------------
         Dim homemenubutton As New Bitmap(picHome.Width, picHome.Height)
-        gg = Graphics.FromImage(homemenubutton)
         globals.drawiconbutton(homemenubutton, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         picHome.Image = homemenubutton
     End Sub

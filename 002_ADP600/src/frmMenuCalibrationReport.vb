@@ -76,16 +76,12 @@ Public Class frmMenuCalibrationReport
   ''' </summary>
   Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picQuit.Width, picQuit.Height)
-    Dim g As Graphics = Graphics.FromImage(buttonBitmap)
-    g.Dispose()
     drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
     picQuit.Image = buttonBitmap
   End Sub
 
   Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picHome.Width, picHome.Height)
-    Dim g As Graphics = Graphics.FromImage(buttonBitmap)
-    g.Dispose()
     drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
     picHome.Image = buttonBitmap
   End Sub

@@ -185,22 +185,16 @@ Partial Public Class frmMenuCalibration
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bitmap As Bitmap
-        Dim g As Graphics
         'Back button creation
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        g = Graphics.FromImage(bitmap)
-        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmap As Bitmap
-        Dim g As Graphics
         'Home button creation
         bitmap = New Bitmap(picHome.Width, picHome.Height)
-        g = Graphics.FromImage(bitmap)
-        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, bitmap)
     End Sub

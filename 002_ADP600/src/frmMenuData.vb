@@ -378,8 +378,6 @@ Public Class frmMenuData
         ' Update Quit button state
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
-        g.Dispose()
         ' Button state 2 is drawn on MouseDown and 1 on MouseUp.
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, bitmap)
@@ -390,8 +388,6 @@ Public Class frmMenuData
         ' Update Home button state
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
-        g.Dispose()
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, bitmap)
     End Sub

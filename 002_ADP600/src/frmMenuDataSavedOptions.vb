@@ -114,17 +114,13 @@ Public Class frmMenuDataSavedOptions
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        bmpg.Dispose()
         menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim bmpg As Graphics = Graphics.FromImage(bmp)
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        bmpg.Dispose()
         menus.showimage(picHome, bmp)
     End Sub
 #End Region

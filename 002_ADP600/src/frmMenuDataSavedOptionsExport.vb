@@ -224,14 +224,11 @@ Public Class frmMenuDataSavedOptionsExport
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As Bitmap
-        Dim gr As Graphics
 
         bm = New Bitmap(picQuit.Width, picQuit.Height)
-        gr = Graphics.FromImage(bm)
 
         ' Button state 2 is drawn on press and 1 on release, as the mouse handlers pass them.
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        gr.Dispose()
 
         picQuit.Image = bm
         If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
@@ -240,13 +237,10 @@ Public Class frmMenuDataSavedOptionsExport
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As Bitmap
-        Dim gr As Graphics
 
         bm = New Bitmap(picHome.Width, picHome.Height)
-        gr = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        gr.Dispose()
 
         picHome.Image = bm
         If homebitmap IsNot Nothing Then homebitmap.Dispose()

@@ -389,15 +389,11 @@ Public Class frmMenuDataSavedOptionsFilter
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim tempg As Graphics = Graphics.FromImage(tempbitmap)
-        tempg.Dispose()
         drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = tempbitmap
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim tempg As Graphics = Graphics.FromImage(tempbitmap)
-        tempg.Dispose()
         drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = tempbitmap
     End Sub

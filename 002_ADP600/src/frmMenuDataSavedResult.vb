@@ -427,23 +427,17 @@ remappresult:
     ''' state change.
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
-        Dim g As Graphics
         Dim b As Bitmap
 
         b = New Bitmap(picQuit.Width, picQuit.Height)
-        g = Graphics.FromImage(b)
-        g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, b)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
-        Dim g As Graphics
         Dim b As Bitmap
 
         b = New Bitmap(picHome.Width, picHome.Height)
-        g = Graphics.FromImage(b)
-        g.Dispose()
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, b)
     End Sub

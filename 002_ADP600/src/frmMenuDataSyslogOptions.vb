@@ -340,10 +340,8 @@ Public Class frmMenuDataSyslogOptions
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         'Read the BitMap image
         Dim quitBitmap As New System.Drawing.Bitmap(picQuit.Width, picQuit.Height)
-        Dim quitbitmapgraphics As System.Drawing.Graphics = Graphics.FromImage(quitBitmap)
 
         drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        quitbitmapgraphics.Dispose()
         'Convert it to an icon
         menus.showimage(picQuit, quitBitmap)
 
@@ -352,10 +350,8 @@ Public Class frmMenuDataSyslogOptions
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         'Read the BitMap image
         Dim homeBitmap As New System.Drawing.Bitmap(picHome.Width, picHome.Height)
-        Dim homebitmapgraphics As System.Drawing.Graphics = Graphics.FromImage(homeBitmap)
 
         drawiconbutton(homeBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        homebitmapgraphics.Dispose()
 
         'Convert it to an icon
         menus.showimage(picHome, homeBitmap)

@@ -254,20 +254,16 @@ Public Class frmMenuHelp
     'update the quit button
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
         ' State 2 is passed on press and 1 on release.
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        buttongraphics.Dispose()
         menus.showimage(picQuit, buttonbitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        buttongraphics.Dispose()
         menus.showimage(picHome, buttonbitmap)
     End Sub
 

@@ -102,18 +102,12 @@ Public Class frmMenuHelpContact
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(bm)
-        g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(bm)
-        g.Dispose()
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, bm)
     End Sub

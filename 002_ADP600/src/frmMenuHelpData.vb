@@ -111,29 +111,23 @@ Public Class frmMenuHelpData
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim img As New Bitmap(picQuit.Width(), picQuit.Height())
-        Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
 
         menus.showimage(picQuit, img)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picvar As PictureBox)
         Dim img As New Bitmap(picvar.Width(), picvar.Height())
-        Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
 
         menus.showimage(picvar, img)
     End Sub
 
     Private Sub updateAddInfo(ByVal buttonstate As Integer)
         Dim img As New Bitmap(picAddInfo.Width(), picAddInfo.Height())
-        Dim g As Graphics = Graphics.FromImage(img)
 
         drawiconbutton(img, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
-        g.Dispose()
 
         menus.showimage(picAddInfo, img)
     End Sub

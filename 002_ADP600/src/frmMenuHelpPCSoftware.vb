@@ -18,8 +18,6 @@ Public Class frmMenuHelpPCSoftware
         timerIdleExit.Enabled = False
     End Sub
     Private Sub frmMenuToolsSyslogOptionsEvent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim g As Graphics = Me.CreateGraphics
-        g.Dispose()
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
         updateQuit(1)
@@ -119,30 +117,24 @@ Public Class frmMenuHelpPCSoftware
     Private Sub updateQuit(ByVal buttonstate As Integer)
 
         Dim bmp As Bitmap = New Bitmap(Me.picQuit.Width, Me.picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(Me.picQuit, bmp)
 
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
 
         Dim bmp As Bitmap = New Bitmap(Me.picHome.Width, Me.picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(Me.picHome, bmp)
 
     End Sub
     Private Sub updateCopytoUSB(ByVal buttonstate As Integer)
 
         Dim bmp As Bitmap = New Bitmap(Me.picCopytoUSB.Width, Me.picCopytoUSB.Height)
-        Dim g As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.names(311), 21, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(Me.picCopytoUSB, bmp)
 
     End Sub

@@ -329,16 +329,12 @@ Public Class frmMenuMaintenanceBackup
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim canvas As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(canvas)
-        g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, canvas)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim canvas As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(canvas)
-        g.Dispose()
         drawiconbutton(canvas, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, canvas)
     End Sub

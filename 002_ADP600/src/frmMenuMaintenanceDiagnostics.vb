@@ -236,16 +236,12 @@ Public Class frmMenuMaintenanceDiagnostics
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        G.Dispose()
         menus.showimage(picQuit, bitmap)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim G As Graphics = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        G.Dispose()
         menus.showimage(picHome, bitmap)
     End Sub
 

@@ -28,22 +28,16 @@ Public Class frmMenuMaintenanceService
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bitmapbutton As Bitmap
-        Dim gquit As Graphics
 
         bitmapbutton = New Bitmap(picQuit.Width, picQuit.Height)
-        gquit = Graphics.FromImage(bitmapbutton)
-        gquit.Dispose()
         drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bitmapbutton
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmapbutton As Bitmap
-        Dim gquit As Graphics
 
         bitmapbutton = New Bitmap(picHome.Width, picHome.Height)
-        gquit = Graphics.FromImage(bitmapbutton)
-        gquit.Dispose()
         drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bitmapbutton
     End Sub

@@ -243,23 +243,17 @@ Public Class frmMenuService
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         ' A new bitmap is created on every press or release.
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim buttongraphic As Graphics
-        buttongraphic = Graphics.FromImage(buttonbitmap)
         ' draw background
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        buttongraphic.Dispose()
         picQuit.Image = buttonbitmap
         If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
         lastquitbitmap = buttonbitmap
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim buttongraphic As Graphics
-        buttongraphic = Graphics.FromImage(buttonbitmap)
 
         ' draw background
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        buttongraphic.Dispose()
         picHome.Image = buttonbitmap
         If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
         lasthomebitmap = buttonbitmap

@@ -319,25 +319,17 @@ Public Class frmMenuServiceCalibration
     End Sub
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
-        Dim g As Graphics
         Dim picbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        g = Graphics.FromImage(picbitmap)
-
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picQuit, picbitmap)
 
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
-        Dim g As Graphics
         Dim picbitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        g = Graphics.FromImage(picbitmap)
-
         Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picHome, picbitmap)
 
     End Sub

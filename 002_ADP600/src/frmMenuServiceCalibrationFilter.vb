@@ -339,9 +339,7 @@ Public Class frmMenuServiceCalibrationFilter
     ''' <remarks></remarks>
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
-        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) ' annuleren / cancel
         picQuit.Image = buttonbitmap
     End Sub
@@ -353,9 +351,7 @@ Public Class frmMenuServiceCalibrationFilter
     ''' <remarks></remarks>
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim buttongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
-        buttongraphics.Dispose()
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'niveau 1
         picHome.Image = buttonbitmap
     End Sub

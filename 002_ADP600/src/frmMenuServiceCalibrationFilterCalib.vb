@@ -220,19 +220,13 @@ Public Class frmMenuServiceCalibrationFilterCalib
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmpbutton As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(bmpbutton)
         globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(1), 23, True, globals.buttoncolouropt)
-        g.Dispose()
         picQuit.Image = bmpbutton
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmpbutton As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(bmpbutton)
         globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(35), 14, True, globals.buttoncolouropt)
-        g.Dispose()
         picHome.Image = bmpbutton
     End Sub
 

@@ -41,8 +41,6 @@ Public Class frmMenuServiceCalibrationProbe
     End Sub
 
     Private Sub frmMenuHelp_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim gr As Graphics = Me.CreateGraphics
-        gr.Dispose()
         Me.BackColor = globals.mainbackcolour
         picSeparator.BackColor = globals.separatorcolor
         panelOptions.BackColor = globals.mainbackcolour
@@ -90,10 +88,8 @@ Public Class frmMenuServiceCalibrationProbe
 #Region "quit/home"
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim picQuitimage As Bitmap
-        Dim gframe As Graphics
 
         picQuitimage = New Bitmap(picQuit.Width, picQuit.Height)
-        gframe = Graphics.FromImage(picQuitimage)
 
         ' Called with 1 at load and with 2 while the button is pressed.
         globals.drawiconbutton(picQuitimage, buttonstate, lang.keyrefs(1), 23, True, globals.buttoncolouropt)
@@ -102,10 +98,8 @@ Public Class frmMenuServiceCalibrationProbe
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picHomeimage As Bitmap
-        Dim gframe As Graphics
 
         picHomeimage = New Bitmap(picHome.Width, picHome.Height)
-        gframe = Graphics.FromImage(picHomeimage)
 
         globals.drawiconbutton(picHomeimage, buttonstate, lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         picHome.Image = picHomeimage

@@ -552,12 +552,8 @@ Partial Public Class frmMenuServiceSettings
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim bm As Bitmap
-        Dim g As Graphics
 
         bm = New Bitmap(picQuit.Width, picQuit.Height)
-
-        g = Graphics.FromImage(bm)
-        g.Dispose()
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
@@ -568,12 +564,8 @@ Partial Public Class frmMenuServiceSettings
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim bm As Bitmap
-        Dim g As Graphics
 
         bm = New Bitmap(picHome.Width, picHome.Height)
-
-        g = Graphics.FromImage(bm)
-        g.Dispose()
 
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 

@@ -6,8 +6,6 @@ Public Class frmMenuServiceToolsDiagnostic
     'On form load; draw initial toolbar
     '------------------------------------------------
     Private Sub frmMenuInfoData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim g As Graphics = Me.CreateGraphics
-        g.Dispose()
 
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -181,9 +179,6 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bitmap1 As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g1 As Graphics
-
-        g1 = Graphics.FromImage(bitmap1)
 
         ' While tests are running, or the status is 4, the button is drawn as not present. The
         ' mouse handlers also ignore it, so the screen cannot be left mid-test.
@@ -191,7 +186,6 @@ Public Class frmMenuServiceToolsDiagnostic
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g1.Dispose()
         menus.showimage(picQuit, bitmap1)
     End Sub
 
@@ -200,15 +194,11 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bitmap1 As New Bitmap(picHome.Width, picHome.Height)
-        Dim g1 As Graphics
-
-        g1 = Graphics.FromImage(bitmap1)
 
         If digipolDiagnotic.status <= 4 Then
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g1.Dispose()
         menus.showimage(picHome, bitmap1)
     End Sub
 
@@ -217,15 +207,11 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     Private Sub updateRecord(ByVal buttonstate As Integer)
         Dim bitmap1 As New Bitmap(picRecord.Width, picRecord.Height)
-        Dim g1 As Graphics
-
-        g1 = Graphics.FromImage(bitmap1)
 
         If digipolDiagnotic.status <= 4 Then
             buttonstate = 0
         End If
         drawiconbutton(bitmap1, buttonstate, "PDF to USB", 10, True, buttoncolouropt)
-        g1.Dispose()
         menus.showimage(picRecord, bitmap1)
     End Sub
 

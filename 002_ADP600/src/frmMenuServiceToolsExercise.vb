@@ -42,10 +42,6 @@ Public Class frmMenuServiceToolsExercise
 
     Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim g As Graphics
-
-        g = CreateGraphics()
-        g.Dispose()
         BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
 
@@ -94,26 +90,20 @@ Public Class frmMenuServiceToolsExercise
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
-        Dim g As Graphics
         Dim bmpquit As New Bitmap(picQuit.Width, picQuit.Height)
-        g = Graphics.FromImage(bmpquit)
 
         drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
-        g.Dispose()
         menus.showimage(picQuit, bmpquit)
 
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
-        Dim g As Graphics
         Dim bmphome As New Bitmap(picHome.Width, picHome.Height)
-        g = Graphics.FromImage(bmphome)
 
         drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        g.Dispose()
         menus.showimage(picHome, bmphome)
 
     End Sub

@@ -56,14 +56,14 @@ Public Class frmMenuServiceToolsPolalign
     End Sub
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
-        Dim bmp As New Bitmap(picQuit.Width, picQuit.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) : g.Dispose()
+        Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
-        Dim bmp As New Bitmap(picHome.Width, picHome.Height) : Dim g As Graphics = Graphics.FromImage(bmp)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) : g.Dispose()
+        Dim bmp As New Bitmap(picHome.Width, picHome.Height)
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, bmp)
     End Sub
 

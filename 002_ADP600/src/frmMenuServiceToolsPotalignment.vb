@@ -41,9 +41,6 @@ Public Class frmMenuServiceToolsPotalignment
 
     Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim tempgraphics As Graphics = Me.CreateGraphics
-        tempgraphics.Dispose()
-
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
 
@@ -99,10 +96,8 @@ Public Class frmMenuServiceToolsPotalignment
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim tempgraphics As Graphics = Graphics.FromImage(tempbitmap)
 
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        tempgraphics.Dispose()
 
         menus.showimage(picQuit, tempbitmap)
 
@@ -111,11 +106,9 @@ Public Class frmMenuServiceToolsPotalignment
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim tempgraphics As Graphics = Graphics.FromImage(tempbitmap)
 
 
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        tempgraphics.Dispose()
 
         menus.showimage(picHome, tempbitmap)
 

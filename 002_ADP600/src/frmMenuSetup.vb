@@ -611,8 +611,6 @@ Public Class frmMenuSetup
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picQuit.Width, picQuit.Height)
-        Dim iconG1 As Graphics = Graphics.FromImage(img1)
-        iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) 'Quit
         menus.showimage(picQuit, img1)
     End Sub
@@ -620,8 +618,6 @@ Public Class frmMenuSetup
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picHome.Width, picHome.Height)
-        Dim iconG1 As Graphics = Graphics.FromImage(img1)
-        iconG1.Dispose()
         drawiconbutton(img1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'Home
         menus.showimage(picHome, img1)
     End Sub

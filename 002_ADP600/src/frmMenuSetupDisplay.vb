@@ -152,16 +152,12 @@ Public Class frmMenuSetupDisplay
 
     Private Sub updateQuitButton(buttonstate As Integer, picQuit As PictureBox)
         Dim pic As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        G.Dispose()
         menus.showimage(picQuit, pic)
     End Sub
     Private Sub updateHomeButton(buttonstate As Integer, picHome As PictureBox)
         Dim pic As New Bitmap(picHome.Width, picHome.Height)
-        Dim G As Graphics = Graphics.FromImage(pic)
         drawiconbutton(pic, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        G.Dispose()
         menus.showimage(picHome, pic)
     End Sub
 

@@ -395,10 +395,8 @@ Public Class frmMenuSetupMethodItemAdvanced
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim butbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim graphicsobj As Graphics = Graphics.FromImage(butbmp)
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        graphicsobj.Dispose()
         menus.showimage(picQuit, butbmp)
 
     End Sub
@@ -406,10 +404,8 @@ Public Class frmMenuSetupMethodItemAdvanced
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim butbmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim graphicsobj As Graphics = Graphics.FromImage(butbmp)
 
         drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        graphicsobj.Dispose()
         menus.showimage(picHome, butbmp)
 
     End Sub

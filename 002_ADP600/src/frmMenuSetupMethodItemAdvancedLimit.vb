@@ -227,9 +227,7 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmpquit As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim gfxhome As Graphics = Graphics.FromImage(bmpquit)
         drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        gfxhome.Dispose()
         picQuit.Image = bmpquit
         If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
         lastquitbitmap = bmpquit
@@ -237,9 +235,7 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmphome As New Bitmap(picHome.Width, picHome.Height)
-        Dim gfxhome As Graphics = Graphics.FromImage(bmphome)
         drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        gfxhome.Dispose()
         picHome.Image = bmphome
         If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
         lasthomebitmap = bmphome

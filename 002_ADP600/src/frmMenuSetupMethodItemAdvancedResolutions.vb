@@ -197,17 +197,13 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim b As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picQuit, b)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
         drawiconbutton(b, buttonstate, lang.keyrefs(&H23), 14, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picHome, b)
     End Sub
 

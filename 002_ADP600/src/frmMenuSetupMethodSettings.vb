@@ -314,16 +314,12 @@ Public Class frmMenuSetupMethodSettings
 
   Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
     Dim aBitmap As New Bitmap(picQuit.Width, picQuit.Height)
-    Dim g As Graphics = Graphics.FromImage(aBitmap)
-    g.Dispose()
     drawiconbutton(aBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
     picQuit.Image = aBitmap
   End Sub
 
   Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
     Dim aBitmap As New Bitmap(picHome.Width, picHome.Height)
-    Dim g As Graphics = Graphics.FromImage(aBitmap)
-    g.Dispose()
     drawiconbutton(aBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
     picHome.Image = aBitmap
   End Sub

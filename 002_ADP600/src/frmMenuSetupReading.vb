@@ -886,10 +886,8 @@ Public Class frmMenuSetupReading
     'Draws the quit button (icon + text label) 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim imggfx As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        imggfx.Dispose()
         menus.showimage(picQuit, bmp)
 
     End Sub
@@ -897,10 +895,8 @@ Public Class frmMenuSetupReading
     'Draws the main menu button (icon + text label) 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim imggfx As Graphics = Graphics.FromImage(bmp)
 
         drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        imggfx.Dispose()
         menus.showimage(picHome, bmp)
 
     End Sub

@@ -371,19 +371,15 @@ Public Class frmMenuSetupReadingScaleAlter
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim bitmapgraphics As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        bitmapgraphics.Dispose()
         menus.showimage(picQuit, quitbitmap) 'End of the buttons section
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim bitmapgraphics As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        bitmapgraphics.Dispose()
         menus.showimage(picHome, homebitmap) 'End of the buttons section
     End Sub
 

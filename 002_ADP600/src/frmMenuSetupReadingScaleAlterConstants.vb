@@ -372,18 +372,12 @@ Public Class frmMenuSetupReadingScaleAlterConstants
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        Dim iconGraphic As Graphics
-        iconGraphic = Graphics.FromImage(iconstring)
-        iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, iconstring)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picHome.Width, picHome.Height)
-        Dim iconGraphic As Graphics
-        iconGraphic = Graphics.FromImage(iconstring)
-        iconGraphic.Dispose()
 
         drawiconbutton(iconstring, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, iconstring)

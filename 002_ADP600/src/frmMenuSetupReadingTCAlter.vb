@@ -302,14 +302,12 @@ Public Class frmMenuSetupReadingTCAlter
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim tempgraphic As Graphics = Graphics.FromImage(tempbitmap)
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = tempbitmap
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim tempgraphic As Graphics = Graphics.FromImage(tempbitmap)
         drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = tempbitmap
     End Sub

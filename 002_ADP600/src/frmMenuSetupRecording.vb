@@ -357,11 +357,9 @@ Public Class frmMenuSetupRecording
         'Draws the quit button
         'Creates a bitmap field the same size as the button
         Dim buttonimage As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim m_graphics As Graphics = Graphics.FromImage(buttonimage)
 
         'Draw button border & fill
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        m_graphics.Dispose()
 
         menus.showimage(picQuit, buttonimage)
 
@@ -371,11 +369,9 @@ Public Class frmMenuSetupRecording
         'Draws the home button
         'Creates a bitmap field the same size as the button
         Dim buttonimage As New Bitmap(picHome.Width, picHome.Height)
-        Dim m_graphics As Graphics = Graphics.FromImage(buttonimage)
 
         'Draw button border & fill
         drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        m_graphics.Dispose()
 
         menus.showimage(picHome, buttonimage)
 

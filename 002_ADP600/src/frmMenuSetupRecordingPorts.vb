@@ -186,9 +186,7 @@ Partial Public Class frmMenuSetupRecordingPorts
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim tmpBitMap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picQuit, tmpBitMap)
 
     End Sub
@@ -196,9 +194,7 @@ Partial Public Class frmMenuSetupRecordingPorts
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim tmpBitMap As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(tmpBitMap)
         drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
         menus.showimage(picHome, tmpBitMap)
 
     End Sub

@@ -530,11 +530,9 @@ Public Class frmMenuSetupRecordingPortsNetwork
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim buttonbmpgraphics As Graphics = Graphics.FromImage(buttonbmp)
 
         ' draw quit button
         drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        buttonbmpgraphics.Dispose()
 
         ' add to picture box
         Dim oldbmp As Image = picQuit.Image
@@ -545,11 +543,9 @@ Public Class frmMenuSetupRecordingPortsNetwork
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim buttonbmpgraphics As Graphics = Graphics.FromImage(buttonbmp)
 
         ' draw home button
         drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        buttonbmpgraphics.Dispose()
 
         ' add to picture box
         Dim oldbmp As Image = picHome.Image

@@ -241,23 +241,19 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
     Private Sub updateQuitButton(ByVal buttonstate As Int32, ByVal picQuit As PictureBox)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         menus.showimage(picQuit, bitmap)
-        g.Dispose()
 
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Int32, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'home menu (35)
 
         menus.showimage(picHome, bitmap)
-        g.Dispose()
 
     End Sub
 

@@ -290,11 +290,8 @@ Public Class frmMenuSetupRecordingTrace
 	''' <remarks></remarks>
 	Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 		Dim img As New Bitmap(picQuit.Width, picQuit.Height)
-		Dim Gx As Graphics = Nothing
-		Gx = Graphics.FromImage(img)
 
 		drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-		Gx.Dispose()
 		picQuit.Image = img
 		If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
 		quitbitmap = img
@@ -306,12 +303,8 @@ Public Class frmMenuSetupRecordingTrace
 	''' <remarks></remarks>
 	Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 		Dim img As New Bitmap(picHome.Width, picHome.Height)
-		Dim Gx As Graphics = Nothing
-
-		Gx = Graphics.FromImage(img)
 
 		drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-		Gx.Dispose()
 		picHome.Image = img
 		If homebitmap IsNot Nothing Then homebitmap.Dispose()
 		homebitmap = img

@@ -425,20 +425,16 @@ Public Class frmMenuSetupSystem
 
     Private Sub updateQuitButton(ByVal buttonstate As Int32, ByVal picQuit As PictureBox)
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim quitgfx As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, quitbitmap)
-        quitgfx.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Int32, ByVal picHome As PictureBox)
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim homegfx As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, homebitmap)
-        homegfx.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _

@@ -136,9 +136,7 @@ Public Class frmMenuSetupUsersCFRReview
 
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics
 
-        g = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bitmap
     End Sub
@@ -146,27 +144,21 @@ Public Class frmMenuSetupUsersCFRReview
 
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics
 
-        g = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bitmap
     End Sub
 
     Private Sub updateYes(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picYes.Width, picYes.Height)
-        Dim g As Graphics
 
-        g = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(18), 25, True, buttoncolouropt)
         picYes.Image = bitmap
     End Sub
 
     Private Sub updateNo(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picNo.Width, picNo.Height)
-        Dim g As Graphics
 
-        g = Graphics.FromImage(bitmap)
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(19), 26, True, buttoncolouropt)
         picNo.Image = bitmap
     End Sub

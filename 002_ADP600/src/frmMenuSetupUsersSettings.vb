@@ -419,17 +419,13 @@ Public Class frmMenuSetupUsersSettings
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As Windows.Forms.PictureBox)
         Dim imbbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        img.Dispose()
         menus.showimage(picQuit, imbbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim imbbmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim img As Graphics = Graphics.FromImage(imbbmp)
         drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        img.Dispose()
         menus.showimage(picHome, imbbmp)
     End Sub
 

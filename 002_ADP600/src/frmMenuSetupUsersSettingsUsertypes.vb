@@ -337,14 +337,12 @@ Public Class frmMenuSetupUsersSettingsUsertypes
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbuttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim bgraphics As Graphics = Graphics.FromImage(quitbuttonbitmap)
         drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = quitbuttonbitmap
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim quitbuttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim bgraphics As Graphics = Graphics.FromImage(quitbuttonbitmap)
         drawiconbutton(quitbuttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = quitbuttonbitmap
     End Sub

@@ -346,19 +346,13 @@ Public Class frmMenuSetupUsersUser
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim newimage As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim imagegraphic As Graphics
-        imagegraphic = Graphics.FromImage(newimage)
         drawiconbutton(newimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        imagegraphic.Dispose()
         menus.showimage(picQuit, newimage)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim newimage As New Bitmap(picHome.Width, picHome.Height)
-        Dim imagegraphic As Graphics
-        imagegraphic = Graphics.FromImage(newimage)
         drawiconbutton(newimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        imagegraphic.Dispose()
         menus.showimage(picHome, newimage)
     End Sub
 

@@ -373,7 +373,6 @@ Public Class frmMenuSetupUsersUserAdvanced
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim quitgraphics As Graphics = Graphics.FromImage(quitbitmap)
 
         drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
@@ -384,7 +383,6 @@ Public Class frmMenuSetupUsersUserAdvanced
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim homegraphics As Graphics = Graphics.FromImage(homebitmap)
 
         drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 

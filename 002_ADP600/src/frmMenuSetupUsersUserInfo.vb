@@ -148,10 +148,8 @@ Public Class frmMenuSetupUsersUserInfo
     Private Sub updateQuit(ByVal buttonstate As Integer)
 
         Dim outputBMP As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim graphicFromPDF As Graphics = Graphics.FromImage(outputBMP)
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        graphicFromPDF.Dispose()
         menus.showimage(picQuit, outputBMP)
 
     End Sub
@@ -159,10 +157,8 @@ Public Class frmMenuSetupUsersUserInfo
     Private Sub updateHome(ByVal buttonstate As Integer)
 
         Dim outputBMP As New Bitmap(picHome.Width, picHome.Height)
-        Dim graphicFromPDF As Graphics = Graphics.FromImage(outputBMP)
 
         Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        graphicFromPDF.Dispose()
         menus.showimage(picHome, outputBMP)
 
     End Sub

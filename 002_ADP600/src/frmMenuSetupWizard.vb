@@ -124,26 +124,21 @@ Public Class frmMenuSetupWizard
 
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
 
         menus.showimage(picQuit, b)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
-        g.Dispose()
         menus.showimage(picHome, b)
     End Sub
 
     Private Sub updateLang(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picLang.Width, picLang.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.language) <> 0) Then
@@ -151,14 +146,12 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(284), 1, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picLang, b)
 
     End Sub
 
     Private Sub updateCopytoUSB(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picCopyToUSB.Width, picCopyToUSB.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.copytousb) <> 0) Then
@@ -166,12 +159,10 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogsnext(475, 1), 2, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picCopyToUSB, b)
     End Sub
     Private Sub updateClock(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picClock.Width, picClock.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.clock) <> 0) Then
@@ -179,13 +170,11 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(285), 3, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picClock, b)
     End Sub
 
     Private Sub updateNormal(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picNormal.Width, picNormal.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.reading) <> 0) Then
@@ -198,14 +187,12 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(286), 4, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picNormal, b)
 
     End Sub
 
     Private Sub updateRecord(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picRecord.Width, picRecord.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.record) <> 0) Then
@@ -213,13 +200,11 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(287), 5, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picRecord, b)
     End Sub
 
     Private Sub updateUser(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picUser.Width, picUser.Height)
-        Dim g As Graphics = Graphics.FromImage(b)
 
         Dim icon As Integer = 17
         If ((CType(progress, progresses) And progresses.user) <> 0) Then
@@ -227,7 +212,6 @@ Public Class frmMenuSetupWizard
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(465), 6, ftmenubutton, 20, Nothing)
 
-        g.Dispose()
         menus.showimage(picUser, b)
     End Sub
 

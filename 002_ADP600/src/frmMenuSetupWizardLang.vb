@@ -133,16 +133,12 @@ Public Class frmMenuSetupWizardLang
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim butbitmap As Bitmap
         butbitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(butbitmap)
         drawiconbutton(butbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = butbitmap
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim butbitmap As Bitmap
         butbitmap = New Bitmap(picHome.Width, picHome.Height)
-        Dim g As Graphics
-        g = Graphics.FromImage(butbitmap)
         drawiconbutton(butbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = butbitmap
     End Sub
@@ -153,9 +149,7 @@ Public Class frmMenuSetupWizardLang
                                  ByRef picbutton As PictureBox)
         Dim butbitmap As Bitmap
         butbitmap = New Bitmap(picbutton.Width, picbutton.Height)
-        Dim g As Graphics
         Dim ft As Font
-        g = Graphics.FromImage(butbitmap)
         ft = ftmenubutton
         ' The match is on the English name, because Chinese and Japanese need the CJK font face.
         If availablelanguagesinenglish(indexno - 1).ToLower() = "chinese" Or availablelanguagesinenglish(indexno - 1).ToLower() = "japanese" Then
@@ -165,7 +159,6 @@ Public Class frmMenuSetupWizardLang
         End If
         ' This assumes each language name is at least one character long.
         drawmenuiconbutton(butbitmap, icon, buttoncolouropt, buttonstate, (text.Substring(0, 1).ToUpper() & text.Substring(1)), indexno, ft, 20, Nothing)
-        g.Dispose()
         ft.Dispose()
         Dim oldimage As Image = picbutton.Image
         picbutton.Image = butbitmap

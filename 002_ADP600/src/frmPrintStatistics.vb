@@ -70,7 +70,6 @@ Public Class frmPrintStatistics
     End Sub
 
     Private Sub frmPrintStatistics_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim g As System.Drawing.Graphics = Me.CreateGraphics()
 
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -127,10 +126,8 @@ Public Class frmPrintStatistics
 
     Private Sub updateInfo(ByVal buttonstate As Integer)
         Dim bitmap As Bitmap
-        Dim myGraphics As Graphics
 
         bitmap = New Bitmap(picInfo.Width, picInfo.Height)
-        myGraphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
         picInfo.Image = bitmap
@@ -138,10 +135,8 @@ Public Class frmPrintStatistics
 
     Private Sub updateClear(ByVal buttonstate As Integer)
         Dim bitmap As Bitmap
-        Dim myGraphics As Graphics
 
         bitmap = New Bitmap(picClear.Width, picClear.Height)
-        myGraphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(9), 26, True, buttoncolouropt)
         picClear.Image = bitmap
@@ -164,10 +159,8 @@ Public Class frmPrintStatistics
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As System.Windows.Forms.PictureBox)
         Dim bitmap As Bitmap
-        Dim myGraphics As Graphics
 
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        myGraphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bitmap
@@ -175,10 +168,8 @@ Public Class frmPrintStatistics
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As System.Windows.Forms.PictureBox)
         Dim bitmap As Bitmap
-        Dim myGraphics As Graphics
 
         bitmap = New Bitmap(picHome.Width, picHome.Height)
-        myGraphics = Graphics.FromImage(bitmap)
 
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bitmap

@@ -208,13 +208,11 @@ Public Class frmUnlockScreen
 
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bm As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        Dim gr As Graphics = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bm
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bm As Bitmap = New Bitmap(picHome.Width, picHome.Height)
-        Dim gr As Graphics = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bm
     End Sub

@@ -333,18 +333,14 @@ Partial Public Class frm_UIDateTimeEntry
 
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim tempbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim tg As Graphics = Graphics.FromImage(tempbmp)
 
-        tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         menus.showimage(picQuit, tempbmp)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim tempbmp As New Bitmap(picHome.Width, picHome.Height)
-        Dim tg As Graphics = Graphics.FromImage(tempbmp)
 
-        tg.Dispose()
         drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         menus.showimage(picHome, tempbmp)
     End Sub

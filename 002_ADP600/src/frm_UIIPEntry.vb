@@ -391,15 +391,11 @@ Partial Public Class frm_UIIPEntry
     End Function
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmquit)
-        g.Dispose()
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         picQuit.Image = bmquit
 
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmhome)
-        g.Dispose()
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         picHome.Image = bmhome
     End Sub

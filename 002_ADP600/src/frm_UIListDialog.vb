@@ -503,20 +503,16 @@ Public Class frm_UIListDialog
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim gr As Graphics = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
-        gr.Dispose()
 
         menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        Dim gr As Graphics = Graphics.FromImage(bm)
 
         drawiconbutton(bm, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
-        gr.Dispose()
 
         menus.showimage(picHome, bm)
 

@@ -523,25 +523,20 @@ Public Class frm_UIListOptDialog
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), &H17S, True, buttoncolouropt)
-        buttiongraphics.Dispose()
         menus.showimage(picQuit, buttonbitmap)
     End Sub
 
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), &HES, True, buttoncolouropt)
-        buttiongraphics.Dispose()
         menus.showimage(picHome, buttonbitmap)
     End Sub
 
 
     Private Sub updateOptA(ByVal buttonstate As Integer, ByVal pic As PictureBox)
         Dim buttonbitmap As New Bitmap(pic.Width, pic.Height)
-        Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
         Dim tempstring As String = ""
         If alist.optAkey <> "" Then tempstring = alist.optAkey & "."
@@ -553,7 +548,6 @@ Public Class frm_UIListOptDialog
             drawmenuiconbutton(buttonbitmap, alist.optAicon, buttoncolouropt, 0, alist.optAtext, tempstring, ftmenuvalue, 20)
         End If
 
-        buttiongraphics.Dispose()
         menus.showimage(pic, buttonbitmap)
     End Sub
 
@@ -563,7 +557,6 @@ Public Class frm_UIListOptDialog
         If alist.optBtext = "" Then Exit Sub
 
         Dim buttonbitmap As New Bitmap(pic.Width, pic.Height)
-        Dim buttiongraphics As Graphics = Graphics.FromImage(buttonbitmap)
 
         Dim tempstring As String = ""
         If alist.optBkey <> "" Then tempstring = alist.optBkey & "."
@@ -574,7 +567,6 @@ Public Class frm_UIListOptDialog
             drawmenuiconbutton(buttonbitmap, alist.optBicon, buttoncolouropt, 0, alist.optBtext, tempstring, ftmenuvalue, 20)
         End If
 
-        buttiongraphics.Dispose()
         menus.showimage(pic, buttonbitmap)
     End Sub
 

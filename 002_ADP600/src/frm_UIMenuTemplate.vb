@@ -181,17 +181,13 @@ Public Class frm_UIMenuTemplate
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim drawbutton As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        dg.Dispose()
         menus.showimage(picQuit, drawbutton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim drawbutton As New Bitmap(picHome.Width, picHome.Height)
-        Dim dg As Graphics = Graphics.FromImage(drawbutton)
         globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        dg.Dispose()
         menus.showimage(picHome, drawbutton)
     End Sub
 

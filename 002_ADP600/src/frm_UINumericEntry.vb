@@ -130,16 +130,12 @@ Public Class frm_UINumericEntry
     End Sub
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmquit)
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        g.Dispose()
         picQuit.Image = bmquit
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmhome)
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        g.Dispose()
         picHome.Image = bmhome
     End Sub
 

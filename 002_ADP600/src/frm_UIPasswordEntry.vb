@@ -134,16 +134,12 @@ Partial Public Class frm_UIPasswordEntry
     ''' Button state 2 is drawn on press and 1 on release.
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmquit)
-        g.Dispose()
 
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         picQuit.Image = bmquit
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
-        Dim g As Graphics = Graphics.FromImage(bmhome)
-        g.Dispose()
 
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 

@@ -248,19 +248,15 @@ Public Class frm_UIPopupMessage
         End If
     End Sub
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
-        Dim bm As Bitmap, gx As Graphics
+        Dim bm As Bitmap
         bm = New Bitmap(picQuit.Width, picQuit.Height)
-        gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        gx.Dispose()
         menus.showimage(picQuit, bm)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
-        Dim bm As Bitmap, gx As Graphics
+        Dim bm As Bitmap
         bm = New Bitmap(picHome.Width, picHome.Height)
-        gx = Graphics.FromImage(bm)
         drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        gx.Dispose()
         menus.showimage(picHome, bm)
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

@@ -183,16 +183,13 @@ Public Class frmMenuDataSavedResultSignatures
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim bufbm As Bitmap
-        Dim bmg As Graphics
 
         'Create a new bitmap for drawing everything into,
         'draw to it then display it within the picturebox
         'control. Draw() event seemd to flash the screen
         bufbm = New Bitmap(picQuit.Width, picQuit.Height)
-        bmg = Graphics.FromImage(bufbm)
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-        bmg.Dispose()
         menus.showimage(picQuit, bufbm)
 
     End Sub
@@ -200,14 +197,11 @@ Public Class frmMenuDataSavedResultSignatures
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim bufbm As Bitmap
-        Dim bmg As Graphics
 
         'Create a new bitmap for drawing everything into
         bufbm = New Bitmap(picHome.Width, picHome.Height)
-        bmg = Graphics.FromImage(bufbm)
 
         drawiconbutton(bufbm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-        bmg.Dispose()
         menus.showimage(picHome, bufbm)
 
     End Sub
@@ -215,11 +209,9 @@ Public Class frmMenuDataSavedResultSignatures
     Private Sub updateSign(ByVal buttonstate As Integer)
 
         Dim bufbm As Bitmap
-        Dim bmg As Graphics
 
         'Create a new bitmap for drawing everything into
         bufbm = New Bitmap(picSign.Width, picSign.Height)
-        bmg = Graphics.FromImage(bufbm)
 
         'check current user has signature !
         signenabled = False
@@ -248,7 +240,6 @@ Public Class frmMenuDataSavedResultSignatures
         ' The button image is rebuilt on every state change so its enabled state tracks the
         ' current user and signatures.
         drawiconbutton(bufbm, buttonstate, lang.names(386), 37, True, buttoncolouropt)
-        bmg.Dispose()
         menus.showimage(picSign, bufbm)
 
     End Sub
