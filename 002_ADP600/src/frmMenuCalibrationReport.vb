@@ -49,7 +49,7 @@ Public Class frmMenuCalibrationReport
     menus.kickIdleExit(Me.timerIdleExit)
   End Sub
 
-  Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub frmMenuCalibrationReport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Me.BackColor = mainbackcolour
     Me.picSeparator.BackColor = separatorcolor
     Me.updateQuit(1, Me.picQuit)

@@ -78,7 +78,7 @@ Partial Public Class frmMenuCalibration
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuCalibration_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The wavelength and its filter index are fixed once at load. A later change of the
         ' selected method does not update them.
         selectedwavelength = methods.items(methods.selected).wavelength

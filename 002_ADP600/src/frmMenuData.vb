@@ -276,7 +276,7 @@ Public Class frmMenuData
     ''' <summary>
     ''' Stops both timers so no tick runs against a closing form.
     ''' </summary>
-    Private Sub frmMenuTools_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' ----------------------------------------
         ' Close all timers
         ' ----------------------------------------
@@ -284,7 +284,7 @@ Public Class frmMenuData
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' ----------------------------------------
         ' Setup menu variables, set display layout
         ' ----------------------------------------

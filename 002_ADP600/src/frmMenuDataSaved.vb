@@ -852,7 +852,7 @@ Public Class frmMenuDataSaved
     ''' Hardware keys drive the same handlers as the touch buttons, with Shift+Escape acting as
     ''' Home. KeyPreview lets the form see the keys before the list does.
     ''' </summary>
-    Private Sub frmMenuToolsSaved_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuDataSaved_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         menus.kickIdleExit(timerIdleExit)
 
@@ -883,7 +883,7 @@ Public Class frmMenuDataSaved
         e.Handled = True
     End Sub
 
-    Private Sub frmMenuToolsSaved_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuDataSaved_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 
         menus.kickIdleExit(timerIdleExit)
 

@@ -19,11 +19,11 @@ Public Class frmMenuDataSavedOptions
     ''' <summary>
     ''' Stops both timers so no header redraw or idle exit runs after closing.
     ''' </summary>
-    Private Sub frmMenuToolsSavedOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSavedOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSavedOptions_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         repopulatelist = False
         exportdata = False

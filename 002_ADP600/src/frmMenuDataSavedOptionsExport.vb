@@ -115,12 +115,12 @@ Public Class frmMenuDataSavedOptionsExport
     ''' <summary>
     ''' Stop both timers so no header redraw or idle Home press runs after the form closes.
     ''' </summary>
-    Private Sub frmMenuToolsSavedOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSavedOptionsExport_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuDataSavedOptionsExport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         lastkeydownobject = Nothing
 
         ' Every array entry is replaced with localized text. This has to happen before

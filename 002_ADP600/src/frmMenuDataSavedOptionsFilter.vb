@@ -285,14 +285,14 @@ Public Class frmMenuDataSavedOptionsFilter
     '========================================================================================
     '    AUTOMATIC MENU STUFF FOLLOWS... 
     '========================================================================================
-    Private Sub frm_UIMenuTemplate_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuDataSavedOptionsFilter_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' All three timers are stopped so that no tick runs while the form closes.
         timerUpdateHeader.Enabled = False
         timerRFID.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuDataSavedOptionsFilter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         lastkeydownobject = Nothing
         ' strmethod and strbatch are both the item names and the Select Case keys in MenuActions.
         ' They must be set before SetupMenuItems and must not change while the form is open, or

@@ -10,12 +10,12 @@ Public Class frmMenuDataSavedResult
     ''' Both timers are stopped here. Otherwise a late idle tick could call picHome_MouseUp and set
     ''' the home flag on a form that is already closing.
     ''' </summary>
-    Private Sub frmMenuToolsSavedResult_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSavedResult_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenuToolsSavedResult_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSavedResult_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
@@ -40,7 +40,7 @@ Public Class frmMenuDataSavedResult
     ''' and by lineheightextra (34) between sections, so any new row must also advance rowstart or
     ''' it will overlap the row below.
     ''' </summary>
-    Private Sub frmMenuToolsSavedResult_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuDataSavedResult_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim rowtext As String = ""
         Dim rowstart As Integer = 94
         Dim labelmarginleft As Integer = 24
@@ -363,7 +363,7 @@ remappresult:
     ''' opens signatures. KeyDown draws the pressed image and KeyUp performs the action. The
     ''' handlers are passed Nothing, so they must not use sender or e.
     ''' </summary>
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuDataSavedResult_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         showcursor = True
         ' The idle timer is held off while a key is down.
@@ -388,7 +388,7 @@ remappresult:
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuDataSavedResult_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
 
         ' The timer is restarted before the action runs. Print and signatures stop it again while
         ' their dialogs are open.

@@ -24,7 +24,7 @@ Public Class frmMenuDataSyslog
     ''' </summary>
     Private keydownvalue As Integer = -1
 
-    Private Sub frmMenuToolsSyslog_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuDataSyslog_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         'stop the timers so that we can get out
 
         timerUpdateHeader.Enabled = False
@@ -36,7 +36,7 @@ Public Class frmMenuDataSyslog
         timerUpHeld.Enabled = False
     End Sub
 
-    Private Sub frmMenuToolsSyslog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSyslog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim fb As Drawing.Font
 
@@ -736,7 +736,7 @@ Public Class frmMenuDataSyslog
     ''' Nothing for sender and args, so those handlers must not use them. Shift+Escape acts as Home,
     ''' Escape alone as Quit.
     ''' </summary>
-    Private Sub frmMenuToolsSaved_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuDataSyslog_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         'kick idle timer
         globals.menus.kickIdleExit(timerIdleExit)
         Select Case e.KeyCode
@@ -758,7 +758,7 @@ Public Class frmMenuDataSyslog
         e.Handled = True
     End Sub
 
-    Private Sub frmMenuToolsSaved_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuDataSyslog_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         'kick idle timer
         globals.menus.kickIdleExit(timerIdleExit)
         Select Case e.KeyCode

@@ -23,12 +23,12 @@ Public Class frmMenuDataSyslogEvent
     ''' <summary>
     ''' The timers are stopped so their ticks do not run against a closing form.
     ''' </summary>
-    Private Sub frmMenuToolsSyslogEvent_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSyslogEvent_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSyslogEvent_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         commentchanged = False
 
@@ -49,7 +49,7 @@ Public Class frmMenuDataSyslogEvent
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuDataSyslogEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         Dim rect As RectangleF
         Dim labelText As String = ""
@@ -144,7 +144,7 @@ Public Class frmMenuDataSyslogEvent
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuDataSyslogEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Dim localmouseeventargs As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
@@ -167,7 +167,7 @@ Public Class frmMenuDataSyslogEvent
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuDataSyslogEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
 
         Dim localmouseeventargs As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 

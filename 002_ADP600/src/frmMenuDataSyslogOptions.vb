@@ -201,14 +201,14 @@ Public Class frmMenuDataSyslogOptions
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSyslogOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         'Disable any timer functions while we are exiting
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSyslogOptions_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 
         lastkeydownobject = Nothing

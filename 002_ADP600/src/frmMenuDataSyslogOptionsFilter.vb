@@ -239,7 +239,7 @@ Public Class frmMenuDataSyslogOptionsFilter
     ''' <summary>
     ''' Stops all three timers so no tick runs against a closing form.
     ''' </summary>
-    Private Sub frm_UIMenuTemplate_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSyslogOptionsFilter_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerRFID.Enabled = False
         timerIdleExit.Enabled = False
@@ -252,7 +252,7 @@ Public Class frmMenuDataSyslogOptionsFilter
 
 #Region "Form Setup and Draw"
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuDataSyslogOptionsFilter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Last keydown object
         lastkeydownobject = Nothing
 

@@ -132,12 +132,12 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
 #End Region
 
-    Private Sub frmMenuToolsSyslogOptionsFilter_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSyslogOptionsFilterType_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuDataSyslogOptionsFilterType_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Clears any key held when the form opened, so its first KeyDown is not ignored.
         lastkeydownobject = Nothing
 

@@ -149,14 +149,14 @@ Public Class frmMenuHelp
 
 #Region "Form and event Handlers"
     'Form and event Handlers
-    Private Sub frmMenuInfo_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuHelp_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stops both timers so neither ticks after the form closes.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuHelp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.lastkeydownobject = Nothing
         ' Items must be set up before SetupForm, which uses menus.count to hide unused rows.
         SetupMenuItems(True)

@@ -14,7 +14,7 @@ Public Class frmMenuHelpContact
     ''' <summary>
     ''' Stop both timers so no header redraw or idle exit runs after the form closes.
     ''' </summary>
-    Private Sub frmMenuHelp_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuHelpContact_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
         custombitmap = False
@@ -28,7 +28,7 @@ Public Class frmMenuHelpContact
     ''' Escape maps to Quit and Shift+Escape to Home. KeyDown draws the pressed button and KeyUp
     ''' acts. Any key restarts the idle timer.
     ''' </summary>
-    Private Sub frmMenuHelp_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuHelpContact_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim ee As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
         showcursor = True
         menus.kickIdleExit(timerIdleExit)
@@ -42,7 +42,7 @@ Public Class frmMenuHelpContact
         End Select
     End Sub
 
-    Private Sub frmMenuHelp_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuHelpContact_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim ee As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
         menus.kickIdleExit(timerIdleExit)
         Select Case e.KeyCode
@@ -55,7 +55,7 @@ Public Class frmMenuHelpContact
         End Select
     End Sub
 
-    Private Sub frmMenuHelp_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuHelpContact_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
         globalheadericon = 9
@@ -132,7 +132,7 @@ Public Class frmMenuHelpContact
     End Sub
 
     'Display the custom contact bitmap if present, otherwise the built-in one
-    Private Sub frmMenuHelp_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmMenuHelpContact_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         If custombitmap = True Then
             ' Drawn at y = 78, just below the 78-pixel-high header.
             e.Graphics.DrawImage(bmcustom, 0, 78)

@@ -15,14 +15,14 @@ Public Class frmMenuHelpData
     ''' </summary>
     Dim gfrm As Graphics = Me.CreateGraphics
 
-    Private Sub frmMenuInfoData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuHelpData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Stop both timers so neither fires a redraw or an idle exit on a closing form.
         timerUpdateHeader.Enabled = False
 
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenuInfoData_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuHelpData_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Keys copy the touch buttons: Escape is Quit, Shift+Escape is Home and Enter is Print.
         ' Down and up are sent separately so the button shows its pressed state.
         Dim fakemouseevent As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
@@ -40,7 +40,7 @@ Public Class frmMenuHelpData
                 picPrint_MouseDown(sender, fakemouseevent)
         End Select
     End Sub
-    Private Sub frmMenuInfoData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuHelpData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim fakemouseevent As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
         menus.kickIdleExit(timerIdleExit)
         Select Case e.KeyCode
@@ -55,7 +55,7 @@ Public Class frmMenuHelpData
         End Select
     End Sub
 
-    Private Sub frmMenuInfoData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuHelpData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim enable(1) As String
         enable(0) = "no"
         enable(1) = "yes"
@@ -189,7 +189,7 @@ Public Class frmMenuHelpData
 
     End Sub
 
-    Private Sub frmMenuInfoData_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmMenuHelpData_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         drawinfo(e.Graphics)
 
     End Sub

@@ -11,13 +11,13 @@ Public Class frmMenuHelpPCSoftware
     Public issuedate As String
     Public description As String
 
-    Private Sub frmMenuToolsSyslogEvent_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuHelpPCSoftware_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stopping both timers here keeps an idle tick from setting DialogResult again, or the
         ' header from redrawing, once the form is closing.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmMenuToolsSyslogOptionsEvent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuHelpPCSoftware_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
         updateQuit(1)
@@ -30,7 +30,7 @@ Public Class frmMenuHelpPCSoftware
         timerUpdateHeader.Enabled = True
         menus.setupIdleExit(timerIdleExit, 0)
     End Sub
-    Private Sub frmMenuToolsSyslogOptionsEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuHelpPCSoftware_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
 
         Dim myrect As RectangleF
@@ -70,7 +70,7 @@ Public Class frmMenuHelpPCSoftware
         e.Graphics.DrawString(lang.dialogsnext(478, 2), ftmenuvalue, stdbrushblack, myrect, New StringFormat)
 
     End Sub
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuHelpPCSoftware_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim args As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
         showcursor = True
@@ -87,7 +87,7 @@ Public Class frmMenuHelpPCSoftware
                 End If
         End Select
     End Sub
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuHelpPCSoftware_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim args As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
         menus.kickIdleExit(timerIdleExit)

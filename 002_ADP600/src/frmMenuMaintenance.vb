@@ -143,12 +143,12 @@ Public Class frmMenuMaintenance
         End If
     End Sub
 
-    Private Sub frmMenuSetupDisplay_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuMaintenance_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuMaintenance_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         picPopup.Visible = False
         Me.SetupMenuItems(True)
         Me.SetupForm()

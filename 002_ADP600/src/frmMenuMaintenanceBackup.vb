@@ -99,7 +99,7 @@ Public Class frmMenuMaintenanceBackup
                         'cycle validated value
                         oldsetting = config.maint.backupdestination
                         ' Me.strDestination is the field holding the localized names set in
-                        ' frmMenu_Load, so the user cycles through translated text.
+                        ' frmMenuMaintenanceBackup_Load, so the user cycles through translated text.
                         alist.autolistfromarray(config.maint.backupdestination, menus.item(menus.curpos).name, Me.strDestination, False, True)
 
                         If (config.maint.backupdestination <> oldsetting) Then
@@ -201,12 +201,12 @@ Public Class frmMenuMaintenanceBackup
     ''' <summary>
     ''' Both timers are stopped so that no tick runs while the form closes.
     ''' </summary>
-    Private Sub frmMenuSetupSystemCommsRecord_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuMaintenanceBackup_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False           'Title Bar Timer
         timerIdleExit.Enabled = False               'Idle-Exit Timer
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuMaintenanceBackup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
 
         lastkeydownobject = Nothing

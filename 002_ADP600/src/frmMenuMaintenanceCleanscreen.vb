@@ -41,14 +41,14 @@ Public Class frmMenuMaintenanceCleanscreen
 		g.Dispose()
 	End Sub
 
-	Private Sub frmMenuToolsCleanscreen_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub frmMenuMaintenanceCleanscreen_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		secondsleft = 10
 
 		timerCountdown.Interval = 1000
 		timerCountdown.Enabled = True
 	End Sub
 
-	Private Sub frmMenuToolsCleanscreen_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+	Private Sub frmMenuMaintenanceCleanscreen_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 		' A repaint runs a full tick, so it also draws and takes a second off the count.
 		timerCountdown_Tick(Nothing, Nothing)
 	End Sub

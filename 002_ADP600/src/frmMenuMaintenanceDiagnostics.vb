@@ -132,11 +132,11 @@ Public Class frmMenuMaintenanceDiagnostics
     ''' <summary>
     ''' Stops the header timer so it does not redraw after the form closes.
     ''' </summary>
-    Private Sub frmMenuSetup_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuMaintenanceDiagnostics_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuMaintenanceDiagnostics_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         picProgress.Visible = False
         ' The progress panel takes the main background colour so it blends in until drawn.
         picProgress.BackColor = mainbackcolour

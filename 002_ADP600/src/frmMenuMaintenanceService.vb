@@ -191,12 +191,12 @@ Public Class frmMenuMaintenanceService
     ''' <summary>
     ''' Both timers are stopped so no tick runs against a closing form.
     ''' </summary>
-    Private Sub frmMenuInfoMaintenance_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuMaintenanceService_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenuInfoMaintenance_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuMaintenanceService_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim text As String = ""
         Dim recordvalid As Boolean
         Dim coldataleft As Integer
@@ -310,7 +310,7 @@ Public Class frmMenuMaintenanceService
         penblack.Dispose()
     End Sub
 
-    Private Sub frmMenuInfoMaintenance_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuMaintenanceService_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
         globalheadericon = 6

@@ -119,7 +119,7 @@ Public Class frmMenuService
         ' Stopped so the header is not redrawn while the form closes.
         timerUpdateHeader.Enabled = False
     End Sub
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuService_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' init the menu items
         SetupMenuItems(True)
         SetupForm()

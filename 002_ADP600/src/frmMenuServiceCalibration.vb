@@ -200,7 +200,7 @@ Public Class frmMenuServiceCalibration
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceCalibration_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         SetupMenuItems(True)
         SetupForm()

@@ -11,7 +11,7 @@ Public Class frmMenuServiceCalibrationProbe
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenuHelp_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuServiceCalibrationProbe_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim changeE As MouseEventArgs
         changeE = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         globals.showcursor = True
@@ -27,7 +27,7 @@ Public Class frmMenuServiceCalibrationProbe
         End Select
     End Sub
 
-    Private Sub frmMenuHelp_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuServiceCalibrationProbe_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim changeE As MouseEventArgs
         changeE = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
@@ -40,7 +40,7 @@ Public Class frmMenuServiceCalibrationProbe
         End Select
     End Sub
 
-    Private Sub frmMenuHelp_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceCalibrationProbe_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.BackColor = globals.mainbackcolour
         picSeparator.BackColor = globals.separatorcolor
         panelOptions.BackColor = globals.mainbackcolour
@@ -125,7 +125,7 @@ Public Class frmMenuServiceCalibrationProbe
     End Sub
 #End Region
 
-    Private Sub frmMenuHelp_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmMenuServiceCalibrationProbe_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
     End Sub
 
     Private Sub timerUpdateData_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerUpdateData.Tick

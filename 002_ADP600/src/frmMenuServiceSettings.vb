@@ -365,7 +365,7 @@ Partial Public Class frmMenuServiceSettings
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         hiddenmenuentered = ""
         ' A press held this long counts as a hidden-code digit instead of a click; see

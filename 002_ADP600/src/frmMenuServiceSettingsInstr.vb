@@ -138,7 +138,7 @@ Partial Public Class frmMenuServiceSettingsInstr
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceSettingsInstr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         timerButtonHeld.Interval = 2000
         lastkeydownobject = Nothing 'make sure first key up event is regocognised

@@ -167,7 +167,7 @@ Public Class frmMenuServiceTools
     End Sub
 
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceTools_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         ' Items must be set up before SetupForm, because arrangeMenuObjects reads menus.count.
         SetupMenuItems(True)

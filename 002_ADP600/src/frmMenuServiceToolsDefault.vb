@@ -201,7 +201,7 @@ Public Class frmMenuServiceToolsDefault
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsDefault_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
 
         ' The selection starts empty each time the form opens, so nothing is reset unless chosen

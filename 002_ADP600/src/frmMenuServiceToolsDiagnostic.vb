@@ -5,7 +5,7 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     'On form load; draw initial toolbar
     '------------------------------------------------
-    Private Sub frmMenuInfoData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsDiagnostic_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -40,7 +40,7 @@ Public Class frmMenuServiceToolsDiagnostic
     '------------------------------------------------
     'On form closing; stop all timers. no longer need to update countdown
     '------------------------------------------------
-    Private Sub frmMenuInfoData_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuServiceToolsDiagnostic_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stops both timers so no tick redraws controls after the form has closed.
         timerUpdateHeader.Enabled = False
         timerUpdateProgress.Enabled = False
@@ -49,7 +49,7 @@ Public Class frmMenuServiceToolsDiagnostic
     '--------------------------------------------------------------------------------------------
     'these event override the default OnKeydown/up and are sent from the main form
     '--------------------------------------------------------------------------------------------
-    Private Sub frmMenuInfoData_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuServiceToolsDiagnostic_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Keys reuse the button handlers through synthetic mouse arguments. The handlers' status
         ' checks therefore also block keys while tests run.
         Dim mea As New MouseEventArgs(Windows.Forms.MouseButtons.Left Or Windows.Forms.MouseButtons.None, 0, 0, 0, 0)
@@ -65,7 +65,7 @@ Public Class frmMenuServiceToolsDiagnostic
         End Select
     End Sub
 
-    Private Sub frmMenuInfoData_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuServiceToolsDiagnostic_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim mea As New MouseEventArgs(Windows.Forms.MouseButtons.Left Or Windows.Forms.MouseButtons.None, 0, 0, 0, 0)
 
         Select Case e.KeyCode

@@ -13,11 +13,11 @@ Public Class frmMenuServiceToolsExercise
     Private WithEvents timerUpdateHeader As New Timer
     Private WithEvents timerUpdateData As New Timer
 
-    Private Sub frmMenuServiceToolsPolalign_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuServiceToolsExercise_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenuCalibrationReport_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuServiceToolsExercise_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim nullMouseArgs As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
         showcursor = True 'fixes a bug in the Opticon PX V70
@@ -31,7 +31,7 @@ Public Class frmMenuServiceToolsExercise
 
     End Sub
 
-    Private Sub frmMenuCalibrationReport_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuServiceToolsExercise_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim nullMouseArgs As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
         Select Case e.KeyCode
@@ -40,7 +40,7 @@ Public Class frmMenuServiceToolsExercise
         End Select
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsExercise_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -139,7 +139,7 @@ Public Class frmMenuServiceToolsExercise
     ''' <summary>
     ''' Repaints the values between timer ticks so they survive the form being redrawn.
     ''' </summary>
-    Private Sub frmMenuServiceToolsPolalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmMenuServiceToolsExercise_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Dim bmpvalues As Bitmap = updatevalues()
         e.Graphics.DrawImage(bmpvalues, 0, 94)
         bmpvalues.Dispose()

@@ -9,7 +9,7 @@ Public Class frmMenuServiceToolsPolalign
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenuCalibrationReport_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMenuServiceToolsPolalign_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Escape stands in for a press on Quit: KeyDown shows the button pressed, KeyUp asks the
         ' routine to stop.
         Dim args As System.Windows.Forms.MouseEventArgs = New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
@@ -20,7 +20,7 @@ Public Class frmMenuServiceToolsPolalign
         End Select
     End Sub
 
-    Private Sub frmMenuCalibrationReport_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmMenuServiceToolsPolalign_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim args As System.Windows.Forms.MouseEventArgs = New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
             Case Keys.Escape
@@ -28,7 +28,7 @@ Public Class frmMenuServiceToolsPolalign
         End Select
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsPolalign_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim g As Graphics : g = Me.CreateGraphics : g.Dispose()
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor

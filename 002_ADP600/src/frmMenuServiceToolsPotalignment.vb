@@ -5,7 +5,7 @@ Public Class frmMenuServiceToolsPotalignment
     Private WithEvents timerUpdateData As New Timer
 #End Region
 
-    Private Sub frmMenuServiceToolsPolalign_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuServiceToolsPotalignment_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         timerUpdateHeader.Enabled = False
 
@@ -15,7 +15,7 @@ Public Class frmMenuServiceToolsPotalignment
     ''' Escape acts like the Quit button. Key down draws it pressed and key up stops the alignment,
     ''' matching a press and release.
     ''' </summary>
-    Private Sub frmMenuCalibrationReport_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuServiceToolsPotalignment_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Dim virtualmouseup As New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 
@@ -28,7 +28,7 @@ Public Class frmMenuServiceToolsPotalignment
 
     End Sub
 
-    Private Sub frmMenuCalibrationReport_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuServiceToolsPotalignment_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 
         Dim virtualmouseup As New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 
@@ -39,7 +39,7 @@ Public Class frmMenuServiceToolsPotalignment
 
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsPotalignment_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.BackColor = mainbackcolour
         Me.picSeparator.BackColor = separatorcolor
@@ -134,7 +134,7 @@ Public Class frmMenuServiceToolsPotalignment
         menus.quittomeasurementdisplay = 255
     End Sub
 
-    Private Sub frmMenuServiceToolsPolalign_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuServiceToolsPotalignment_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' A repaint always redraws the whole values block, whatever the updated flag says.
         Using valuesbitmap As Bitmap = updatevalues()

@@ -301,11 +301,11 @@ Public Class frmMenuServiceToolsRecordservice
         globals.menus.item(6).value = globals.maintenance.serviceinspection.recommendedfrequencystring(99, False).ToLower
     End Sub
 
-    Private Sub frmMenuSetupSystemCommsRecord_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuServiceToolsRecordservice_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuServiceToolsRecordservice_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If globals.maintenance.serviceinspection.lastservice.engineerauthorisation = classMaintenance.classServiceInspection.classEvent.enumengineerauthorisation.joepublic Then
             newserviceevent = New classMaintenance.classServiceInspection.classEvent(Now, globals.maintenance.serviceinspection.lastservice.engineer, 0, globals.maintenance.serviceinspection.lastservice.engineercompany, globals.maintenance.serviceinspection.lastservice.engineercontact, "None")
         Else

@@ -504,7 +504,7 @@ Public Class frmMenuSetup
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         If instrument.cfrenabled Then
             ' presetmenuindex must be set before SetupMenuItems, which passes it to

@@ -93,7 +93,7 @@ Public Class frmMenuSetupDisplay
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupDisplay_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         SetupMenuItems(True)
 

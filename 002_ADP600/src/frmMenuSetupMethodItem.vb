@@ -316,7 +316,7 @@ Public Class frmMenuSetupMethodItem
 		timerIdleExit.Enabled = False
 	End Sub
 
-	Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub frmMenuSetupMethodItem_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		'intialise shift key press
 		lastkeydownobject = Nothing
 		' Must run before SetupForm, which shows only the picture boxes below menus.count.

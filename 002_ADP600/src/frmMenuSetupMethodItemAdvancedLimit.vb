@@ -123,7 +123,7 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
     End Sub
 
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupMethodItemAdvancedLimit_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         ' Must run before SetupForm, which hides picture boxes by menus.count.
         SetupMenuItems(True)

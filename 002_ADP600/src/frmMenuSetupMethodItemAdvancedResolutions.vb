@@ -111,7 +111,7 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
 
 #End Region
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupMethodItemAdvancedResolutions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The two temperature choices reuse the texts of display resolutions 0 and 2 (&H17 and
         ' &H17 + 2).
         tempresol(0) = lang.values(&H17)

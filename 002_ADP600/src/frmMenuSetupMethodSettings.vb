@@ -226,7 +226,7 @@ Public Class frmMenuSetupMethodSettings
     Me.timerIdleExit.Enabled = False
   End Sub
 
-  Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub frmMenuSetupMethodSettings_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Baseline for the on/off comparison made at quit. It must be read before any toggle can
         ' run.
         backupusemethods = methods.usemethods

@@ -757,7 +757,7 @@ Public Class frmMenuSetupReading
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ' This snapshot is the baseline MenuActions uses to detect a changed reading configuration
         ' on quit.

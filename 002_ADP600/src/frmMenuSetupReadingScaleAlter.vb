@@ -267,13 +267,13 @@ Public Class frmMenuSetupReadingScaleAlter
 
     End Sub
 
-    Private Sub frmMenuSetupSystemComms_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupReadingScaleAlter_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stops the timers so no tick runs after the form has closed.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupReadingScaleAlter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         constantschangedalready = False
         lastkeydownobject = Nothing

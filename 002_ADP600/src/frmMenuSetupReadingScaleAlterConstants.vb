@@ -30,7 +30,7 @@ Public Class frmMenuSetupReadingScaleAlterConstants
     ''' </summary>
     Dim headerbitmap As New Bitmap(480, 78)
 
-    Private Sub frmMenuSetupSystemComms_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupReadingScaleAlterConstants_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         'Release the windows timers
         timerUpdateHeader.Enabled = False
         ' Stop both timers so no tick redraws the header or presses Home after the form is
@@ -38,7 +38,7 @@ Public Class frmMenuSetupReadingScaleAlterConstants
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuSetupReadingScaleAlterConstants_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         lastkeydownobject = Nothing
         ' The menu items must exist before SetupForm, because row visibility there depends on
         ' menus.count.

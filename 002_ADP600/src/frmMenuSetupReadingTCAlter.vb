@@ -219,12 +219,12 @@ Public Class frmMenuSetupReadingTCAlter
     ''' <summary>
     ''' Timers are stopped so no tick reaches the form after it closes.
     ''' </summary>
-    Private Sub frmMenuSetupSystemComms_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuSetupReadingTCAlter_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupReadingTCAlter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         constantschangedalready = False
         lastkeydownobject = Nothing
         SetupMenuItems(True)

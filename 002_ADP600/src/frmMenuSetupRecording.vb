@@ -266,12 +266,12 @@ Public Class frmMenuSetupRecording
     ''' <summary>
     ''' Stops both timers so an idle tick cannot simulate a Home click on a closing form.
     ''' </summary>
-    Private Sub frmMenuSetupSystemCommsRecord_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupRecording_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         'Disable time out timer & screen capture timer
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupRecording_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'Store values for quitting tosaved values
         config.record.copycontents(backuprecord)

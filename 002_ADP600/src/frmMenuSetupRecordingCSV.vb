@@ -24,13 +24,13 @@ Public Class frmMenuSetupRecordingCSV
     ''' </summary>
     Private headerbitmap As New Bitmap(480, 78)
 
-    Private Sub frmMenuSetupSystemTrace_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuSetupRecordingCSV_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Both timers are stopped so no tick runs against a closing form.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupRecordingCSV_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
         ' Every load starts on the main page, and the menu is cleared before it is built.
         page = 0

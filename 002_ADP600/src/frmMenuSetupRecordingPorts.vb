@@ -85,13 +85,13 @@ Partial Public Class frmMenuSetupRecordingPorts
     Public Sub UpdateMenuValues()
     End Sub
 
-    Private Sub frmMenuSetupSystemComms_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuSetupRecordingPorts_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Stops ticks from drawing or closing once the form is closing.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupRecordingPorts_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
 
         SetupMenuItems(True)

@@ -389,14 +389,14 @@ Public Class frmMenuSetupRecordingPortsNetwork
     Dim headerbitmap As New Bitmap(480, 78)
     Dim lastquitbmp As Bitmap = Nothing, lasthomebmp As Bitmap = Nothing
 
-    Private Sub frmMenuSetupSystemCommsNetwork_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupRecordingPortsNetwork_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stop any timers that could still be running.
         timerUpdateHeader.Enabled = False
         timerUpdateIPSettings.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupRecordingPortsNetwork_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' time entry variable for UI update.
         timerUpdateIPSettings.Interval = 1000
         ' Load general network parameters.

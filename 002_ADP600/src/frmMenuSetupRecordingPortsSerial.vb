@@ -141,7 +141,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
     Dim headerbitmap As New Bitmap(480, 78)
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupRecordingPortsSerial_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         config.serial.copycontents(backupserial)
         lastkeydownobject = Nothing
@@ -522,7 +522,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
 
     End Sub
 
-    Private Sub frmMenuSetupSystemCommsSerial_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuSetupRecordingPortsSerial_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         ' Both timers are stopped so neither can tick on a form that is closing.
         timerUpdateHeader.Enabled = False

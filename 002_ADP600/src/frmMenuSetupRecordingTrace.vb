@@ -186,7 +186,7 @@ Public Class frmMenuSetupRecordingTrace
 	''' <param name="sender"></param>
 	''' <param name="e"></param>
 	''' <remarks></remarks>
-	Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub frmMenuSetupRecordingTrace_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		' This snapshot is the baseline that quit compares against to decide whether to log and
 		' save.
 		config.glp.copycontents(backuptrace)

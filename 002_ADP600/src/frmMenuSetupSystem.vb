@@ -325,7 +325,7 @@ Public Class frmMenuSetupSystem
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupSystem_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'run the setupmenuofrms
 
         picPopup.Visible = False

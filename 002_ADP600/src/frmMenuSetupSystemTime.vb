@@ -85,7 +85,7 @@ Public Class frmMenuSetupSystemTime
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupSystemTime_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Clears any key held from before the form opened, so the first KeyDown is not skipped.
         lastkeydownobject = Nothing

@@ -18,7 +18,7 @@ Public Class frmMenuSetupUsersCFRReview
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmMenuSetupUsersCFRReviewEvent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupUsersCFRReview_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim bitmap As New Bitmap(73, 73)
         Dim g As Graphics
 
@@ -49,7 +49,7 @@ Public Class frmMenuSetupUsersCFRReview
 
     End Sub
 
-    Private Sub frmMenuSetupUsersCFRReviewEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuSetupUsersCFRReview_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim itempos, itemheight As Integer
         Dim txt As String
         Dim valueleft, valuewidth As Integer
@@ -91,7 +91,7 @@ Public Class frmMenuSetupUsersCFRReview
     End Sub
 
 
-    Private Sub frmMenuSetupUsersCFRReviewEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuSetupUsersCFRReview_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim mousedownevent As New MouseEventArgs(System.Windows.Forms.MouseButtons.XButton1, 0, 0, 0, 0)
 
         showcursor = True
@@ -112,7 +112,7 @@ Public Class frmMenuSetupUsersCFRReview
     End Sub
 
 
-    Private Sub frmMenuSetupUsersCFRReviewEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuSetupUsersCFRReview_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim mouseupevent As New MouseEventArgs(System.Windows.Forms.MouseButtons.XButton1, 0, 0, 0, 0)
 
         menus.kickIdleExit(timerIdleExit)

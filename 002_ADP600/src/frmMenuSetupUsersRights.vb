@@ -131,7 +131,7 @@ Public Class frmMenuSetupUsersRights
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuSetupUsersRights_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         lastkeydownobject = Nothing
 
         'setup menu

@@ -322,7 +322,7 @@ Public Class frmMenuSetupUsersSettings
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuSetupUsersSettings_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         lastkeydownobject = Nothing
         ' The split only fixes the array length at five, in enum order; every entry is replaced
         ' below with localized text.

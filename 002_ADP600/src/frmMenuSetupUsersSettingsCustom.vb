@@ -495,12 +495,12 @@ Public Class frmMenuSetupUsersSettingsCustom
     Private scrolldrag As Boolean = False 'stores if mouse down on the scroll button
     Private scrolldragholdpos As Integer 'stores position of the mouse down on the scroll button so that the button remains where touched when dragged
 
-    Private Sub frmMenuSetupUsersCustom_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupUsersSettingsCustom_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stops header redraws once the form starts closing.
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupUsersSettingsCustom_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         lastkeydownobject = Nothing
 

@@ -218,13 +218,13 @@ Public Class frmMenuSetupUsersSettingsUsertypes
     ''' <summary>
     ''' Stop both timers so neither ticks against a closing form.
     ''' </summary>
-    Private Sub frmMenuSetupUsersUser_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMenuSetupUsersSettingsUsertypes_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
 
-    Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupUsersSettingsUsertypes_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         deleteusertype = False
         lastkeydownobject = Nothing

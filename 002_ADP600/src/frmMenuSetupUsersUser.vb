@@ -233,7 +233,7 @@ Public Class frmMenuSetupUsersUser
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupUsersUser_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' Cleared on every load so an earlier deletion does not carry into this showing.
         deleteuser = False ' 20121216 Added
         lastkeydownobject = Nothing

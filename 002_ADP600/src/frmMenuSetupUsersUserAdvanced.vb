@@ -255,13 +255,13 @@ Public Class frmMenuSetupUsersUserAdvanced
 
     End Sub
 
-    Private Sub frmMenuSetupUsersUser_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupUsersUserAdvanced_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stop both timers so neither fires while the form is closing.
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupUsersUserAdvanced_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         deleteuser = False
 

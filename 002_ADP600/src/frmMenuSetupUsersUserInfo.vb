@@ -36,7 +36,7 @@ Public Class frmMenuSetupUsersUserInfo
 
     End Sub
 
-    Private Sub frmMenuSetupUsersUserInfoEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuSetupUsersUserInfo_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' Rows start at y 94, below the 78-pixel header, 30 apart; the ninth row is at 94 + 8 * 30
         ' = 334, well above the separator at 696.
@@ -100,7 +100,7 @@ Public Class frmMenuSetupUsersUserInfo
 
     End Sub
 
-    Private Sub frmMenuSetupUsersUserInfoEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuSetupUsersUserInfo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Dim args As MouseEventArgs = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 
@@ -121,7 +121,7 @@ Public Class frmMenuSetupUsersUserInfo
 
     End Sub
 
-    Private Sub frmMenuSetupUsersUserInfoEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuSetupUsersUserInfo_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 
         Dim args As MouseEventArgs = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 

@@ -19,12 +19,12 @@ Public Class frmMenuSetupWizard
 
     Private progress As progresses
 
-    Private Sub frmMenuToolsWizard_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupWizard_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' The timer is stopped so the header is not redrawn after the form has closed.
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmMenuToolsWizard_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMenuSetupWizard_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
         ' The progress box sits over the clock and reading buttons and is shown only while
@@ -58,7 +58,7 @@ Public Class frmMenuSetupWizard
 
     End Sub
 
-    Private Sub frmMenuToolsWizard_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuSetupWizard_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim pe As New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 
         showcursor = True
@@ -89,7 +89,7 @@ Public Class frmMenuSetupWizard
 
     End Sub
 
-    Private Sub frmMenuToolsWizard_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuSetupWizard_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim pe As New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
 
         Select Case e.KeyCode

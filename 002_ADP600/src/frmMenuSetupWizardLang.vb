@@ -12,11 +12,11 @@ Public Class frmMenuSetupWizardLang
     Dim selectablelanaguages As Integer
     Dim backupselectedlanguage As String
     Private WithEvents timerUpdateHeader As New Timer
-    Private Sub frmMenuToolsWizardLang_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuSetupWizardLang_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Stop the header timer so it cannot redraw the header after the form has closed.
         timerUpdateHeader.Enabled = False
     End Sub
-    Private Sub frmMenuToolsWizardLang_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuSetupWizardLang_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
 
@@ -49,7 +49,7 @@ Public Class frmMenuSetupWizardLang
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
     End Sub
-    Private Sub frmMenuToolsWizardLang_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuSetupWizardLang_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim args As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
         showcursor = True
         Select Case e.KeyCode
@@ -62,7 +62,7 @@ Public Class frmMenuSetupWizardLang
                 If thispic.Visible Then picLang_MouseDown(thispic, Nothing)
         End Select
     End Sub
-    Private Sub frmMenuToolsWizardLang_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuSetupWizardLang_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim args As New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
             Case Keys.D1 To Keys.D9

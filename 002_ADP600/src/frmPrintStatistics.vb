@@ -321,7 +321,7 @@ Public Class frmPrintStatistics
     End Sub
 
 
-    Private Sub frmMenuCalibrationReport_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmPrintStatistics_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim g As Graphics = e.Graphics
 
         Dim x1, x2, x3, x4 As Integer

@@ -45,7 +45,7 @@ Public Class frmUnlockScreen
         ' Stops the timer so that Tick does not redraw the header after the form has closed.
         timerUpdateHeader.Enabled = False
     End Sub
-    Private Sub frm_UINumericEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmUnlockScreen_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Enter and Backspace show their pressed image on KeyDown and act on KeyUp, the same as a
         ' tap. Digits and arrows act only on KeyUp, so one key press gives one action.
         Dim ke2 As MouseEventArgs = New MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
@@ -56,7 +56,7 @@ Public Class frmUnlockScreen
                 picBackspace_MouseDown(sender, ke2)
         End Select
     End Sub
-    Private Sub frm_UINumericEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmUnlockScreen_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim ke2 As MouseEventArgs = New MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
             Case Keys.Enter

@@ -69,7 +69,7 @@ Public Class frm_UIAlphaEntry
 	Private WithEvents timerRFIDSymbolFlash As New Timer
 
 
-	Private Sub frm_UIAlphaEntryFull_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+	Private Sub frm_UIAlphaEntry_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
 		'Disable timers
 		timerUpdateHeader.Enabled = False
@@ -87,7 +87,7 @@ Public Class frm_UIAlphaEntry
 		g.Dispose()
 	End Sub
 
-	Private Sub frm_UIAlphaEntryFull_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+	Private Sub frm_UIAlphaEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		Dim dummyevent As New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
 		'Does user action affect idleExit?
@@ -123,7 +123,7 @@ Public Class frm_UIAlphaEntry
 
 	End Sub
 
-	Private Sub frm_UIAlphaEntryFull_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+	Private Sub frm_UIAlphaEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 		Dim dummyevent As New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0)
 
 		'Does user action affect idleExit?
@@ -144,7 +144,7 @@ Public Class frm_UIAlphaEntry
 
 	End Sub
 
-	Private Sub frm_UIAlphaEntryFull_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub frm_UIAlphaEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Dim i As Integer
 		Me.BackColor = globals.mainbackcolour
 		picSeparator0.BackColor = globals.separatorcolor
@@ -620,7 +620,7 @@ Public Class frm_UIAlphaEntry
 		Me.Refresh()
 	End Sub
 
-	Private Sub frmAlphaEntryFull_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+	Private Sub frm_UIAlphaEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 		Dim gdummy As Graphics, holdnote As String
 
 		gdummy = e.Graphics

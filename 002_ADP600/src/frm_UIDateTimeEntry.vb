@@ -44,7 +44,7 @@ Partial Public Class frm_UIDateTimeEntry
     ''' Both timers are stopped so neither ticks after the form closes. An idle tick would otherwise
     ''' run the Home path again.
     ''' </summary>
-    Private Sub frmMenuSetupSystemTimeSet_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frm_UIDateTimeEntry_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
@@ -53,7 +53,7 @@ Partial Public Class frm_UIDateTimeEntry
     ''' Keys call the same press and release handlers as touch, so the buttons draw their pressed
     ''' state. Shift+Escape acts as Home and Escape alone as Quit.
     ''' </summary>
-    Private Sub frm_UINumericEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frm_UIDateTimeEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim me1 As New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         menus.kickIdleExit(timerIdleExit)
         Select Case e.KeyCode
@@ -70,7 +70,7 @@ Partial Public Class frm_UIDateTimeEntry
         End Select
     End Sub
 
-    Private Sub frm_UINumericEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frm_UIDateTimeEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Dim me1 As New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         menus.kickIdleExit(timerIdleExit)
 

@@ -75,7 +75,7 @@ Public Class frm_UIMenuTemplate
     Friend WithEvents picMenu6 As New System.Windows.Forms.PictureBox
 
 
-    Private Sub frmMenu_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frm_UIMenuTemplate_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lastkeydownobject = Nothing
 
         ' init is True only on the first load; later refreshes from MenuActions use the default

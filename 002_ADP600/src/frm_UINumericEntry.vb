@@ -267,7 +267,7 @@ Public Class frm_UINumericEntry
         menus.kickIdleExit(timerIdleExit)
     End Sub
 
-    Private Sub frmNumericEntry_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
+    Private Sub frm_UINumericEntry_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
         Dim g As Graphics = e.Graphics
         If (Not (numin.note = "")) Then
             If numin.note.IndexOf(ControlChars.Cr) > 0 Then

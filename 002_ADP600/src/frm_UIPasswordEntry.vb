@@ -84,7 +84,7 @@ Partial Public Class frm_UIPasswordEntry
     ''' Hardware keys reuse the touch handlers with a synthetic left-button event, so a key press
     ''' behaves like a tap. Shift+Escape acts as Home and plain Escape as Quit.
     ''' </summary>
-    Private Sub frm_UINumericEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frm_UIPasswordEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim fakemouseargs As MouseEventArgs = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
             Case Keys.Escape
@@ -106,7 +106,7 @@ Partial Public Class frm_UIPasswordEntry
     End Sub
 
 
-    Private Sub frm_UINumericEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frm_UIPasswordEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
 
         Dim mouseup As MouseEventArgs = New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         menus.kickIdleExit(timerIdleExit)

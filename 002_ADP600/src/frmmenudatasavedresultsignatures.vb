@@ -25,7 +25,7 @@ Public Class frmMenuDataSavedResultSignatures
     ''' <summary>
     ''' Both timers are stopped so neither ticks again once the page is closing.
     ''' </summary>
-    Private Sub frmMenuToolsSavedResult_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMenuDataSavedResultSignatures_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         'Disable the timer
         timerUpdateHeader.Enabled = False
@@ -39,7 +39,7 @@ Public Class frmMenuDataSavedResultSignatures
     ''' updateSign reads the loaded item and the logged-in user, so both must be set before this
     ''' page loads.
     ''' </summary>
-    Private Sub frmMenuToolsSavedResult_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMenuDataSavedResultSignatures_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         'Set the background colours for the form
         Me.BackColor = mainbackcolour
@@ -66,7 +66,7 @@ Public Class frmMenuDataSavedResultSignatures
 
     End Sub
 
-    Private Sub frmMenuToolsSavedResult_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMenuDataSavedResultSignatures_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         Dim ftsmalltitles, ftsmallcaptions, ftsmallvalues As Font
         Dim x As Integer
@@ -104,7 +104,7 @@ Public Class frmMenuDataSavedResultSignatures
     End Sub
 
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMenuDataSavedResultSignatures_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         'Show the cursor on keypress
         showcursor = True
@@ -139,7 +139,7 @@ Public Class frmMenuDataSavedResultSignatures
 
     End Sub
 
-    Private Sub frmMenuToolsSyslogOptionsEvent_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMenuDataSavedResultSignatures_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 
         'Re-enable the timer
         menus.kickIdleExit(Me.timerIdleExit)
