@@ -131,7 +131,7 @@ Public Class frmMenuSetupRecordingTrace
 			menus.clear()
 		End If
 
-		menus.title = lang.titles(CInt(28))
+		menus.title = lang.titles(28)
 
 		'setup menu items
 		menus.item(0).setup(lang.names(405) & " " & lang.names(389), 1, "", 0)

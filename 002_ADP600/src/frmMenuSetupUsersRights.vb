@@ -148,44 +148,44 @@ Public Class frmMenuSetupUsersRights
         picQuit.Size = New Size(216, 76)
         ' The click handlers treat tag -1 as Quit and tag -2 as Home. Rows carry their screen
         ' position 0 to 6.
-        picQuit.Tag = CInt(-1)
+        picQuit.Tag = -1
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = CInt(-2)
+        picHome.Tag = -2
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
         picMenu0.Location = New Point(16, 94)
         picMenu0.Size = New Size(448, 76)
-        picMenu0.Tag = CInt(0)
+        picMenu0.Tag = 0
         picMenu1.Location = New Point(16, 178)
         picMenu1.Size = New Size(448, 76)
-        picMenu1.Tag = CInt(1)
+        picMenu1.Tag = 1
         picMenu2.Location = New Point(16, 262)
         picMenu2.Size = New Size(448, 76)
-        picMenu2.Tag = CInt(2)
+        picMenu2.Tag = 2
         picMenu3.Location = New Point(16, 346)
         picMenu3.Size = New Size(448, 76)
-        picMenu3.Tag = CInt(3)
+        picMenu3.Tag = 3
         picMenu4.Location = New Point(16, 430)
         picMenu4.Size = New Size(448, 76)
-        picMenu4.Tag = CInt(4)
+        picMenu4.Tag = 4
         picMenu5.Location = New Point(16, 514)
         picMenu5.Size = New Size(448, 76)
-        picMenu5.Tag = CInt(5)
+        picMenu5.Tag = 5
         picMenu6.Location = New Point(16, 598)
         picMenu6.Size = New Size(448, 76)
-        picMenu6.Tag = CInt(6)
+        picMenu6.Tag = 6
         picButUp.Location = New Point(389, 94)
         picButUp.Size = New Size(76, 76)
-        picButUp.Tag = CInt(-3)
+        picButUp.Tag = -3
         picScrollbar.Location = New Point(388, 176)
         picScrollbar.Size = New Size(75, 414)
-        picScrollbar.Tag = CInt(-5)
+        picScrollbar.Tag = -5
         ' The hit tests use this bitmap's height, less 4, as the track length.
         bmscrollbar = New Bitmap(picScrollbar.Width, picScrollbar.Height)
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New Size(76, 76)
-        picButDown.Tag = CInt(-4)
+        picButDown.Tag = -4
 
         'add to form
         Me.Controls.Add(Me.picHeader)
