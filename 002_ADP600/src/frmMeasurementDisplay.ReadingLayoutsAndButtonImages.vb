@@ -560,9 +560,9 @@ Partial Public Class frmMeasurementDisplay
     Private Sub TimerHalfSecond_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerHalfSecond.Tick
         ' Polls all command sources each tick, so a command from each of serial, TCP and USB can
         ' be served in one tick.
-        Dim exportschispe, exportsavedresultsspe, exportcalspe As Boolean
+        Dim exportsyslogspe, exportsavedresultsspe, exportcalspe As Boolean
 
-        exportschispe = False
+        exportsyslogspe = False
         exportsavedresultsspe = False
         exportcalspe = False
 
@@ -635,7 +635,7 @@ Partial Public Class frmMeasurementDisplay
         'export scheduler (handle flagging)
         'syslog export scheduler
         If config.syslogopts.scheduledexportrequired = True Then
-            exportschispe = True
+            exportsyslogspe = True
         End If
         If config.savedresultsopts.scheduledexportrequired = True Then
             exportsavedresultsspe = True
@@ -644,9 +644,9 @@ Partial Public Class frmMeasurementDisplay
             exportcalspe = True
         End If
         ' All pending exports run in a single call, with the form left for its duration.
-        If exportschispe = True Or exportsavedresultsspe = True Or exportcalspe = True Then
+        If exportsyslogspe = True Or exportsavedresultsspe = True Or exportcalspe = True Then
             formLeaving()
-            scheduledexport(exportschispe, exportsavedresultsspe, exportcalspe)
+            scheduledexport(exportsyslogspe, exportsavedresultsspe, exportcalspe)
             formReturning()
         End If
 
