@@ -194,7 +194,7 @@ Public Class NetworkUserAuthenticator
         Dim message, response As String
         Dim sendBytes As Byte()
         Dim cmsg As String
-        Dim sit As NetworkStream
+        Dim clientstream As NetworkStream
         Dim clientSocket As TcpClient
         Dim sleepMilli As Integer
         Dim sleeptime As TimeSpan
@@ -214,12 +214,12 @@ Public Class NetworkUserAuthenticator
             End If
             If valid Then
                 Try
-                    sit = clientSocket.GetStream()
+                    clientstream = clientSocket.GetStream()
 
                     msg("Waiting for data", EventLogEntryType.Information)
                     'start listen code 
                     Dim waitStart As DateTime = DateTime.Now
-                    While sit.DataAvailable = False
+                    While clientstream.DataAvailable = False
                         If (clientSocket.Client.Poll(0, SelectMode.SelectRead) AndAlso clientSocket.Available = 0) OrElse DateTime.Now - waitStart > TimeSpan.FromSeconds(30) Then
                             Throw New System.IO.IOException("No data received from client.")
                         End If
@@ -227,7 +227,7 @@ Public Class NetworkUserAuthenticator
                     End While
 
                     bytes = New [Byte](clientSocket.ReceiveBufferSize) {}
-                    sit.Read(bytes, 0, CInt(clientSocket.ReceiveBufferSize))
+                    clientstream.Read(bytes, 0, clientSocket.ReceiveBufferSize)
                     message = Text.Encoding.ASCII.GetString(bytes)
                     message = message.Substring(0, message.IndexOf(ControlChars.NullChar))
                     If message = Chr(ascii_constants.ENQ) Then
@@ -235,7 +235,7 @@ Public Class NetworkUserAuthenticator
                         cmsg = "OK, Network User Authorisation Server version " & My.Application.Info.Version.ToString
                         cmsg = wrapper.EncryptData(cmsg)
                         bytes2 = Text.Encoding.ASCII.GetBytes(cmsg)
-                        sit.Write(bytes2, 0, bytes2.Length)
+                        clientstream.Write(bytes2, 0, bytes2.Length)
                     ElseIf AscW(message.First) = ascii_constants.STX Then
                         message = message.Substring(1)
                         message = wrapper.DecryptData(message)
@@ -284,13 +284,13 @@ Public Class NetworkUserAuthenticator
                             output = "empty"
                         End If
                         msg("sendBytes()=" & output, EventLogEntryType.Information)
-                        sit.Write(sendBytes, 0, sendBytes.Length)
-                        sit.Flush()
+                        clientstream.Write(sendBytes, 0, sendBytes.Length)
+                        clientstream.Flush()
                     Else
                         msg("Unknown command (" & message & ")", EventLogEntryType.Error)
                     End If
                     msg("Connection closed", EventLogEntryType.Information)
-                    sit.Close()
+                    clientstream.Close()
                 Catch ex As Exception
                     msg(ex.ToString, EventLogEntryType.Error)
                 End Try

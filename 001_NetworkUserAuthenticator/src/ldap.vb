@@ -11,7 +11,7 @@ Public Module ldap
         Dim de As New DirectoryEntry(path, user, pass, AuthenticationTypes.Secure)
         Try
             Using ds As New DirectorySearcher(de)
-                Dim myResults As SearchResult = ds.FindOne
+                ds.FindOne()
                 Return enum_authenticateresult.testedandpassed
             End Using
         Catch ex As Exception
