@@ -61,11 +61,11 @@ Public Class classmenu
                 If bmitems(i).Size <> picMenuItems(i).Size Then bmitems(i) = New Bitmap(picMenuItems(0).Width, picMenuItems(0).Height)
             Next
         End If
-        drawiconbutton(bmquit, 1, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmquit, 1, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmquit
         ' Negative tags mark the fixed buttons, so buttonid never adds toppos to them.
         picQuit.Tag = -1
-        drawiconbutton(bmhome, 1, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmhome, 1, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bmhome
         picHome.Tag = -2
 

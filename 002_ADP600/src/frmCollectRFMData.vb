@@ -137,19 +137,19 @@ Public Class frmCollectRFMData
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bm)
     End Sub
 
     Private Sub updateOk(ByVal buttonstate As Integer)
         Dim bm As New Bitmap(picOk.Width, picOk.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(16), 25, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(16), MENUICONS_GREENTICK, True, buttoncolouropt)
         menus.showimage(picOk, bm)
     End Sub
 

@@ -294,16 +294,16 @@ Partial Public Class frmMeasurementDisplay
     ''' </summary>
     Private Sub updateRecordButton(ByVal buttonstate As Integer)
         If config.record.mode = 0 Then
-            drawiconbutton(bmPrint, 0, lang.keyrefs(33), 29, True, 1) 'DISABLED
+            drawiconbutton(bmPrint, 0, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE) 'DISABLED
         ElseIf config.record.mode <> 2 And config.record.printer = 0 And config.record.limsformat = 0 Then
-            drawiconbutton(bmPrint, 0, lang.keyrefs(33), 29, True, 1) 'DISABLED
+            drawiconbutton(bmPrint, 0, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE) 'DISABLED
         ElseIf config.record.recordafterread <> 0 Then
-            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), 28, True, 1) 'Save
+            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), MENUICONS_RECORDENABLED, True, BUTTONCOLOUR_BLUE) 'Save
         Else
             If result.saved = 2 Then
-                drawiconbutton(bmPrint, buttonstate, lang.keyrefs(36), 28, True, 1) 'Print ('transmit')
+                drawiconbutton(bmPrint, buttonstate, lang.keyrefs(36), MENUICONS_RECORDENABLED, True, BUTTONCOLOUR_BLUE) 'Print ('transmit')
             Else
-                drawiconbutton(bmPrint, buttonstate, lang.keyrefs(33), 29, True, 1) 'Record DISABLED
+                drawiconbutton(bmPrint, buttonstate, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE) 'Record DISABLED
             End If
         End If
 
@@ -317,15 +317,15 @@ Partial Public Class frmMeasurementDisplay
         If digipolfullread.busy = True Then
             If digipolfullread.readtype = classThreadFullRead.readtypes.measurement Then
                 If digipolfullread.cancel = False Then
-                    drawiconbutton(bmRead, buttonstate, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2) 'Halt? Read
+                    drawiconbutton(bmRead, buttonstate, lang.keyrefs(17) & " " & lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN) 'Halt? Read
                 Else
-                    drawiconbutton(bmRead, 0, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2) 'Halt? Read
+                    drawiconbutton(bmRead, 0, lang.keyrefs(17) & " " & lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN) 'Halt? Read
                 End If
             Else
-                drawiconbutton(bmRead, 1, lang.keyrefs(4), 15, True, 2) 'Measure (ZERO LOCKOUT)
+                drawiconbutton(bmRead, 1, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN) 'Measure (ZERO LOCKOUT)
             End If
         Else
-            drawiconbutton(bmRead, buttonstate, lang.keyrefs(4), 15, True, 2) 'Measure
+            drawiconbutton(bmRead, buttonstate, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN) 'Measure
         End If
 
         'update
@@ -335,7 +335,7 @@ Partial Public Class frmMeasurementDisplay
 
     Private Sub updateMenuButton(ByVal buttonstate As Integer)
         Dim gr As Graphics = Graphics.FromImage(bmMenu)
-        drawiconbutton(bmMenu, buttonstate, lang.keyrefs(2), 1, True, 4) 'menu button text
+        drawiconbutton(bmMenu, buttonstate, lang.keyrefs(2), MENUICONS_MAIN, True, BUTTONCOLOUR_RED) 'menu button text
         Dim extrax As Integer = 0
         If buttonstate = 2 Then
             extrax = 1
@@ -384,7 +384,7 @@ Partial Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub updateDataButton(ByVal buttonstate As Integer)
-        drawiconbutton(bmData, buttonstate, lang.names(278), 34, True, 7) 'data
+        drawiconbutton(bmData, buttonstate, lang.names(278), MENUICONS_DATA, True, BUTTONCOLOUR_BROWN) 'data
 
         'update
         picButData.Image = bmData
@@ -415,12 +415,12 @@ Partial Public Class frmMeasurementDisplay
             End If
 
             If digipolfullread.cancel = False Then
-                drawiconbutton(bmZero, buttonstate, lang.keyrefs(17) & " " & zerotitle, 5, True, 6) 'Halt? Zero
+                drawiconbutton(bmZero, buttonstate, lang.keyrefs(17) & " " & zerotitle, MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE) 'Halt? Zero
             Else
-                drawiconbutton(bmZero, 0, lang.keyrefs(17) & " " & zerotitle, 5, True, 6) 'Halt? Zero
+                drawiconbutton(bmZero, 0, lang.keyrefs(17) & " " & zerotitle, MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE) 'Halt? Zero
             End If
         Else
-            drawiconbutton(bmZero, buttonstate, lang.names(6), 5, True, 6) 'zero
+            drawiconbutton(bmZero, buttonstate, lang.names(6), MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE) 'zero
         End If
 
         'update

@@ -76,13 +76,13 @@ Public Class frmMenuCalibrationReport
   ''' </summary>
   Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picQuit.Width, picQuit.Height)
-    drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+    drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
     picQuit.Image = buttonBitmap
   End Sub
 
   Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As System.Windows.Forms.PictureBox)
     Dim buttonBitmap As New Bitmap(picHome.Width, picHome.Height)
-    drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+    drawiconbutton(buttonBitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
     picHome.Image = buttonBitmap
   End Sub
 
@@ -92,9 +92,9 @@ Public Class frmMenuCalibrationReport
   ''' </summary>
   Private Sub updatePrint(ByVal buttonstate As Integer)
     If config.record.mode = 0 Or config.record.mode = 2 Or config.record.printer = 0 Then
-      drawiconbutton(Me.picPrint, 0, lang.keyrefs(5), 10, True, buttoncolouropt)
+      drawiconbutton(Me.picPrint, 0, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     Else
-      drawiconbutton(Me.picPrint, buttonstate, lang.keyrefs(5), 10, True, buttoncolouropt)
+      drawiconbutton(Me.picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End If
 
   End Sub
@@ -137,7 +137,7 @@ Public Class frmMenuCalibrationReport
     Dim res As Boolean = True
     Me.timerIdleExit.Enabled = False
     If config.record.mode = 0 Or config.record.mode = 2 Or config.record.printer = 0 Then
-      drawiconbutton(Me.picPrint, 1, lang.keyrefs(5), 10, True, buttoncolouropt)
+      drawiconbutton(Me.picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
       menus.kickIdleExit(Me.timerIdleExit)
       Exit Sub
     Else

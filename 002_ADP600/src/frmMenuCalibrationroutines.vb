@@ -187,7 +187,7 @@ Partial Public Class frmMenuCalibration
         Dim bitmap As Bitmap
         'Back button creation
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bitmap)
     End Sub
 
@@ -195,7 +195,7 @@ Partial Public Class frmMenuCalibration
         Dim bitmap As Bitmap
         'Home button creation
         bitmap = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bitmap)
     End Sub
 

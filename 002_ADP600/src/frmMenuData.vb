@@ -379,7 +379,7 @@ Public Class frmMenuData
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         ' Button state 2 is drawn on MouseDown and 1 on MouseUp.
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bitmap)
     End Sub
 
@@ -388,7 +388,7 @@ Public Class frmMenuData
         ' Update Home button state
         ' --------------------------------------------------------------------------------
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bitmap)
     End Sub
 

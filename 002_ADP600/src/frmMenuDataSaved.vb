@@ -239,7 +239,7 @@ Public Class frmMenuDataSaved
         Dim btnbmp As New Bitmap(picQuit.Width, picQuit.Height) ' drawing area
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(btnbmp)
 
-        drawiconbutton(btnbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(btnbmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         g.Dispose()
         menus.showimage(picQuit, btnbmp)
 
@@ -250,7 +250,7 @@ Public Class frmMenuDataSaved
         Dim btnbmp As New Bitmap(picHome.Width, picHome.Height) ' drawing area
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(btnbmp)
 
-        drawiconbutton(btnbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(btnbmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         g.Dispose()
         menus.showimage(picHome, btnbmp)
 

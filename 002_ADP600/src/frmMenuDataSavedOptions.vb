@@ -114,13 +114,13 @@ Public Class frmMenuDataSavedOptions
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bmp)
     End Sub
 #End Region

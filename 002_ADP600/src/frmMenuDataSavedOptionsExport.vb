@@ -228,7 +228,7 @@ Public Class frmMenuDataSavedOptionsExport
         bm = New Bitmap(picQuit.Width, picQuit.Height)
 
         ' Button state 2 is drawn on press and 1 on release, as the mouse handlers pass them.
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         picQuit.Image = bm
         If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
@@ -240,7 +240,7 @@ Public Class frmMenuDataSavedOptionsExport
 
         bm = New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         picHome.Image = bm
         If homebitmap IsNot Nothing Then homebitmap.Dispose()

@@ -389,12 +389,12 @@ Public Class frmMenuDataSavedOptionsFilter
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = tempbitmap
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tempbitmap, buttonstate, globals.lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = tempbitmap
     End Sub
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown, picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown 'check buttonid here for general case

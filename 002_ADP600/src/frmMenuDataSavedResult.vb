@@ -430,7 +430,7 @@ remappresult:
         Dim b As Bitmap
 
         b = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, b)
     End Sub
 
@@ -438,7 +438,7 @@ remappresult:
         Dim b As Bitmap
 
         b = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, b)
     End Sub
 

@@ -202,7 +202,7 @@ Public Class frmMenuDataSyslog
         Dim graphic As System.Drawing.Graphics
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
         graphic = Drawing.Graphics.FromImage(bitmap)
-        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         graphic.Dispose()
         menus.showimage(picQuit, bitmap)
     End Sub
@@ -212,7 +212,7 @@ Public Class frmMenuDataSyslog
         Dim graphic As System.Drawing.Graphics
         bitmap = New Bitmap(picHome.Width, picHome.Height)
         graphic = Drawing.Graphics.FromImage(bitmap)
-        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         graphic.Dispose()
         menus.showimage(picHome, bitmap)
     End Sub

@@ -201,7 +201,7 @@ Public Class frmMenuDataSyslogEvent
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As Windows.Forms.PictureBox)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         graphics.Dispose()
         menus.showimage(picQuit, bitmap)
     End Sub
@@ -209,7 +209,7 @@ Public Class frmMenuDataSyslogEvent
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim graphics As Drawing.Graphics = drawing.Graphics.FromImage(bitmap)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         graphics.Dispose()
         menus.showimage(picHome, bitmap)
     End Sub
@@ -220,9 +220,9 @@ Public Class frmMenuDataSyslogEvent
         ' Once a comment exists, the button is always drawn in state 0, whatever state is passed
         ' in.
         If eventcomment = "" Then
-            drawiconbutton(bitmap, buttonstate, lang.names(379), 36, True, buttoncolouropt)
+            drawiconbutton(bitmap, buttonstate, lang.names(379), MENUICONS_COMMENT, True, buttoncolouropt)
         Else
-            drawiconbutton(bitmap, 0, lang.names(379), 36, True, buttoncolouropt)
+            drawiconbutton(bitmap, 0, lang.names(379), MENUICONS_COMMENT, True, buttoncolouropt)
         End If
 
         graphics.Dispose()

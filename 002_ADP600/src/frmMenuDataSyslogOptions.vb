@@ -341,7 +341,7 @@ Public Class frmMenuDataSyslogOptions
         'Read the BitMap image
         Dim quitBitmap As New System.Drawing.Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(quitBitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         'Convert it to an icon
         menus.showimage(picQuit, quitBitmap)
 
@@ -351,7 +351,7 @@ Public Class frmMenuDataSyslogOptions
         'Read the BitMap image
         Dim homeBitmap As New System.Drawing.Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(homeBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(homeBitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         'Convert it to an icon
         menus.showimage(picHome, homeBitmap)

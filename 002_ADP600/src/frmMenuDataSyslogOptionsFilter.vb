@@ -372,13 +372,13 @@ Public Class frmMenuDataSyslogOptionsFilter
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim offbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         globals.menus.showimage(picQuit, offbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim offbmp As New Bitmap(picHome.Width, picHome.Height)
-        globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(offbmp, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         globals.menus.showimage(picHome, offbmp)
     End Sub
 

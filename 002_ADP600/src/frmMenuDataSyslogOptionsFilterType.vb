@@ -254,7 +254,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         Dim tempbmp As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tempbmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, tempbmp)
 
@@ -264,7 +264,7 @@ Public Class frmMenuDataSyslogOptionsFilterType
 
         Dim tempbmp As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tempbmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, tempbmp)
 

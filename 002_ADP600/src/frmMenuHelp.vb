@@ -256,14 +256,14 @@ Public Class frmMenuHelp
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
         ' State 2 is passed on press and 1 on release.
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, buttonbitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, buttonbitmap)
     End Sub
 

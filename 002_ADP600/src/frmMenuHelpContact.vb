@@ -102,13 +102,13 @@ Public Class frmMenuHelpContact
     ''' </summary>
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bm)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bm)
     End Sub
 

@@ -112,14 +112,14 @@ Public Class frmMenuHelpData
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim img As New Bitmap(picQuit.Width(), picQuit.Height())
 
-        drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(img, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, img)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picvar As PictureBox)
         Dim img As New Bitmap(picvar.Width(), picvar.Height())
 
-        drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(img, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picvar, img)
     End Sub
@@ -127,7 +127,7 @@ Public Class frmMenuHelpData
     Private Sub updateAddInfo(ByVal buttonstate As Integer)
         Dim img As New Bitmap(picAddInfo.Width(), picAddInfo.Height())
 
-        drawiconbutton(img, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
+        drawiconbutton(img, buttonstate, lang.keyrefs(39), MENUICONS_INFO, True, buttoncolouropt)
 
         menus.showimage(picAddInfo, img)
     End Sub
@@ -138,10 +138,10 @@ Public Class frmMenuHelpData
         ' then always drawn in state 0.
         If config.record.mode = outputrecordmode.maunal Or config.record.mode = outputrecordmode.batchmode Or config.record.printer = outputprinter.noprinter Then
             'disabled
-            drawiconbutton(picPrint, 0, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, 0, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         Else
             'printer enabled
-            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         End If
     End Sub
 

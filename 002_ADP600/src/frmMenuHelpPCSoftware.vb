@@ -118,7 +118,7 @@ Public Class frmMenuHelpPCSoftware
 
         Dim bmp As Bitmap = New Bitmap(Me.picQuit.Width, Me.picQuit.Height)
 
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(Me.picQuit, bmp)
 
     End Sub
@@ -126,7 +126,7 @@ Public Class frmMenuHelpPCSoftware
 
         Dim bmp As Bitmap = New Bitmap(Me.picHome.Width, Me.picHome.Height)
 
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(Me.picHome, bmp)
 
     End Sub
@@ -134,7 +134,7 @@ Public Class frmMenuHelpPCSoftware
 
         Dim bmp As Bitmap = New Bitmap(Me.picCopytoUSB.Width, Me.picCopytoUSB.Height)
 
-        drawiconbutton(bmp, buttonstate, lang.names(311), 21, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.names(311), MENUICONS_PLUS, True, buttoncolouropt)
         menus.showimage(Me.picCopytoUSB, bmp)
 
     End Sub

@@ -244,7 +244,7 @@ Public Class frmMenuMaintenance
         Dim bitmapButton As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
         Dim graphics As Graphics = graphics.FromImage(bitmapButton)
 
-        drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         graphics.Dispose()
 
         menus.showimage(picQuit, bitmapButton)
@@ -256,7 +256,7 @@ Public Class frmMenuMaintenance
         Dim bitmapButton As Bitmap = New Bitmap(picHome.Width, picHome.Height)
         Dim graphics As Graphics = graphics.FromImage(bitmapButton)
 
-        drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmapButton, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         graphics.Dispose()
 
         menus.showimage(picHome, bitmapButton)

@@ -329,13 +329,13 @@ Public Class frmMenuMaintenanceBackup
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim canvas As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(canvas, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(canvas, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, canvas)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim canvas As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(canvas, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(canvas, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, canvas)
     End Sub
 

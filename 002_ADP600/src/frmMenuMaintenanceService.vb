@@ -30,7 +30,7 @@ Public Class frmMenuMaintenanceService
         Dim bitmapbutton As Bitmap
 
         bitmapbutton = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bitmapbutton
     End Sub
 
@@ -38,7 +38,7 @@ Public Class frmMenuMaintenanceService
         Dim bitmapbutton As Bitmap
 
         bitmapbutton = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmapbutton, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bitmapbutton
     End Sub
 
@@ -47,7 +47,7 @@ Public Class frmMenuMaintenanceService
             Exit Sub
         End If
 
-        drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), 10, True, buttoncolouropt)
+        drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End Sub
 
     '

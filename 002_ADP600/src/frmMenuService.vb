@@ -244,7 +244,7 @@ Public Class frmMenuService
         ' A new bitmap is created on every press or release.
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         ' draw background
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = buttonbitmap
         If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
         lastquitbitmap = buttonbitmap
@@ -253,7 +253,7 @@ Public Class frmMenuService
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
 
         ' draw background
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = buttonbitmap
         If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
         lasthomebitmap = buttonbitmap

@@ -321,7 +321,7 @@ Public Class frmMenuServiceCalibration
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim picbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, picbitmap)
 
     End Sub
@@ -329,7 +329,7 @@ Public Class frmMenuServiceCalibration
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picbitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Call drawiconbutton(picbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, picbitmap)
 
     End Sub

@@ -340,7 +340,7 @@ Public Class frmMenuServiceCalibrationFilter
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) ' annuleren / cancel
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt) ' annuleren / cancel
         picQuit.Image = buttonbitmap
     End Sub
 
@@ -352,7 +352,7 @@ Public Class frmMenuServiceCalibrationFilter
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'niveau 1
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt) 'niveau 1
         picHome.Image = buttonbitmap
     End Sub
 

@@ -220,13 +220,13 @@ Public Class frmMenuServiceCalibrationFilterCalib
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmpbutton As New Bitmap(picQuit.Width, picQuit.Height)
-        globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         picQuit.Image = bmpbutton
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmpbutton As New Bitmap(picHome.Width, picHome.Height)
-        globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmpbutton, buttonstate, lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         picHome.Image = bmpbutton
     End Sub
 

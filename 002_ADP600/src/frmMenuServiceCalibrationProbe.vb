@@ -92,7 +92,7 @@ Public Class frmMenuServiceCalibrationProbe
         picQuitimage = New Bitmap(picQuit.Width, picQuit.Height)
 
         ' Called with 1 at load and with 2 while the button is pressed.
-        globals.drawiconbutton(picQuitimage, buttonstate, lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(picQuitimage, buttonstate, lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         picQuit.Image = picQuitimage
 
     End Sub
@@ -101,7 +101,7 @@ Public Class frmMenuServiceCalibrationProbe
 
         picHomeimage = New Bitmap(picHome.Width, picHome.Height)
 
-        globals.drawiconbutton(picHomeimage, buttonstate, lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(picHomeimage, buttonstate, lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         picHome.Image = picHomeimage
 
     End Sub

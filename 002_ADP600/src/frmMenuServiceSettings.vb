@@ -555,7 +555,7 @@ Partial Public Class frmMenuServiceSettings
 
         bm = New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, bm)
 
@@ -567,7 +567,7 @@ Partial Public Class frmMenuServiceSettings
 
         bm = New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, bm)
 

@@ -315,14 +315,14 @@ Partial Public Class frmMenuServiceSettingsInstr
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bm
         If quitbuttonbm IsNot Nothing Then quitbuttonbm.Dispose()
         quitbuttonbm = bm
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bm
         If homebuttonbm IsNot Nothing Then homebuttonbm.Dispose()
         homebuttonbm = bm

@@ -303,13 +303,13 @@ Public Class frmMenuServiceToolsDefault
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bit = New Bitmap(picQuit.Width, picQuit.Height)
-        globals.drawiconbutton(bit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        globals.drawiconbutton(bit, buttonstate, lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, buttoncolouropt)
         globals.menus.showimage(picQuit, bit)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bit = New Bitmap(picHome.Width, picHome.Height)
-        globals.drawiconbutton(bit, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        globals.drawiconbutton(bit, buttonstate, lang.keyrefs(35), globals.MENUICONS_HOME, True, buttoncolouropt)
         globals.menus.showimage(picHome, bit)
     End Sub
 

@@ -185,7 +185,7 @@ Public Class frmMenuServiceToolsDiagnostic
         If digipolDiagnotic.status <= 4 Then
             buttonstate = 0
         End If
-        drawiconbutton(bitmap1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap1, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bitmap1)
     End Sub
 
@@ -198,7 +198,7 @@ Public Class frmMenuServiceToolsDiagnostic
         If digipolDiagnotic.status <= 4 Then
             buttonstate = 0
         End If
-        drawiconbutton(bitmap1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap1, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bitmap1)
     End Sub
 
@@ -211,7 +211,7 @@ Public Class frmMenuServiceToolsDiagnostic
         If digipolDiagnotic.status <= 4 Then
             buttonstate = 0
         End If
-        drawiconbutton(bitmap1, buttonstate, "PDF to USB", 10, True, buttoncolouropt)
+        drawiconbutton(bitmap1, buttonstate, "PDF to USB", MENUICONS_PRINT, True, buttoncolouropt)
         menus.showimage(picRecord, bitmap1)
     End Sub
 

@@ -92,7 +92,7 @@ Public Class frmMenuServiceToolsExercise
 
         Dim bmpquit As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, bmpquit)
 
@@ -102,7 +102,7 @@ Public Class frmMenuServiceToolsExercise
 
         Dim bmphome As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, bmphome)
 

@@ -57,13 +57,13 @@ Public Class frmMenuServiceToolsPolalign
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bmp)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)        'buttonstate : 0=disabled 1=up 2=down
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
-        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Call drawiconbutton(bmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bmp)
     End Sub
 

@@ -97,7 +97,7 @@ Public Class frmMenuServiceToolsPotalignment
 
         Dim tempbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, tempbitmap)
 
@@ -108,7 +108,7 @@ Public Class frmMenuServiceToolsPotalignment
         Dim tempbitmap As New Bitmap(picHome.Width, picHome.Height)
 
 
-        drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tempbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, tempbitmap)
 

@@ -390,7 +390,7 @@ Public Class frmMenuServiceToolsRecordservice
         Dim bitmap As New System.Drawing.Bitmap(picQuit.Width, picQuit.Height)
         Dim graphics As System.Drawing.Graphics
         graphics = System.Drawing.Graphics.FromImage(bitmap)
-        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         graphics.Dispose()
         globals.menus.showimage(picQuit, bitmap)
     End Sub
@@ -399,7 +399,7 @@ Public Class frmMenuServiceToolsRecordservice
         Dim bitmap As New System.Drawing.Bitmap(picHome.Width, picHome.Height)
         Dim graphics As System.Drawing.Graphics
         graphics = System.Drawing.Graphics.FromImage(bitmap)
-        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bitmap, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         graphics.Dispose()
         globals.menus.showimage(picHome, bitmap)
     End Sub

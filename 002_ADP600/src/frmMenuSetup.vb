@@ -611,14 +611,14 @@ Public Class frmMenuSetup
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(img1, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt) 'Quit
+        drawiconbutton(img1, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt) 'Quit
         menus.showimage(picQuit, img1)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim img1 As Drawing.Bitmap
         img1 = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(img1, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'Home
+        drawiconbutton(img1, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt) 'Home
         menus.showimage(picHome, img1)
     End Sub
 

@@ -152,12 +152,12 @@ Public Class frmMenuSetupDisplay
 
     Private Sub updateQuitButton(buttonstate As Integer, picQuit As PictureBox)
         Dim pic As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(pic, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(pic, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, pic)
     End Sub
     Private Sub updateHomeButton(buttonstate As Integer, picHome As PictureBox)
         Dim pic As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(pic, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(pic, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, pic)
     End Sub
 

@@ -409,7 +409,7 @@ Public Class frmMenuSetupMethodItem
 	Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 		Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
 		Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
-		drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+		drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 		g.Dispose()
 		menus.showimage(picQuit, bm)
 	End Sub
@@ -417,7 +417,7 @@ Public Class frmMenuSetupMethodItem
 	Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 		Dim bm As New Bitmap(picHome.Width, picHome.Height)
 		Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
-		drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+		drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 		g.Dispose()
 		menus.showimage(picHome, bm)
 	End Sub

@@ -396,7 +396,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         Dim butbmp As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(butbmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, butbmp)
 
     End Sub
@@ -405,7 +405,7 @@ Public Class frmMenuSetupMethodItemAdvanced
 
         Dim butbmp As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(butbmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, butbmp)
 
     End Sub

@@ -227,7 +227,7 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmpquit As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmpquit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmpquit
         If lastquitbitmap IsNot Nothing Then lastquitbitmap.Dispose()
         lastquitbitmap = bmpquit
@@ -235,7 +235,7 @@ Public Class frmMenuSetupMethodItemAdvancedLimit
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmphome As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmphome, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bmphome
         If lasthomebitmap IsNot Nothing Then lasthomebitmap.Dispose()
         lasthomebitmap = bmphome

@@ -197,13 +197,13 @@ Public Class frmMenuSetupMethodItemAdvancedResolutions
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim b As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(b, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, b)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(b, buttonstate, lang.keyrefs(&H23), 14, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(&H23), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, b)
     End Sub
 

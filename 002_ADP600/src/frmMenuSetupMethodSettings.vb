@@ -314,13 +314,13 @@ Public Class frmMenuSetupMethodSettings
 
   Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
     Dim aBitmap As New Bitmap(picQuit.Width, picQuit.Height)
-    drawiconbutton(aBitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+    drawiconbutton(aBitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
     picQuit.Image = aBitmap
   End Sub
 
   Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
     Dim aBitmap As New Bitmap(picHome.Width, picHome.Height)
-    drawiconbutton(aBitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+    drawiconbutton(aBitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
     picHome.Image = aBitmap
   End Sub
 

@@ -372,14 +372,14 @@ Public Class frmMenuSetupReadingScaleAlter
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim quitbitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(quitbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, quitbitmap) 'End of the buttons section
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim homebitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(homebitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, homebitmap) 'End of the buttons section
     End Sub
 

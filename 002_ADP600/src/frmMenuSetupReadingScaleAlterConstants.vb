@@ -373,13 +373,13 @@ Public Class frmMenuSetupReadingScaleAlterConstants
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(iconstring, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(iconstring, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, iconstring)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim iconstring As Bitmap = New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(iconstring, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(iconstring, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, iconstring)
     End Sub
 

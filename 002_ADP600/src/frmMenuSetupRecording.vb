@@ -359,7 +359,7 @@ Public Class frmMenuSetupRecording
         Dim buttonimage As New Bitmap(picQuit.Width, picQuit.Height)
 
         'Draw button border & fill
-        drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(buttonimage, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, buttonimage)
 
@@ -371,7 +371,7 @@ Public Class frmMenuSetupRecording
         Dim buttonimage As New Bitmap(picHome.Width, picHome.Height)
 
         'Draw button border & fill
-        drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(buttonimage, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, buttonimage)
 

@@ -308,14 +308,14 @@ Public Class frmMenuSetupRecordingCSV
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         'draws an icon vector on bitmap.
         menus.showimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         'draws an icon vector on bitmap.
         menus.showimage(picHome, bitmap)
     End Sub

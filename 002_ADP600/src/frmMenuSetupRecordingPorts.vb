@@ -186,7 +186,7 @@ Partial Public Class frmMenuSetupRecordingPorts
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim tmpBitMap As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, tmpBitMap)
 
     End Sub
@@ -194,7 +194,7 @@ Partial Public Class frmMenuSetupRecordingPorts
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim tmpBitMap As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tmpBitMap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, tmpBitMap)
 
     End Sub

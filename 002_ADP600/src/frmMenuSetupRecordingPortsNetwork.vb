@@ -532,7 +532,7 @@ Public Class frmMenuSetupRecordingPortsNetwork
         Dim buttonbmp As New Bitmap(picQuit.Width, picQuit.Height)
 
         ' draw quit button
-        drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         ' add to picture box
         Dim oldbmp As Image = picQuit.Image
@@ -545,7 +545,7 @@ Public Class frmMenuSetupRecordingPortsNetwork
         Dim buttonbmp As New Bitmap(picHome.Width, picHome.Height)
 
         ' draw home button
-        drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(buttonbmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         ' add to picture box
         Dim oldbmp As Image = picHome.Image

@@ -242,7 +242,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
     Private Sub updateQuitButton(ByVal buttonstate As Int32, ByVal picQuit As PictureBox)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, bitmap)
 
@@ -251,7 +251,7 @@ Partial Class frmMenuSetupRecordingPortsSerial
     Private Sub updateHomeButton(ByVal buttonstate As Int32, ByVal picHome As PictureBox)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt) 'home menu (35)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt) 'home menu (35)
 
         menus.showimage(picHome, bitmap)
 

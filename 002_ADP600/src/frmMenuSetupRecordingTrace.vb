@@ -291,7 +291,7 @@ Public Class frmMenuSetupRecordingTrace
 	Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 		Dim img As New Bitmap(picQuit.Width, picQuit.Height)
 
-		drawiconbutton(img, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+		drawiconbutton(img, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 		picQuit.Image = img
 		If quitbitmap IsNot Nothing Then quitbitmap.Dispose()
 		quitbitmap = img
@@ -304,7 +304,7 @@ Public Class frmMenuSetupRecordingTrace
 	Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 		Dim img As New Bitmap(picHome.Width, picHome.Height)
 
-		drawiconbutton(img, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+		drawiconbutton(img, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 		picHome.Image = img
 		If homebitmap IsNot Nothing Then homebitmap.Dispose()
 		homebitmap = img

@@ -199,7 +199,7 @@ Public Class frmMenuSetupSystemTime
         iconbmp = New Bitmap(picQuit.Width, picQuit.Height)
         icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
-        globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
         globals.menus.showimage(picQuit, iconbmp)
@@ -213,7 +213,7 @@ Public Class frmMenuSetupSystemTime
         iconbmp = New Bitmap(picHome.Width, picHome.Height)
         icongraphics = System.Drawing.Graphics.FromImage(iconbmp)
 
-        globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(iconbmp, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         icongraphics.Dispose()
 
         globals.menus.showimage(picHome, iconbmp)

@@ -137,7 +137,7 @@ Public Class frmMenuSetupUsersCFRReview
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bitmap
     End Sub
 
@@ -145,21 +145,21 @@ Public Class frmMenuSetupUsersCFRReview
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bitmap
     End Sub
 
     Private Sub updateYes(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picYes.Width, picYes.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(18), 25, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(18), MENUICONS_GREENTICK, True, buttoncolouropt)
         picYes.Image = bitmap
     End Sub
 
     Private Sub updateNo(ByVal buttonstate As Integer)
         Dim bitmap As New Bitmap(picNo.Width, picNo.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(19), 26, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(19), MENUICONS_REDCROSS, True, buttoncolouropt)
         picNo.Image = bitmap
     End Sub
 

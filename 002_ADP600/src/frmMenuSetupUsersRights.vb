@@ -279,12 +279,12 @@ Public Class frmMenuSetupUsersRights
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim picQuit_ As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(picQuit_, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(picQuit_, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, picQuit_)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim picHome_ As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(picHome_, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(picHome_, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, picHome_)
     End Sub
 #End Region

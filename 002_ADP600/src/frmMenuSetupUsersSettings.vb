@@ -419,13 +419,13 @@ Public Class frmMenuSetupUsersSettings
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As Windows.Forms.PictureBox)
         Dim imbbmp As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(imbbmp, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, imbbmp)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim imbbmp As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(imbbmp, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, imbbmp)
     End Sub
 

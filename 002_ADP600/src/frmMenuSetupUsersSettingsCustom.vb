@@ -660,7 +660,7 @@ Public Class frmMenuSetupUsersSettingsCustom
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmtemp1 As New Bitmap(picQuit.Width, picQuit.Height)
 
-        globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, globals.buttoncolouropt)
         picQuit.Image = bmtemp1
         If quitbuttonbitmap IsNot Nothing Then quitbuttonbitmap.Dispose()
         quitbuttonbitmap = bmtemp1
@@ -668,7 +668,7 @@ Public Class frmMenuSetupUsersSettingsCustom
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmtemp1 As New Bitmap(picHome.Width, picHome.Height)
 
-        globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmtemp1, buttonstate, globals.lang.keyrefs(35), globals.MENUICONS_HOME, True, globals.buttoncolouropt)
         picHome.Image = bmtemp1
         If homebuttonbitmap IsNot Nothing Then homebuttonbitmap.Dispose()
         homebuttonbitmap = bmtemp1

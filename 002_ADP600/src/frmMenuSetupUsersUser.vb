@@ -346,13 +346,13 @@ Public Class frmMenuSetupUsersUser
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim newimage As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(newimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(newimage, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, newimage)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim newimage As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(newimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(newimage, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, newimage)
     End Sub
 

@@ -149,7 +149,7 @@ Public Class frmMenuSetupUsersUserInfo
 
         Dim outputBMP As New Bitmap(picQuit.Width, picQuit.Height)
 
-        Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, outputBMP)
 
     End Sub
@@ -158,7 +158,7 @@ Public Class frmMenuSetupUsersUserInfo
 
         Dim outputBMP As New Bitmap(picHome.Width, picHome.Height)
 
-        Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        Call drawiconbutton(outputBMP, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, outputBMP)
 
     End Sub

@@ -88,7 +88,7 @@ Public Class frmMenuSetupUsersUserPairRFID
         Dim bmQuit As New Bitmap(picQuit.Width, picQuit.Height)
         Dim gQuit As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmQuit)
 
-        drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmQuit
         gQuit.Dispose()
     End Sub
@@ -96,7 +96,7 @@ Public Class frmMenuSetupUsersUserPairRFID
         Dim bmnext As New Bitmap(picHome.Width, picHome.Height)
         Dim gnext As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmnext)
 
-        drawiconbutton(bmnext, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmnext, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bmnext
         gnext.Dispose()
     End Sub
@@ -104,7 +104,7 @@ Public Class frmMenuSetupUsersUserPairRFID
         Dim bm As New Bitmap(picButton.Width, picButton.Height)
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
 
-        drawiconbutton(bm, buttonstate, lang.keyrefs(9), 22, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(9), MENUICONS_MINUS, True, buttoncolouropt)
         picButton.Image = bm
         g.Dispose()
     End Sub

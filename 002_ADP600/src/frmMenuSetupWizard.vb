@@ -125,14 +125,14 @@ Public Class frmMenuSetupWizard
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(b, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         menus.showimage(picQuit, b)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim b As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(b, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(b, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         menus.showimage(picHome, b)
     End Sub

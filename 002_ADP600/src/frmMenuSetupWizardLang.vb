@@ -133,13 +133,13 @@ Public Class frmMenuSetupWizardLang
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim butbitmap As Bitmap
         butbitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(butbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(butbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = butbitmap
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim butbitmap As Bitmap
         butbitmap = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(butbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(butbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = butbitmap
     End Sub
     Private Sub updateLangButton(ByVal buttonstate As Integer, _

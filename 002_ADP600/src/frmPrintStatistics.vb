@@ -129,7 +129,7 @@ Public Class frmPrintStatistics
 
         bitmap = New Bitmap(picInfo.Width, picInfo.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(39), MENUICONS_INFO, True, buttoncolouropt)
         picInfo.Image = bitmap
     End Sub
 
@@ -138,7 +138,7 @@ Public Class frmPrintStatistics
 
         bitmap = New Bitmap(picClear.Width, picClear.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(9), 26, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(9), MENUICONS_REDCROSS, True, buttoncolouropt)
         picClear.Image = bitmap
 
     End Sub
@@ -148,9 +148,9 @@ Public Class frmPrintStatistics
         ' When printing is disabled the button is always drawn in state 0, so a press shows no
         ' feedback.
         If printenabled = True Then
-            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         Else
-            drawiconbutton(picPrint, 0, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, 0, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         End If
 
 
@@ -162,7 +162,7 @@ Public Class frmPrintStatistics
 
         bitmap = New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bitmap
     End Sub
 
@@ -171,7 +171,7 @@ Public Class frmPrintStatistics
 
         bitmap = New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bitmap
     End Sub
 
@@ -179,9 +179,9 @@ Public Class frmPrintStatistics
         ' Ten is the same limit used in Load and picRead_MouseUp. At the limit the button is
         ' always drawn in state 0.
         If statresults.count < 10 Then
-            drawiconbutton(picRead, buttonstate, lang.keyrefs(4), 15, True, 2)
+            drawiconbutton(picRead, buttonstate, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
         Else
-            drawiconbutton(picRead, 0, lang.keyrefs(4), 15, True, 2)
+            drawiconbutton(picRead, 0, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
         End If
 
 

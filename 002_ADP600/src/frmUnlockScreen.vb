@@ -208,12 +208,12 @@ Public Class frmUnlockScreen
 
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim bm As Bitmap = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bm
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim bm As Bitmap = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         picHome.Image = bm
     End Sub
     Private Sub updateSelect(ByVal buttonstate As Integer)

@@ -997,14 +997,14 @@ Public Class frm_UIAlphaEntry
 
 	Private Sub updateQuitButton(ByVal buttonstate As Integer)
 
-		drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+		drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
 		picQuit.Image = bmquit
 	End Sub
 
 	Private Sub updateHomeButton(ByVal buttonstate As Integer)
 
-		drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+		drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
 		picHome.Image = bmhome
 	End Sub
@@ -1185,7 +1185,7 @@ Public Class frm_UIAlphaEntry
 	End Sub
 
 	Private Sub updateChangeButton(ByVal buttonstate As Integer)
-		drawiconbutton(bmchange, buttonstate, lang.names(414), 0, True, buttoncolouropt)
+		drawiconbutton(bmchange, buttonstate, lang.names(414), MENUICONS_NONE, True, buttoncolouropt)
 		picChange.Image = bmchange
 	End Sub
 

@@ -504,7 +504,7 @@ Public Class frm_UIListDialog
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bm, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        drawiconbutton(bm, buttonstate, globals.lang.keyrefs(1), MENUICONS_REDQUIT, True, globals.buttoncolouropt)
 
         menus.showimage(picQuit, bm)
     End Sub
@@ -512,7 +512,7 @@ Public Class frm_UIListDialog
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bm, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        drawiconbutton(bm, buttonstate, globals.lang.keyrefs(35), MENUICONS_HOME, True, globals.buttoncolouropt)
 
         menus.showimage(picHome, bm)
 

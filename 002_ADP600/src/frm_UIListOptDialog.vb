@@ -523,14 +523,14 @@ Public Class frm_UIListOptDialog
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), &H17S, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, buttonbitmap)
     End Sub
 
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), &HES, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, buttonbitmap)
     End Sub
 

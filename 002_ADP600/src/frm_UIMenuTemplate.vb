@@ -181,13 +181,13 @@ Public Class frm_UIMenuTemplate
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim drawbutton As New Bitmap(picQuit.Width, picQuit.Height)
-        globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(1), globals.MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, drawbutton)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim drawbutton As New Bitmap(picHome.Width, picHome.Height)
-        globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        globals.drawiconbutton(drawbutton, buttonstate, lang.keyrefs(35), globals.MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, drawbutton)
     End Sub
 

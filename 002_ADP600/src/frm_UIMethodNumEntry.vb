@@ -333,13 +333,13 @@ Public Class frm_UIMethodNumEntry
     End Sub
 
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
-        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         picQuit.Image() = bmquit
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
-        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         picHome.Image() = bmhome
     End Sub

@@ -135,13 +135,13 @@ Partial Public Class frm_UIPasswordEntry
     ''' </summary>
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
 
-        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
 
         picQuit.Image = bmquit
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
 
-        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
 
         picHome.Image = bmhome
     End Sub
@@ -481,7 +481,7 @@ Partial Public Class frm_UIPasswordEntry
     ''' </summary>
     Private Sub updateChange(ByVal buttonstate As Integer)
         If Not (showchange And users.fastchange) Then buttonstate = 0
-        drawiconbutton(bmchange, buttonstate, lang.names(59), 0, True, buttoncolouropt)
+        drawiconbutton(bmchange, buttonstate, lang.names(59), MENUICONS_NONE, True, buttoncolouropt)
         picChange.Image = bmchange
     End Sub
 End Class

@@ -250,13 +250,13 @@ Public Class frm_UIPopupMessage
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bm As Bitmap
         bm = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bm)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bm As Bitmap
         bm = New Bitmap(picHome.Width, picHome.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bm)
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
@@ -355,7 +355,7 @@ Public Class frm_UIPopupMessage
         If msgpopup.softIcons(index) > 0 Then
             drawbuttonwithimageright(bm, msgpopup.softCaptions(index), msgpopup.softIcons(index), buttonstate, True)
         Else
-            drawiconbutton(bm, buttonstate, msgpopup.softCaptions(index), 0, True, buttoncolouropt)
+            drawiconbutton(bm, buttonstate, msgpopup.softCaptions(index), MENUICONS_NONE, True, buttoncolouropt)
         End If
         pic.Image = bm
     End Sub

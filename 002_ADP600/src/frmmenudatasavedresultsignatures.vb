@@ -189,7 +189,7 @@ Public Class frmMenuDataSavedResultSignatures
         'control. Draw() event seemd to flash the screen
         bufbm = New Bitmap(picQuit.Width, picQuit.Height)
 
-        drawiconbutton(bufbm, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bufbm, buttonstate, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         menus.showimage(picQuit, bufbm)
 
     End Sub
@@ -201,7 +201,7 @@ Public Class frmMenuDataSavedResultSignatures
         'Create a new bitmap for drawing everything into
         bufbm = New Bitmap(picHome.Width, picHome.Height)
 
-        drawiconbutton(bufbm, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bufbm, buttonstate, lang.keyrefs(35), MENUICONS_HOME, True, buttoncolouropt)
         menus.showimage(picHome, bufbm)
 
     End Sub
@@ -239,7 +239,7 @@ Public Class frmMenuDataSavedResultSignatures
 
         ' The button image is rebuilt on every state change so its enabled state tracks the
         ' current user and signatures.
-        drawiconbutton(bufbm, buttonstate, lang.names(386), 37, True, buttoncolouropt)
+        drawiconbutton(bufbm, buttonstate, lang.names(386), MENUICONS_SIGN, True, buttoncolouropt)
         menus.showimage(picSign, bufbm)
 
     End Sub
