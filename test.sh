@@ -32,7 +32,8 @@ for p in "${tests[@]}"; do
     summary+="$c: ${p_:-0} passed, ${f_:-0} failed (exit $rc)"$'\n'
     # a run that left no results (a crash, the time limit) counts as one failure; its last lines say why
     [ -n "$p_" ] || { status=1; failed=$((failed+1)); summary+="$c left no results; its last lines:"$'\n'"$(grep -v '^ *at \|X11 Error\|^  *Error:\|Request:\|Resource ID:\|Serial:\|Hwnd:\|Control:' "$out" | tail -25)"$'\n'; }
-    fails=$(grep '\[FAIL\]' "$out" | sed 's/^ */  /'); [ -z "$fails" ] || summary+="$fails"$'\n'
+    # each failure with the first lines of its message
+    fails=$(grep -A4 '\[FAIL\]' "$out" | grep -v '^--$\|Stack Trace:\|^ *at ' | sed 's/^ */  /'); [ -z "$fails" ] || summary+="$fails"$'\n'
     rm -f "$out"
     pkill -f 'socat pty,raw,echo=0,link=COM2 ' # the COM2 line a test class made
   done

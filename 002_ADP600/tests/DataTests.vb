@@ -573,9 +573,9 @@ Public Class DataTests
         Return Sql(EventsDb, "SELECT text FROM syslog ORDER BY i").ToList()
     End Function
 
-    ''' <summary>Runs SQL on a database file with the sqlite3 command; the rows, fields joined with |.</summary>
+    ''' <summary>Runs SQL on a database file with the sqlite3 command, waiting while the running program holds the file's lock; the rows, fields joined with |.</summary>
     Private Shared Function Sql(ByVal database As String, ByVal query As String) As String()
-        Dim p As Process = Process.Start(New ProcessStartInfo("sqlite3", "-bail """ & database & """ """ & query & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim p As Process = Process.Start(New ProcessStartInfo("sqlite3", "-cmd "".timeout 30000"" -bail """ & database & """ """ & query & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim output As String = p.StandardOutput.ReadToEnd()
         p.WaitForExit()
         Assert.Equal(0, p.ExitCode)
