@@ -11,7 +11,7 @@ Public Class classsoftware
     Public Sub New()
         Dim ver As System.Version = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version
         Dim name As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
-        appcode = name & "-" & CStr(ver.Major.ToString("00"))
+        appcode = name & "-" & ver.Major.ToString("00")
         ' The revision has to fit in a Byte, 0 to 255.
         apprevno = ver.Revision
         ' These are fixed values and are not read from the board.
@@ -42,12 +42,12 @@ Public Class classinstrument
         If release Then
             ' The minor number is shown as a letter: minor 0 is "A" and 2 is "C". Version 3.2.15
             ' gives "name-03 Rev. C.15".
-            Return name & "-" & CStr(ver.Major.ToString("00")) & " Rev. " & Chr(ver.Minor + 65) & "." & CStr(ver.Revision.ToString)
+            Return name & "-" & ver.Major.ToString("00") & " Rev. " & Chr(ver.Minor + 65) & "." & ver.Revision.ToString
         Else
             If revision Then
-                Return name & "-" & CStr(ver.Major.ToString("00")) & " Rev. " & Chr(ver.Minor + 65)
+                Return name & "-" & ver.Major.ToString("00") & " Rev. " & Chr(ver.Minor + 65)
             Else
-                Return name & "-" & CStr(ver.Major.ToString("00"))
+                Return name & "-" & ver.Major.ToString("00")
             End If
         End If
 
@@ -301,7 +301,7 @@ Public Class classinstrument
             Dim ver As System.Version = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version
             Dim name As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
 
-            application = New classData(name, CInt(ver.Major), CInt(ver.Minor), CInt(ver.Revision))
+            application = New classData(name, ver.Major, ver.Minor, ver.Revision)
             Declare_TX53_RFM340_DLL.Version(srcversion, srcrevision, srctype)
             hardware = New classData("22-622", srcversion, srcrevision, srctype)
             Declare_TX53_RFM340_DLL.KeyBuild(srcversion, srcrevision, srctype)

@@ -214,7 +214,7 @@ Public Class classmenu
     Public Sub incrementsetting(ByRef variable As VariantType, ByVal min As VariantType, ByVal max As VariantType, ByVal change As VariantType, ByVal action As Integer)
         Dim tmpint As Integer = variable
         If tmpint Mod change <> 0 Then
-            tmpint = CInt(tmpint \ change) * change
+            tmpint = (tmpint \ change) * change
             If (action And menuaction.right) <> 0 Then
                 tmpint += change
             End If

@@ -228,7 +228,7 @@ Partial Public Class classpdfoutput
             pdfPage.Canvas.DrawText(instrument.model, fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY + 10 * toMM, , PDFTextAlign.MiddleLeft)
         End If
 
-        Dim _pic As New PDFImage(CType(headerbitmap(), System.Drawing.Bitmap))
+        Dim _pic As New PDFImage(headerbitmap())
         ' The logo is 47 mm wide with its right edge on the right margin, and PDFKeepAspectRatio.X
         ' sizes its height from that width.
         pdfPage.Canvas.DrawImage(_pic, pageWidth - (47 * toMM) - pageLeftMargin, currY, 47 * toMM, 1, 0, PDFKeepAspectRatio.X, PDFContentMirroring.None)

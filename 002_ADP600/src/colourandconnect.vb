@@ -223,7 +223,7 @@ Module colourandconnect
             End If
             .NewLine = vbCrLf
             .ReadTimeout = 2000
-            .BaudRate = CInt(config.serial.baud)
+            .BaudRate = config.serial.baud
             If config.serial.wordlen = 0 Then
                 .DataBits = 7
                 .Parity = Parity.Even

@@ -435,7 +435,7 @@ Partial Public Class frmMeasurementDisplay
                     If collecttraceabilitydetails(5) Then
 
                         ' The zero starts only if the confirmation returns 1.
-                        If msgpopup.showdialogicons(lang.names(6), lang.dialogsnext(274, CLng(2)), lang.keyrefs(16), 2, , , , 25) = 1 Then
+                        If msgpopup.showdialogicons(lang.names(6), lang.dialogsnext(274, 2), lang.keyrefs(16), 2, , , , 25) = 1 Then
 
                             timerUpdateMeasureDisplay.Enabled = True
 

@@ -443,7 +443,7 @@ Public Class frmMenuServiceToolsRecordservice
                 globals.menus.action = classmenu.menuaction.quit
                 globals.menus.quittomeasurementdisplay = globals.menus.quittomeasurementdisplay Or classmenu.enumquittomeasdisplay.homepress
             ElseIf buttonid <> 99 Then
-                globals.menus.curpos = CInt(buttonid)
+                globals.menus.curpos = buttonid
                 globals.menus.action = classmenu.menuaction.selected
             Else
                 globals.menus.curpos = 0

@@ -300,7 +300,7 @@ Public Class frmMenuSetupSystem
 
         menus.item(0).value = selectedlanguageinlocal        'language
         ' remotedisp is limited to 0-2 by its list, so lang.values(0) to (2) must exist.
-        menus.item(1).value = lang.values(0 + CType(config.disp.remotedisp, Byte))
+        menus.item(1).value = lang.values(0 + config.disp.remotedisp)
 
         menus.item(2).value = config.disp.backlight.ToString + "%"
 
@@ -348,42 +348,42 @@ Public Class frmMenuSetupSystem
         picQuit.Location = New Point(16, 708)
         picQuit.Size = New Size(216, 76)
         ' Tags give each box its index: 0-6 for menu rows, -1 for quit and -2 for home.
-        picQuit.Tag = CType(-1, Integer)
+        picQuit.Tag = -1
 
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = CType(-2, Integer)
+        picHome.Tag = -2
 
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
 
         picMenu0.Location = New Point(16, 94)
         picMenu0.Size = New Size(448, 76)
-        picMenu0.Tag = CType(0, Integer)
+        picMenu0.Tag = 0
 
         picMenu1.Location = New Point(16, 178)
         picMenu1.Size = New Size(448, 76)
-        picMenu1.Tag = CType(1, Integer)
+        picMenu1.Tag = 1
 
         picMenu2.Location = New Point(16, 262)
         picMenu2.Size = New Size(448, 76)
-        picMenu2.Tag = CType(2, Integer)
+        picMenu2.Tag = 2
 
         picMenu3.Location = New Point(16, 346)
         picMenu3.Size = New Size(448, 76)
-        picMenu3.Tag = CType(3, Integer)
+        picMenu3.Tag = 3
 
         picMenu4.Location = New Point(16, 430)
         picMenu4.Size = New Size(448, 76)
-        picMenu4.Tag = CType(4, Integer)
+        picMenu4.Tag = 4
 
         picMenu5.Location = New Point(16, 514)
         picMenu5.Size = New Size(448, 76)
-        picMenu5.Tag = CType(5, Integer)
+        picMenu5.Tag = 5
 
         picMenu6.Location = New Point(16, 598)
         picMenu6.Size = New Size(448, 76)
-        picMenu6.Tag = CType(6, Integer)
+        picMenu6.Tag = 6
 
         Me.Controls.Add(picHeader)
         Me.Controls.Add(picMenu0)

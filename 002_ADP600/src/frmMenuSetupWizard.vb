@@ -141,7 +141,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picLang.Width, picLang.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.language) <> 0) Then
+        If ((progress And progresses.language) <> 0) Then
             icon = 25
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(284), 1, ftmenubutton, 20, Nothing)
@@ -154,7 +154,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picCopyToUSB.Width, picCopyToUSB.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.copytousb) <> 0) Then
+        If ((progress And progresses.copytousb) <> 0) Then
             icon = 25
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogsnext(475, 1), 2, ftmenubutton, 20, Nothing)
@@ -165,7 +165,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picClock.Width, picClock.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.clock) <> 0) Then
+        If ((progress And progresses.clock) <> 0) Then
             icon = 25
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(285), 3, ftmenubutton, 20, Nothing)
@@ -177,7 +177,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picNormal.Width, picNormal.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.reading) <> 0) Then
+        If ((progress And progresses.reading) <> 0) Then
             icon = 25
         End If
         ' This condition must match the one in picNormal_MouseUp. Here it draws the button in
@@ -195,7 +195,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picRecord.Width, picRecord.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.record) <> 0) Then
+        If ((progress And progresses.record) <> 0) Then
             icon = 25
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(287), 5, ftmenubutton, 20, Nothing)
@@ -207,7 +207,7 @@ Public Class frmMenuSetupWizard
         Dim b As New Bitmap(picUser.Width, picUser.Height)
 
         Dim icon As Integer = 17
-        If ((CType(progress, progresses) And progresses.user) <> 0) Then
+        If ((progress And progresses.user) <> 0) Then
             icon = 25
         End If
         drawmenuiconbutton(b, icon, buttoncolouropt, buttonstate, lang.dialogs(465), 6, ftmenubutton, 20, Nothing)
@@ -247,7 +247,7 @@ Public Class frmMenuSetupWizard
         ' ticked rather than carrying into the next bit. For example, progress 2 And &HFD gives 0,
         ' and adding 2 gives 2 again; without the mask, 2 + 2 would give 4, which is the clock
         ' bit. All the masks are 8 bit, so any flag of 256 or more would be wiped by them.
-        progress = (CType(progress, progresses) And &HFD) + progresses.language
+        progress = (progress And &HFD) + progresses.language
         ' A language change alters every caption, so all buttons, the instructions and the header
         ' are redrawn, not just this one.
         updateLang(1)
@@ -275,7 +275,7 @@ Public Class frmMenuSetupWizard
         frmMenuSetupSystemTime.ShowDialog()
         menus.quittomeasurementdisplay = classmenu.enumQuitToMeasDisplay.no
 
-        progress = (CType(progress, progresses) And &HFB) + progresses.clock
+        progress = (progress And &HFB) + progresses.clock
         updateClock(1)
     End Sub
 
@@ -330,7 +330,7 @@ Public Class frmMenuSetupWizard
 
         menus.quittomeasurementdisplay = classmenu.enumQuitToMeasDisplay.no
 
-        progress = (CType(progress, progresses) And &HF7) + progresses.reading
+        progress = (progress And &HF7) + progresses.reading
         updateNormal(1)
     End Sub
 
@@ -342,7 +342,7 @@ Public Class frmMenuSetupWizard
         frmMenuSetupRecording.ShowDialog()
         menus.quittomeasurementdisplay = classmenu.enumQuitToMeasDisplay.no
 
-        progress = (CType(progress, progresses) And &HEF) + progresses.record
+        progress = (progress And &HEF) + progresses.record
         updateRecord(1)
     End Sub
 
@@ -354,7 +354,7 @@ Public Class frmMenuSetupWizard
         frmMenuSetup.listUsers()
         menus.quittomeasurementdisplay = classmenu.enumQuitToMeasDisplay.no
 
-        progress = (CType(progress, progresses) And &HDF) + progresses.user
+        progress = (progress And &HDF) + progresses.user
         updateUser(1)
     End Sub
 
@@ -491,7 +491,7 @@ Public Class frmMenuSetupWizard
 
                 ' Uses Or rather than +, which gives the same result here because the bit has just
                 ' been cleared. The tick is set only when every step has succeeded.
-                progress = (CType(progress, progresses) And &HFE) Or progresses.copytousb
+                progress = (progress And &HFE) Or progresses.copytousb
             Else
                 msgpopup.showdialog(lang.names(311), lang.dialogsnext(227, 1), "", 7, False, False, False, False, False, True)
             End If

@@ -41,7 +41,7 @@ Public Class frmPowerUpLoading
         ' The spinner resource is a strip of 16x16 frames side by side. Frame n starts at x = n *
         ' 16.
         Using bmspinner As Bitmap = My.Resources.bm_smallspinnerblack
-            gfrm.DrawImage(bmspinner, New Rectangle(56, 147, 16, 16), New Rectangle(CInt(injindex * 16), 0, 16, 16), GraphicsUnit.Pixel)
+            gfrm.DrawImage(bmspinner, New Rectangle(56, 147, 16, 16), New Rectangle(injindex * 16, 0, 16, 16), GraphicsUnit.Pixel)
         End Using
 
         injindex = injindex + 1

@@ -97,7 +97,7 @@ Partial Public Class frm_UIDateTimeEntry
     End Sub
 
     Private Sub setupcurrenttime()
-        dateformat = lang.values(27 + CType(config.datetime.format, Integer))
+        dateformat = lang.values(27 + config.datetime.format)
         If dateformat.Length = 5 Then
             ' A five-character pattern becomes eight: characters 0, 2 and 4 are doubled and 1 and
             ' 3 kept once, so each field lines up with its two digits in currenttime.

@@ -168,7 +168,7 @@ Public Class frm_UINumericEntry
 
         Try
             If IsNumeric(txtValue.Text) Then
-                Dim entered As Double = CDbl(Val(txtValue.Text))
+                Dim entered As Double = Val(txtValue.Text)
                 ' Text can pass IsNumeric and still overflow a Double, for example "1e+999". An
                 ' infinite result is rejected rather than returned as OK.
                 If Double.IsInfinity(entered) Then

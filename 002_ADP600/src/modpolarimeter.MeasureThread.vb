@@ -282,7 +282,7 @@ Partial Public Module modpolarimeter
                                         End If
                                         ' The point count passed in is the number of points
                                         ' received in this scan, capped at digipolmeasure.steps.
-                                        If calcdega(datapoints, scani, CInt(Min(datapointcount, digipolmeasure.steps)), reading.workings.phase) Then
+                                        If calcdega(datapoints, scani, Min(datapointcount, digipolmeasure.steps), reading.workings.phase) Then
                                             reading.workings.calcdegree(newrip.method)
                                             reading.calcreading(newrip.method, readtype)
                                             statsreadings.recordreading(reading.workings.phase)

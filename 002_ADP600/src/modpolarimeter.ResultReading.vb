@@ -104,7 +104,7 @@ Partial Module modpolarimeter
                     Catch ex As Exception
                     End Try
                 Next
-                method.secmode = CByte(Convert.ToByte(stringarray(59)))
+                method.secmode = Convert.ToByte(stringarray(59))
                 method.secscale = stringarray(60)
                 method.sectc = stringarray(61)
                 method.secresol = Convert.ToByte(stringarray(62))

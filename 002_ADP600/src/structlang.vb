@@ -302,9 +302,9 @@ Public Structure structlang
                 dataline_array = data(menustart).Split(","c)
                 menusetup(menustart, 0) = CInt(dataline_array(0))
                 menusetup(menustart, 1) = CInt(dataline_array(1))
-                For a As Integer = 0 To CInt(menusetup(menustart, 1)) - 1
+                For a As Integer = 0 To menusetup(menustart, 1) - 1
                     menusetup(menustart, 2 + a) = CInt(dataline_array(2 + a))
-                    menusetup(menustart, 12 + a) = CInt(dataline_array(CInt(menusetup(menustart, 1)) + 2 + a))
+                    menusetup(menustart, 12 + a) = CInt(dataline_array(menusetup(menustart, 1) + 2 + a))
                 Next
                 menustart += 1
             End While
