@@ -47,7 +47,7 @@ Public Class frmMenuSetupReading
             ' clearing the result happen only when something changed.
             If config.read.different(backupread) Then
                 config.read.save()
-                syslog.add(CType(2, classsyslog.types), "Reading configuration changed.")
+                syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Reading configuration changed.")
                 modpolarimeter.result.clear()
             End If
             Me.DialogResult = DialogResult.OK
@@ -153,7 +153,7 @@ Public Class frmMenuSetupReading
                             alist.showdialog(lang.names(62), librarylist, False, False)
                             If alist.action = classalist.actionresult.selected Then
                                 If scales.loadlibraryscale(alist.items(alist.curpos).ToString()) Then
-                                    syslog.add(CType(2, classsyslog.types), "Scale " & alist.items(alist.curpos).ToString() & " added from the scale library.")
+                                    syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Scale " & alist.items(alist.curpos).ToString() & " added from the scale library.")
                                     msgpopup.showdialog(lang.dialogs(9), lang.names(72), lang.keyrefs(1) & ",,,", 2, False, False, False, False, False, True)
                                     scaleadded = True
                                 Else
@@ -205,7 +205,7 @@ Public Class frmMenuSetupReading
                                                     msg = New System.Text.StringBuilder
                                                     msg.AppendFormat(lang.dialogsnext(300, 1), newscale.name)
                                                     scales.add(newscale)
-                                                    syslog.add(CType(2, classsyslog.types), "Scale " & newscale.name & " added from USB.")
+                                                    syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Scale " & newscale.name & " added from USB.")
                                                     msgpopup.showdialog(lang.dialogs(9), msg.ToString(), lang.keyrefs(16), 8, False, False, False, False, False, True)
                                                     scaleadded = True
                                                 Else
@@ -247,7 +247,7 @@ Public Class frmMenuSetupReading
                                             End If
                                             If unique Then
                                                 scales.add(newscale)
-                                                syslog.add(CType(2, classsyslog.types), "Scale " & newscale.name & " added from Network Transfer.")
+                                                syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Scale " & newscale.name & " added from Network Transfer.")
                                                 scaleadded = True
                                                 msg = New System.Text.StringBuilder
                                                 msg.AppendFormat(lang.dialogsnext(302, 1), newscale.name)
@@ -276,7 +276,7 @@ Public Class frmMenuSetupReading
                             ' scale is added only when neither is "-".
                             If Not (newscale.name = "-") And Not (newscale.id = "-") Then
                                 scales.add(newscale)
-                                syslog.add(CType(2, classsyslog.types), "Scale " & newscale.name & " added.")
+                                syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Scale " & newscale.name & " added.")
                                 scaleadded = True
                             End If
                         End If
@@ -326,7 +326,7 @@ Public Class frmMenuSetupReading
                                 If inuse Then
                                     msgpopup.showdialog(lang.dialogs(9), lang.dialogs(76) & lang.dialogs(77) & lang.dialogs(78), lang.keyrefs(16), 8, False, False, False, False, False, True)
                                 Else
-                                    syslog.add(CType(2, classsyslog.types), "Scale " & scales.items(scaleindex).name & " deleted.")
+                                    syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Scale " & scales.items(scaleindex).name & " deleted.")
                                     scales.remove(scales.items(scaleindex).name)
                                 End If
                             End If
@@ -556,7 +556,7 @@ Public Class frmMenuSetupReading
                                                     msg = New System.Text.StringBuilder
                                                     msg.AppendFormat(lang.dialogsnext(300, 1), newtc.name)
                                                     msgpopup.showdialog(lang.dialogs(9), msg.ToString(), lang.keyrefs(16), 8, False, False, False, False, False, True)
-                                                    syslog.add(CType(2, classsyslog.types), "File " & newtc.name & " added from USB.")
+                                                    syslog.add(classsyslog.types.LOGENTRY_CONFIG, "File " & newtc.name & " added from USB.")
                                                 Else
                                                     msgpopup.showdialog(lang.dialogs(9), lang.dialogs(4), lang.keyrefs(16), 8, False, False, False, False, False, True)
                                                 End If
@@ -600,7 +600,7 @@ Public Class frmMenuSetupReading
                                                 msg = New System.Text.StringBuilder
                                                 msg.AppendFormat(lang.dialogsnext(302, 1), newtc.name)
                                                 msgpopup.showdialog(lang.dialogs(9), msg.ToString(), lang.keyrefs(16), 8, False, False, False, False, False, True)
-                                                syslog.add(CType(2, classsyslog.types), "TC " & newtc.name & " added from Network Transfer.")
+                                                syslog.add(classsyslog.types.LOGENTRY_CONFIG, "TC " & newtc.name & " added from Network Transfer.")
                                                 ' The transferred TC file is removed only after it
                                                 ' has been added. Duplicates and unreadable files
                                                 ' are left in place.
@@ -624,7 +624,7 @@ Public Class frmMenuSetupReading
                             ' is "-".
                             If Not (newtc.name = "-") And Not (newtc.id = "-") Then
                                 tcs.add(newtc)
-                                syslog.add(CType(2, classsyslog.types), "TC " & newtc.name & " added.")
+                                syslog.add(classsyslog.types.LOGENTRY_CONFIG, "TC " & newtc.name & " added.")
                                 tcadded = True
                             End If
                         End If
@@ -665,7 +665,7 @@ Public Class frmMenuSetupReading
                                 If inuse Then
                                     msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(83, 2), lang.keyrefs(16), 8, False, False, False, False, False, True)
                                 Else
-                                    syslog.add(CType(2, classsyslog.types), "TC " & tcs.items(tcindex).name & " deleted.")
+                                    syslog.add(classsyslog.types.LOGENTRY_CONFIG, "TC " & tcs.items(tcindex).name & " deleted.")
                                     tcs.remove(tcs.items(tcindex).name)
                                 End If
                             End If

@@ -267,9 +267,9 @@ Partial Public Module modpolarimeter
                     If readtype = readtypes.measurement Then
                         globals.syslog.add(5, result.loggedinuser, "Reading cancelled. (" & globals.methods.selectedmethod.name & "," & batch & ")")
                     ElseIf readtype = readtypes.zero Then
-                        globals.syslog.add(1, result.loggedinuser, "Zero cancelled. (" & batch & ")")
+                        globals.syslog.add(classsyslog.types.LOGENTRY_CALIB, result.loggedinuser, "Zero cancelled. (" & batch & ")")
                     Else
-                        globals.syslog.add(1, result.loggedinuser, "Span cancelled. (" & batch & ")")
+                        globals.syslog.add(classsyslog.types.LOGENTRY_CALIB, result.loggedinuser, "Span cancelled. (" & batch & ")")
                     End If
                 End If
             End If
@@ -312,9 +312,9 @@ Partial Public Module modpolarimeter
                         If readtype = readtypes.measurement Then
                             globals.syslog.add(5, result.loggedinuser, "Reading cancelled. (" & globals.methods.selectedmethod.name & "," & batch & ")")
                         ElseIf readtype = readtypes.zero Then
-                            globals.syslog.add(1, result.loggedinuser, "Zero cancelled. (" & batch & ")")
+                            globals.syslog.add(classsyslog.types.LOGENTRY_CALIB, result.loggedinuser, "Zero cancelled. (" & batch & ")")
                         Else
-                            globals.syslog.add(1, result.loggedinuser, "Span cancelled. (" & batch & ")")
+                            globals.syslog.add(classsyslog.types.LOGENTRY_CALIB, result.loggedinuser, "Span cancelled. (" & batch & ")")
                         End If
                     ElseIf digipolmeasure.status = classThreadPolMeasure.STATUSES.failed Then
                         Me.errors = digipolmeasure.errors
