@@ -173,7 +173,6 @@ Public Module D2XX_mod
             Const MAX_DESCRIPTION_SIZE As Integer = 64
             Dim sbuffer(MAX_DESCRIPTION_SIZE) As Byte
             Dim abuffer() As Byte
-            Dim serialno As String
             Dim scratch As Exception
             Try
 
@@ -219,9 +218,7 @@ Public Module D2XX_mod
             Dim numdev As Integer = noofdevices()
             Dim sbuffer(64) As Byte
             Dim searchstr As String
-            Dim comparestr As String
             Dim ascinumenc As System.Text.ASCIIEncoding
-            Dim match As Boolean
             If numdev > 0 Then
                 ' Indices run only up to the count from noofdevices, so the first matching index
                 ' wins and -1 means no match.
@@ -247,9 +244,7 @@ Public Module D2XX_mod
             Dim numdev As Integer = noofdevices()
             Dim sbuffer(64) As Byte
             Dim searchstr As String
-            Dim comparestr As String
             Dim ascinumenc As System.Text.ASCIIEncoding
-            Dim match As Boolean
             Dim dev As String
             Dim deviceid() As Integer = {}
             If numdev > 0 Then
@@ -274,13 +269,11 @@ Public Module D2XX_mod
         End Function
         Public Sub testdlpio8()
             Dim ftdihandle As Integer
-            Dim ftdipin As Int64
             Dim devid As Integer = finddevice("DLP-IO8")
             ' The static flag survives between calls, so successive calls alternate between
             ' sending "Q" (first call) and "1".
             Static oneshot As Boolean = False
             Dim status As FT_STATUS
-            Dim asci As System.Text.ASCIIEncoding
             Dim writebytes() As Byte
             Dim writebytesout As System.Int64
             Dim writeint As Integer
@@ -350,7 +343,6 @@ Public Module D2XX_mod
             Dim lngDwRxBytes As Integer
             Dim ft_status As FT_STATUS
             Dim byaBuffer(16) As Byte
-            Dim lngBytes As Integer
             Dim bytdata As Byte = 0
             Dim ilcount As Integer
             Dim ascistr As String

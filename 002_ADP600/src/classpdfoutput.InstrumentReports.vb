@@ -20,7 +20,7 @@ Partial Public Class classpdfoutput
         ' Folder is per year and month of the current clock: year padded to four digits, month to
         ' two, so month 3 gives the folder "03".
         path = "\SDMemory\ADP600\User\PDFs\" & timedate.Year.ToString("0000") & "\" & timedate.Month.ToString("00") & "\"
-        Dim i, count As Integer
+        Dim i As Integer
         filename = _filename
         ' On False nothing is drawn, no footer or finish step runs, and False is returned to the
         ' caller.
@@ -134,7 +134,6 @@ Partial Public Class classpdfoutput
         Dim stringout As String = ""
         Dim timedate As DateTime = Now
         path = "\SDMemory\ADP600\User\PDFs\" & timedate.Year.ToString("0000") & "\" & timedate.Month.ToString("00") & "\"
-        Dim i, count As Integer
         filename = _filename
         Dim b As Boolean = createnewpdf(path, filename, 0)
 

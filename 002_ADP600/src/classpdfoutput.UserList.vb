@@ -11,7 +11,6 @@ Partial Public Class classpdfoutput
         Dim ft As DateTime
         Dim rownum As Long
         Dim rmore As Boolean
-        Dim cpick As Integer
         Dim mytime As DateTime
 
         ' The time is taken once so that every page footer shows the same print time.
@@ -85,7 +84,6 @@ Partial Public Class classpdfoutput
                 Dim userinit As Integer = 31
                 Dim useractive As Integer = 39
 
-                Dim em As Integer
 
                 currY = currY + (2 * 2.25 * toMM)
                 rmore = True

@@ -188,8 +188,6 @@ Partial Public Class classpdfoutput
     Public Function localfilesavailable() As Boolean
         'Directory info
         Dim diPDFsRoot As System.IO.DirectoryInfo
-        Dim diPDFsYear As System.IO.DirectoryInfo
-        Dim diPDFsMonth As System.IO.DirectoryInfo
         Dim diPDFsYearList As System.IO.DirectoryInfo()
         Dim diPDFsMonthList As System.IO.DirectoryInfo()
         Dim fiFiles As System.IO.FileInfo()

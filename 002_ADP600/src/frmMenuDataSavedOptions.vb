@@ -40,7 +40,7 @@ Public Class frmMenuDataSavedOptions
     End Sub
     Public Sub SetupForm()
 
-        Dim buttonstate, btop, bleft, x As Integer
+        Dim x As Integer
         picSeparator.Location = New System.Drawing.Point(0, 696)
         picSeparator.Size = New System.Drawing.Size(480, 4)
         picQuit.Location = New System.Drawing.Point(16, 708)

@@ -198,7 +198,6 @@ Public Class frmMenuMaintenanceService
 
     Private Sub frmMenuMaintenanceService_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim text As String = ""
-        Dim recordvalid As Boolean
         Dim coldataleft As Integer
         Dim maxcoldataleft As Integer
         Dim coldatabottom As Integer
@@ -206,9 +205,7 @@ Public Class frmMenuMaintenanceService
         Dim fontstar As Font
         Dim offset As Integer = 0
         Dim startleft As Integer
-        Dim ypos, ypositem As Integer
-        Dim fontleft As Integer
-        Dim star As String
+        Dim ypos As Integer
         Dim graphics As Graphics
         Dim brushtouse As SolidBrush
         Dim sbwhite As SolidBrush

@@ -495,7 +495,6 @@ Public Class frmMenuServiceCalibration
 
     Private Sub listfilters()
 
-        Dim changed As Boolean
         Dim pos, topitem As Integer
 
         pos = 0

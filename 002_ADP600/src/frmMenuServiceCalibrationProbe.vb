@@ -166,11 +166,10 @@ Public Class frmMenuServiceCalibrationProbe
         Dim ypixel(4) As Integer
         Dim ypixelprev(3) As Single
         Dim ypixelsngl(4) As Single
-        Dim p, ppower, pgo, pstop As Pen
+        Dim p, pgo, pstop As Pen
         Dim stringy As String = "0.0"
         Dim sizer As SizeF
         Dim font As Font
-        Dim mgridy As String
 
         ' Ranges under 1 degree need two decimals to tell the grid labels apart.
         If ymax - ymin < 1.0! Then

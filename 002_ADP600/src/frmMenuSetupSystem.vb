@@ -36,7 +36,6 @@ Public Class frmMenuSetupSystem
         Dim oldindex As Integer, newindex As Integer
         Dim listchoices() As String
 
-        Dim smallfontsize As Integer
         Dim smallfontstep(10) As Integer
 
         ' Both timers stay off while an action's dialogs are open, so neither a header redraw nor
@@ -181,7 +180,6 @@ Public Class frmMenuSetupSystem
     Private Function clonesetup() As Boolean
         Dim backupoptions() As String
         Dim curindex As Integer, newindex As Integer
-        Dim listchoices() As String
         Dim userokay As Boolean, breakfromall As Boolean
         Dim errormessage As String
 

@@ -69,8 +69,6 @@ Public Class frmMenuDataSavedResultSignatures
     Private Sub frmMenuDataSavedResultSignatures_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         Dim ftsmalltitles, ftsmallcaptions, ftsmallvalues As Font
-        Dim x As Integer
-        Dim y As Integer
         Dim figurestr As String = ""
 
         ' This is the starting vertical position of the first block, not an x value. It is passed
@@ -259,7 +257,6 @@ Public Class frmMenuDataSavedResultSignatures
         Dim answer As Byte
         Dim userprev As Byte
         Dim dateandtime As DateTime
-        Dim userinput As String
         Dim apprvallvlitm As modpolarimeter.classresult.classsignature
         Dim apprvallvlstr As String
         Dim apprvallvl As Integer
