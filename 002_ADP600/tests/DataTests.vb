@@ -573,12 +573,8 @@ Public Class DataTests
         Return Sql(EventsDb, "SELECT text FROM syslog ORDER BY i").ToList()
     End Function
 
-    ''' <summary>Runs SQL on a database file with the sqlite3 command, waiting while the running program holds the file's lock; the rows, fields joined with |.</summary>
+    ''' <summary>Runs SQL on a database file (Instrument.Sqlite); the rows, fields joined with |.</summary>
     Private Shared Function Sql(ByVal database As String, ByVal query As String) As String()
-        Dim p As Process = Process.Start(New ProcessStartInfo("sqlite3", "-cmd "".timeout 30000"" -bail """ & database & """ """ & query & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim output As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Assert.Equal(0, p.ExitCode)
-        Return output.Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+        Return Sqlite(database, query).Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 End Class

@@ -307,9 +307,9 @@ Public Module Instrument
         Return output
     End Function
 
-    ''' <summary>Runs SQL on a database file (sqlite3) and returns its output; it waits while the running program holds the file's lock.</summary>
+    ''' <summary>Runs SQL on a database file (sqlite3), stopping at the first failed statement, and returns its output; it waits while the running program holds the file's lock.</summary>
     Public Function Sqlite(ByVal database As String, ByVal statement As String) As String
-        Return Run("sqlite3", "-cmd "".timeout 30000"" """ & database & """ """ & statement & """").Trim()
+        Return Run("sqlite3", "-cmd "".timeout 30000"" -bail """ & database & """ """ & statement & """").Trim()
     End Function
 
     ''' <summary>A setting as CONFIG.SDF holds it.</summary>
