@@ -301,6 +301,7 @@ Public Class classusers
                                                 False, False, False, False, False, True)
                             userindex = users.member.Count
                             users.logoutuser()
+                            authorised = False
 
                         Else
 
@@ -308,6 +309,8 @@ Public Class classusers
                                 users.loginuser(userindex, " (ID Tag used)")
                             End If
                         End If
+                    Else
+                        authorised = False
                     End If
                 End If
 
@@ -709,8 +712,8 @@ Public Class classusers
                     If out_recordset(5, forrowindex) <> "" Then
                         newuser.dob = Date.Now
                         newuser.lastpinchange = Date.Now
-                        newuser.save(True)
                         newuser.tagid = out_recordset(5, forrowindex)
+                        newuser.save(True)
                     End If
 
                 Else
@@ -1844,6 +1847,8 @@ Public Class classusers
             dest.usertype = usertype
             dest.lastpinchange = lastpinchange
             dest.active = active
+            dest.failedlogin = failedlogin
+            dest.lockedoutinfo = lockedoutinfo
             dest.i = i
         End Sub
 

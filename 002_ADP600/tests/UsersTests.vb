@@ -87,6 +87,25 @@ Public Class UsersTests
         Assert.Equal(0, CInt(users.loggedin))
         Assert.Equal(1L, syslog.count("text='User operator failed to login. (Attempt 2)'"))
         Assert.Equal(1L, syslog.count("text='User operator locked out.'"))
+        ' nor does the locked-out operator's badge
+        Dim tagfile As String = Path.Combine(Path.GetTempPath(), "adp600-rfid-tag")
+        File.WriteAllText(tagfile, "")
+        Environment.SetEnvironmentVariable("ADP600_RFID_TAG", tagfile)
+        Try
+            users.member(4).tagid = "0A1B2C3D4E"
+            RunOnUi(Sub()
+                        initialiseports() ' the badge reader, as at power-up
+                        results.Add(users.login("Login"))
+                    End Sub,
+                    Sub()
+                        WaitForForm(Of frm_UIAlphaEntry)()
+                        File.WriteAllText(tagfile, "0A1B2C3D4E")
+                    End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("ADP600_RFID_TAG", Nothing)
+        End Try
+        Assert.False(results.Last())
+        Assert.Equal(0, CInt(users.loggedin))
         users.loadfromdatabase()
         Assert.Equal(0, CInt(users.member(4).active))
         Assert.NotEqual("", users.member(4).lockedoutinfo)
@@ -328,6 +347,12 @@ Public Class UsersTests
         Finally
             Environment.SetEnvironmentVariable("ADP600_RFID_TAG", Nothing)
         End Try
+        ' the engineer's paired badge stays through the loads at each start
+        users.member(1).tagid = "1F2E3D4C5B"
+        users.member(1).save()
+        users.loadfromdatabase()
+        users.loadfromdatabase()
+        Assert.Equal("1F2E3D4C5B", users.member(1).tagid)
     End Sub
 
     <Fact>
