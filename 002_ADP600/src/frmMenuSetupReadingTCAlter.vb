@@ -173,6 +173,8 @@ Public Class frmMenuSetupReadingTCAlter
             If okay = False Then
                 menus.action = classmenu.menuaction.quit
                 DialogResult = Windows.Forms.DialogResult.OK
+            Else
+                menus.action = classmenu.menuaction.none
             End If
         End If
 

@@ -413,6 +413,18 @@ Public Class SetupTests
                      Answer() ' overwrite
                      Answer("picQuit")
                      Press(OptList(), "picQuit")
+                     ' a new temperature compensation left with its name unset and kept open (Cancel) is live
+                     ' again: its header's clock runs
+                     Row(r, 1)
+                     Press(OptList(), "picOptA")
+                     PickText(lang.names(63))
+                     Dim alter As frmMenuSetupReadingTCAlter = Screen(Of frmMenuSetupReadingTCAlter)()
+                     Press(alter, "picQuit")
+                     Answer("picOption1")
+                     WaitUntil(Function() CType(GetType(frmMenuSetupReadingTCAlter).GetField("_timerUpdateHeader", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(alter), System.Windows.Forms.Timer).Enabled, 10, "the header clock")
+                     Press(alter, "picQuit")
+                     Answer()
+                     Press(OptList(), "picQuit")
                      ' a temperature compensation the same way, from and to the TCs folder
                      Row(r, 1)
                      Press(OptList(), "picOptA")
