@@ -671,7 +671,7 @@ Partial Friend Module globals
     End Sub
 
     ''' <summary>
-    ''' Replaces every degree sign with the text "&amp;#xb0". The loop ends because the replacement
+    ''' Replaces every degree sign with the text "&amp;#xb0;". The loop ends because the replacement
     ''' contains no degree sign.
     ''' </summary>
     Public Function FormatForXML(ByVal indata As String) As String
@@ -680,7 +680,7 @@ Partial Friend Module globals
         Do While indata.IndexOf("°") >= 0
             datapart1 = indata.Substring(0, indata.IndexOf("°"))
             datapart2 = indata.Substring(indata.IndexOf("°") + 1)
-            indata = datapart1 & "&#xb0" & datapart2
+            indata = datapart1 & "&#xb0;" & datapart2
         Loop
         Return indata
     End Function
@@ -931,7 +931,7 @@ Partial Friend Module globals
                 TCPReadData = System.Text.Encoding.ASCII.GetString(message, 0, length)
 
                 'rebounce that data
-                mytcpstream.Write(message, 0, message.Length)
+                mytcpstream.Write(message, 0, length)
 
             End If
         End If
