@@ -4595,9 +4595,9 @@ Module optics
         xv = CInt((brix + 0.005) * 100)
         ' After the shift by 9, xv from 9 up to 3617 lands on f(0) through f(3608). So f(k)
         ' belongs to a Brix of (k + 9) / 100, and the last entry belongs to about 36.17. Values
-        ' that round to 0 or below, or above 3617, take index 0. Continuing the example, xv 2001
+        ' that round to 8 or below, or above 3617, take index 0. Continuing the example, xv 2001
         ' reads f(1992).
-        If xv > 0 And xv <= 3617 Then
+        If xv > 8 And xv <= 3617 Then
             index = xv - 9
         Else
             index = 0

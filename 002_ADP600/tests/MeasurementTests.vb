@@ -284,6 +284,8 @@ Public Class MeasurementTests
                     WaitUntil(Function() digipolfullread.busy, 60, "the read after the refractometer")
                     ReadDone()
                     Assert.Equal(12.5, result.eqconsts(3))
+                    ' a very dilute sample's Brix (0.05) takes the table's first entry
+                    Assert.Equal(0F, optics.sapurityfactorlookup(0.05F))
                     PowerOff(main)
                 End Sub)
         Finally
