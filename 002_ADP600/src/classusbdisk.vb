@@ -550,8 +550,9 @@ Public Class classUSBDisk
                 Directory.CreateDirectory(dirToCreate)
             End If
 
+            result = True
             For Each dir As DirectoryInfo In diSourceSubDirs
-                colourandconnect.usbdisk.updatesoftwarecopyfolder(dir)
+                result = colourandconnect.usbdisk.updatesoftwarecopyfolder(dir) And result
             Next
 
             For Each fi As FileInfo In diSource.GetFiles
@@ -559,6 +560,7 @@ Public Class classUSBDisk
             Next
 
         Catch ex As Exception
+            result = False
         End Try
 
         Return result

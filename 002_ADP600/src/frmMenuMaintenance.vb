@@ -599,7 +599,11 @@ Public Class frmMenuMaintenance
                 drawPopupPicBox(picPopup, lang.dialogs(242), ftmenubutton)
 
                 'copy the files from the usb disk
-                usbdisk.updatesoftwarecopyfolder(New System.IO.DirectoryInfo(usbdiskpath & "\Update"))
+                If Not usbdisk.updatesoftwarecopyfolder(New System.IO.DirectoryInfo(usbdiskpath & "\Update")) Then
+                    picPopup.Visible = False
+                    msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", 9, False, False, False, False, False, True)
+                    Return False
+                End If
 
                 'run the software update programme
                 Process.Start("\SDMemory\Tools\Software Update.exe", "")
