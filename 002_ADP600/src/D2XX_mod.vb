@@ -437,12 +437,14 @@ Public Module D2XX_mod
             Dim ibytesavail As Integer = 0
             Dim ft_status As FT_STATUS
             Dim inbyte() As Byte = {0}
+            Dim timeout As New System.Diagnostics.Stopwatch()
 
-            ' There is no timeout: the loop spins until the receive queue reports at least one
-            ' byte. The status of each poll is not checked.
+            ' The loop polls until the receive queue reports at least one byte, the driver reports an
+            ' error or 10 seconds have passed; in the last two cases no byte is read and 0 is returned.
+            timeout.Start()
             Do
                 ft_status = commdatatoread(ftdihandle, ibytesavail)
-            Loop While ibytesavail = 0
+            Loop While ibytesavail = 0 And ft_status = FT_STATUS.FT_OK And timeout.ElapsedMilliseconds < 10000
 
             If ibytesavail > 0 Then
                 ft_status = commreadbyte(ftdihandle, inbyte)
