@@ -106,30 +106,35 @@ Public Class classUserAuthenticator
 
         If status = enumuserauthprogress.handshake Then
 
-            buffer = System.Text.Encoding.ASCII.GetBytes(ChrW(5))
-            networkstream.Write(buffer, 0, buffer.Length)
+            Try
+                buffer = System.Text.Encoding.ASCII.GetBytes(ChrW(5))
+                networkstream.Write(buffer, 0, buffer.Length)
 
-            timeoutwatch.Reset()
-            timeoutwatch.Start()
-            While (Not networkstream.DataAvailable And timeoutwatch.Elapsed.TotalSeconds < 10)
-                Threading.Thread.Sleep(100)
-            End While
+                timeoutwatch.Reset()
+                timeoutwatch.Start()
+                While (Not networkstream.DataAvailable And timeoutwatch.Elapsed.TotalSeconds < 10)
+                    Threading.Thread.Sleep(100)
+                End While
 
-            If networkstream.DataAvailable Then
-                networkstream.Read(readbuffer, 0, readbuffer.Length)
-                readdata = System.Text.Encoding.ASCII.GetString(readbuffer, 0, readbuffer.Length)
-                readdata = readdata.Substring(0, readdata.IndexOf(ChrW(&H0)))
+                If networkstream.DataAvailable Then
+                    networkstream.Read(readbuffer, 0, readbuffer.Length)
+                    readdata = System.Text.Encoding.ASCII.GetString(readbuffer, 0, readbuffer.Length)
+                    readdata = readdata.Substring(0, readdata.IndexOf(ChrW(&H0)))
 
-                s3d = New modEncryptTripleDES.classSimple3Des(users.netauthsharedpass)
-                readdata = s3d.DecryptData(readdata)
-                If readdata.Length >= 2 AndAlso readdata.Substring(0, 2) = "OK" Then
-                    status = enumuserauthprogress.connected
+                    s3d = New modEncryptTripleDES.classSimple3Des(users.netauthsharedpass)
+                    readdata = s3d.DecryptData(readdata)
+                    If readdata.Length >= 2 AndAlso readdata.Substring(0, 2) = "OK" Then
+                        status = enumuserauthprogress.connected
+                    Else
+                        status = enumuserauthprogress.failedtoconnect
+                    End If
                 Else
                     status = enumuserauthprogress.failedtoconnect
                 End If
-            Else
+            Catch ex As Exception
+                ' The server closed the link or the write or read failed.
                 status = enumuserauthprogress.failedtoconnect
-            End If
+            End Try
         End If
 
         busy = False
